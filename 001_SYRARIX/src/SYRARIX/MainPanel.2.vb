@@ -1,0 +1,51 @@
+Option Strict Off
+
+Namespace SYRARIX
+Partial Public Class MainPanel
+    Inherits Form
+
+    Friend WithEvents sb_H As System.Windows.Forms.HScrollBar = New System.Windows.Forms.HScrollBar
+    Friend WithEvents sb_V As System.Windows.Forms.VScrollBar = New System.Windows.Forms.VScrollBar
+    Private tmrSlew As System.Windows.Forms.Timer = New System.Windows.Forms.Timer
+    Private tmrZoom As System.Windows.Forms.Timer = New System.Windows.Forms.Timer
+    Friend bDrag As Boolean = False   'drag mouse dragging display
+    Friend nSelectBdr As Integer = 5         'pixels from edge of control necessary to select that edge
+    Friend nMouseBreakout As Integer = 3   'pixels mouse must move before drag initiates; helps to determine click vs drag
+    Friend bPosnACatStartup As Boolean = False
+    Friend bSlew As Boolean = False
+    Friend bTooltips As Boolean = True
+    Friend nSlewDistInc As Single = 1.0
+    Friend bSlewMode_Hdg As Boolean = False
+    Friend bStartup As Boolean = True
+    Friend sTitle As String = ""
+    Friend sTitle_Communications As String = ""
+    Friend listAP_bgl As New List(Of String)
+    Friend rectForm As New Rectangle(0, 0, 1000, 800)
+
+    Private ptCursor As Point = New Point(0, 0)
+    Private tmrStartup As New System.Windows.Forms.Timer
+    Private fHotCursor As Integer = 0 'hotcursors (page numbers)
+    Private szLast As New Size
+
+    Private UNDO_MAX As Integer = 50 'for BGs
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+    <System.Diagnostics.DebuggerNonUserCode()>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        ' Finally makes the base form's cleanup run even when disposing the components throws.
+        Try
+            ' Components are released only on an explicit Dispose; on the finalizer path they may
+            ' already be collected and must not be touched.
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+End Class
+End Namespace
