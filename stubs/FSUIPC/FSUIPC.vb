@@ -1,0 +1,2 @@
+Namespace FSUIPC
+End Namespace

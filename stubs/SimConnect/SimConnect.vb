@@ -1,0 +1,3 @@
+' placeholder
+Namespace LockheedMartin.Prepar3D.SimConnect
+End Namespace
