@@ -195,6 +195,7 @@ Partial Class MainPanel
         'btnRedo
         '
         Me.btnRedo.Location = New System.Drawing.Point(1001, 582)
+        Me.btnRedo.Enabled = False
         Me.btnRedo.Name = "btnRedo"
         Me.btnRedo.Size = New System.Drawing.Size(48, 26)
         Me.btnRedo.TabIndex = 362
@@ -204,6 +205,7 @@ Partial Class MainPanel
         'btnUndo
         '
         Me.btnUndo.Location = New System.Drawing.Point(942, 582)
+        Me.btnUndo.Enabled = False
         Me.btnUndo.Name = "btnUndo"
         Me.btnUndo.Size = New System.Drawing.Size(53, 26)
         Me.btnUndo.TabIndex = 361
@@ -1063,6 +1065,7 @@ Partial Class MainPanel
         Me.Controls.Add(Me.pbData)
         Me.Controls.Add(Me.btnZoomOut)
         Me.Controls.Add(Me.btnZoomIn)
+        Me.KeyPreview = True
         Me.Name = "MainPanel"
         Me.Text = "Form1"
         Me.gbHdgRef.ResumeLayout(False)

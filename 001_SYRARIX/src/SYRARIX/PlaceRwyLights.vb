@@ -37,8 +37,7 @@ Public Class PlaceRwyLights
             rwy = listRunways(listSurfaces(iSurfaceRef).Segments(0).Index)
             sSurfaceRef = listSurfaces(iSurfaceRef).Name
             Me.ShowDialog()
-            ' Taken after the dialog returns, so the copies reflect listStrips as btnGo_Click left
-            ' it, or unchanged when nothing was placed.
+            ' The runway's strips, which the caller replaces by listStrips_New.
             If Not bGetStock Then
                 listStrips_Old.Clear()
                 For Each strip As Strip In listStrips
@@ -396,15 +395,6 @@ Public Class PlaceRwyLights
                 stripC = strip.DeepCopy : stripC.Type = 12 : stripC.Spacing_Lights = tbSpacing_CL.Text : stripC.Offset_FromCL = tbOffset_CL.Text
                 If stripC.Offset_FromCL <> "" And rbOffset_CL_L.Checked Then stripC.Offset_FromCL = "-" & stripC.Offset_FromCL
                 Call PlaceLights_CL(rwy, stripC)
-            End If
-
-            If iStrip_Selected >= 0 Then
-                listStrips.RemoveAt(iStrip_Selected)
-            Else
-                ' Runs backwards so RemoveAt does not skip the entry after a removed one.
-                For nstrip As Integer = listStrips.Count - 1 To 0 Step -1
-                    If listStrips(nstrip).SurfaceRef.Equals(sSurfaceRef) AndAlso (listStrips(nstrip).Type = 10 Or listStrips(nstrip).Type = 11 Or listStrips(nstrip).Type = 12) Then listStrips.RemoveAt(nstrip)
-                Next
             End If
 
             SaveStrip(stripL) : SaveStrip(stripR) : SaveStrip(stripC)

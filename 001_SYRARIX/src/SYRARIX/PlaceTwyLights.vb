@@ -40,6 +40,7 @@ Public Class PlaceTwyLights
         ' This instance is never shown. It only marks that Open is running, so the Resize handler
         ' lays out controls, and it is disposed at the end.
         frmMe = New PlaceTwyLights
+        bGetStock = bGetStock_
         listStrips_Old = listStrips_Old_                                ' Save reference to master segment list
         listStrips_New = listStrips_New_                                ' Save reference to new strips list
 

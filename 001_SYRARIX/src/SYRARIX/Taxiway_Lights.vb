@@ -141,9 +141,9 @@ Module Taxiway_Lights
         ' Copied before model, type and centreline-only flags are set, so both strips share the
         ' common flags.
         stripBase_CL = stripBase_Edge.DeepCopy
-        colorEdge = sTwyLt_Color_Edge
-        colorCL_F = sTwyLt_Color_CL_F
-        colorCL_B = sTwyLt_Color_CL_B
+        colorEdge = sTwy_This_Color_Edge
+        colorCL_F = sTwy_This_Color_CL_F
+        colorCL_B = sTwy_This_Color_CL_B
         intervalCnrLights = nTwyLt_Deg_Interval
         spacingEdge = nTwy_This_Nom_Spacing_Edge
         spacingEdge_Min = nTwy_This_Min_Spacing_Edge
@@ -152,7 +152,7 @@ Module Taxiway_Lights
         spacingCL_Min = nTwy_This_Nom_Spacing_CL
         offsetCL = nTwy_This_Offset_CL
 
-        stripBase_CL.ModelName = sTwyLt_BaseModel_CL
+        stripBase_CL.ModelName = sTwy_This_BaseModel_CL
         Dim flag As Integer
         If bTwyLt_Omni Then
             flag = 65536
@@ -167,7 +167,7 @@ Module Taxiway_Lights
         stripBase_CL.Offset_FromCL = (offsetCL / k2M_Dist).ToString
         stripBase_CL.Spacing_Towers = (spacingCL / k2M_Dist).ToString
 
-        stripBase_Edge.ModelName = sTwyLt_BaseModel_Edge
+        stripBase_Edge.ModelName = sTwy_This_BaseModel_Edge
         stripBase_Edge.Offset_FromEdge = (offsetEdge / k2M_Dist).ToString
         stripBase_Edge.Spacing_Towers = (spacingEdge / k2M_Dist).ToString
     End Sub
