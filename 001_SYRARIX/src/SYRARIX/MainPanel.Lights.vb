@@ -477,7 +477,7 @@ Partial Public Class MainPanel
             For Each light As Light In listLights
                 list.Add(light.Name)
             Next
-            MsgBox_List.Open(list, "", "Unknown light model """ & sModel & """. The models are:")
+            FS_Airfield_Lights.MsgBox_List.Open(list, "", "Unknown light model """ & sModel & """. The models are:")
             Return Nothing
         End If
         sColor = InputBox("Colour", "", sColor)
@@ -486,7 +486,7 @@ Partial Public Class MainPanel
             For i As Integer = 1 To aColorName.Count - 1
                 list.Add(aColorName(i))
             Next
-            MsgBox_List.Open(list, "", "Unknown colour """ & sColor & """. The colours are:")
+            FS_Airfield_Lights.MsgBox_List.Open(list, "", "Unknown colour """ & sColor & """. The colours are:")
             Return Nothing
         End If
         sModel_Last = listLights(plc.ModelIndex).Name : sColor_Last = sColor
