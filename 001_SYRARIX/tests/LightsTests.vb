@@ -133,7 +133,7 @@ Public Class LightsTests
 
     <Fact>
     Public Sub ContextMenu_OnEmptyGround_OffersNothingNeedingASelection()
-        iSurface_Selected = -1 : iStrip_Selected = -1 : iPlacement_Selected = -1
+        iSurface_Captured = -1 : iStrip_Captured = -1 : iPlacement_Captured = -1
         Dim e As New CancelEventArgs
         Handler("cmnu_Opening", frm.cmnu, e)
 

@@ -13,6 +13,7 @@ Partial Public Class MainPanel
     Private iSurface_Context As Integer = -1               'surface, strip and light the menu was opened on
     Private iStrip_Context As Integer = -1
     Private iPlacement_Context As Integer = -1
+    Private iSegment_Context As Integer = -1
     Private sModel_Last As String = ""
     Private sColor_Last As String = "White"
 
@@ -34,17 +35,18 @@ Partial Public Class MainPanel
         Dim pt As Point = pbData.PointToClient(Control.MousePosition)
         posnContext = New Geography.LatLon(DisplayData.nLat_Orig - pt.Y / DisplayData.nInc_Lat, DisplayData.nLon_Orig + pt.X / DisplayData.nInc_Lon)
 
-        ' What is under the cursor: the light or strip selected there, else the surface.
-        iStrip_Context = If(iStrip_Selected < listStrips.Count, iStrip_Selected, -1)
-        iPlacement_Context = If(iStrip_Context >= 0, iPlacement_Selected, -1)
-        iSurface_Context = iSurface_Selected
+        ' What is under the cursor (captured by the mouse hover): a light, a strip, else a surface.
+        iStrip_Context = If(iStrip_Captured < listStrips.Count, iStrip_Captured, -1)
+        iPlacement_Context = If(iStrip_Context >= 0, iPlacement_Captured, -1)
+        iSurface_Context = iSurface_Captured
+        iSegment_Context = If(iSurface_Context >= 0, iSegment_Captured, -1)
         If iSurface_Context < 0 And iStrip_Context >= 0 Then iSurface_Context = SurfaceFromStrip(iStrip_Context)
 
         Dim strip As Strip = If(iStrip_Context >= 0, listStrips(iStrip_Context), Nothing)
         Dim bRwy As Boolean = iSurface_Context >= 0 AndAlso GetRunway(listSurfaces(iSurface_Context).Name) IsNot Nothing
         Dim bTwy As Boolean = Not bRwy AndAlso IsTwySurface(iSurface_Context)
         Dim bSurface As Boolean = strip Is Nothing And (bRwy Or bTwy)
-        Dim bLight As Boolean = (strip IsNot Nothing And iPlacement_Context >= 0) OrElse SelectedPlacements().Count > 0
+        Dim bLight As Boolean = strip IsNot Nothing And iPlacement_Context >= 0
 
         cmnuEdge_CL.Visible = bSurface
         cmnuApproach.Visible = bSurface And bRwy
@@ -105,19 +107,19 @@ Partial Public Class MainPanel
         Return list
     End Function
     ''' <summary>
-    ''' Lights picked by the selection box, or else the light under the cursor, as (strip, placement).
+    ''' The light under the cursor as (strip, placement); when it is one of the selected lights
+    ''' (click or selection box), all the selected lights.
     ''' </summary>
     Private Function SelectedPlacements() As List(Of KeyValuePair(Of Strip, Placement))
         Dim list As New List(Of KeyValuePair(Of Strip, Placement))
 
+        If iStrip_Context < 0 OrElse iPlacement_Context < 0 OrElse iPlacement_Context >= listStrips(iStrip_Context).Placements.Count Then Return list
+        Dim plcContext As Placement = listStrips(iStrip_Context).Placements(iPlacement_Context)
         For Each strip As Strip In listStrips
             For Each plc As Placement In strip.Placements
-                If plc.Selected Then list.Add(New KeyValuePair(Of Strip, Placement)(strip, plc))
+                If plc Is plcContext OrElse (plc.Selected And plcContext.Selected) Then list.Add(New KeyValuePair(Of Strip, Placement)(strip, plc))
             Next
         Next
-        If list.Count = 0 AndAlso iStrip_Context >= 0 AndAlso iPlacement_Context >= 0 AndAlso iPlacement_Context < listStrips(iStrip_Context).Placements.Count Then
-            list.Add(New KeyValuePair(Of Strip, Placement)(listStrips(iStrip_Context), listStrips(iStrip_Context).Placements(iPlacement_Context)))
-        End If
         Return list
     End Function
 
@@ -164,6 +166,10 @@ Partial Public Class MainPanel
     Private Sub cmnuEditLinkLighting_Click(sender As Object, e As EventArgs) Handles cmnuEditLinkLighting.Click
 
         SelectContext(True)
+        ' The form edits the selected links of the surface; with none, the one under the cursor.
+        If iSegment_Context >= 0 AndAlso Not listSurfaces(iSurface_Selected).Segments.Exists(Function(sg) (sg.Flags And SegmentFlag.Selected) <> 0) Then
+            listSurfaces(iSurface_Selected).Segments(iSegment_Context).Flags = listSurfaces(iSurface_Selected).Segments(iSegment_Context).Flags Or SegmentFlag.Selected
+        End If
         Dim frm As New EditLinkLights
         If frm.Open() Then
             Dim snap As New List(Of Strip)(listStrips)
@@ -305,7 +311,9 @@ Partial Public Class MainPanel
     End Sub
     Private Sub pbData_MouseClick(sender As Object, e As MouseEventArgs) Handles pbData.MouseClick
 
-        If modePlace = PlaceMode.NEW_LINE And e.Button = MouseButtons.Left Then
+        ' A click, not the end of a drag (the press was taken at nMouse_X, nMouse_Y).
+        If modePlace = PlaceMode.NEW_LINE And e.Button = MouseButtons.Left AndAlso
+           Math.Abs(e.X - nMouse_X) <= nMouseBreakout AndAlso Math.Abs(e.Y - nMouse_Y) <= nMouseBreakout Then
             AddLinePoint(New Geography.LatLon(DisplayData.nLat_Orig - e.Y / DisplayData.nInc_Lat, DisplayData.nLon_Orig + e.X / DisplayData.nInc_Lon))
         End If
     End Sub
