@@ -306,7 +306,7 @@ Partial Public Class AF_Lights
             .Beacon_Strobes = nBeacon_Strobes
             .Beacon_On_Sec = nBeacon_On_Sec
         End With
-        If MakeModels.CheckModel(model, -1, -1) Then
+        If MakeModels.Make(model, -1, -1) Then
             Dim Path As String = sPath_Lights_INI & "\" & model.ElementName & ".ini"
             Dim Text As String = Common.MakeModelIni(model)
             If Utilities.WriteTextFile(Path, Text, False) Then

@@ -108,7 +108,7 @@ Partial Public Class CheckForUpdate
                             End If
                             urlUpdate = New Uri(sURL)
                             Beep()
-                            If Not FileExists(sZipSave) Then
+                            If Not FileExists(sZipSave, False) Then
                                 Dim sMsgDownload As String = "Airfield Lights Toolkit Version " & data(0) & " is available. "
                                 For x = 2 To data.GetUpperBound(0)
                                     sMsgDownload &= data(x)
@@ -166,7 +166,7 @@ Partial Public Class CheckForUpdate
                 MsgBox(sProblem & vbCrLf & vbCrLf & e.Error.ToString, MsgBoxStyle.Critical)
                 DeleteFile(sZipSave)
             Else
-                If Not IsZip(sZipSave, True) Then
+                If Not IsZip(sZipSave, True, False) Then
                     If nReTrys < 0 Then
                         MsgBox("Airfield Lights Toolkit is having difficulty downloading the update.  It has made " & (MAX_RETRYS + 1).ToString & " unsuccessful attempts.  Please try again later or download manually from """ & urlUpdate.ToString & """.")
                     End If

@@ -406,6 +406,10 @@ Module Common
 
     'BGL OPCODE Table
     Friend aOpCodes(0 To &HFF) As SOPCODE
+    Friend Sub Initialize_OpCodes()   'the same table as SYRARIX
+        SYRARIX.Common.Initialize_OpCodes()
+        For i As Integer = 0 To &HFF : aOpCodes(i) = New SOPCODE(SYRARIX.Common.aOpCodes(i).Name, SYRARIX.Common.aOpCodes(i).Size) : Next
+    End Sub
 
     'FS Folder References
     Friend sPath_FS9 As String = ""

@@ -367,7 +367,7 @@ Public Class MakeArray
                                 ' build.
                                 If Not sINI_New.Equals(Join(listINI_This.ToArray, vbCrLf)) Then
                                     bNewModelMade = True
-                                    If MakeModels.CreateLightModel(model, -1, -1) Then
+                                    If MakeModels.Make(model, -1, -1) Then
                                         'write the .ini file and add to the list if it went ok
                                         If Utilities.WriteTextFile(sPath_Lights_INI & "\" & model.ElementName & ".ini", sINI_New, False) Then
                                             'if ini file exists, add to list

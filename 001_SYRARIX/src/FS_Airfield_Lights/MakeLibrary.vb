@@ -920,7 +920,7 @@ Public Class MakeLibrary
                 Next
 
                 ' A False result is reported below as "not created".
-                If MakeModels.c(model, fFSVer_Models, fFSVer_FS) Then
+                If MakeModels.Make(model, fFSVer_Models, fFSVer_FS) Then
 
                     ' The array stays empty when GetMdlFile reads nothing, which is reported below
                     ' as "base file not accessible".

@@ -12,6 +12,8 @@ Public Class MsgBox_List
     Private Shared mbResult As MsgBoxResult = MsgBoxResult.Cancel
     Private Shared mbStyle As Integer = -1
     Private Shared list As New List(Of String)
+    Private Shared listSelected As List(Of Integer) = Nothing
+    Private Shared selMode As SelectionMode = SelectionMode.One
     ''' <summary>
     ''' Each CrLf-separated line of msg becomes one list row, and the dialog is shown non-modally.
     ''' </summary>
@@ -39,6 +41,24 @@ Public Class MsgBox_List
     Friend Function Open(ByRef list_ As List(Of String), ByVal titlebar As String, ByVal title As String, ByVal mbs As MsgBoxStyle) As MsgBoxResult
         Open(list_, titlebar, title, "", mbs, True)
     End Function
+    ''' <summary>
+    ''' Shows the list modally and returns the indices of the rows selected when it closes in
+    ''' nSelect (empty for none).
+    ''' </summary>
+    Friend Function Open(ByRef list_ As List(Of String), ByVal titlebar As String, ByVal title As String, ByRef nSelect As List(Of Integer), ByVal bMultiSelect As Boolean) As MsgBoxResult
+        nSelect.Clear()
+        listSelected = nSelect
+        If bMultiSelect Then selMode = SelectionMode.MultiExtended
+        Open = Open(list_, titlebar, title, "", MsgBoxStyle.OkCancel, True)
+        listSelected = Nothing
+        selMode = SelectionMode.One
+    End Function
+    Private Sub MsgBox_List_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        If listSelected Is Nothing Or mbResult <> MsgBoxResult.Ok Then Exit Sub
+        For Each i As Integer In lbList.SelectedIndices
+            listSelected.Add(i)
+        Next
+    End Sub
     Friend Function Open_NonModal(ByRef list_ As List(Of String), ByVal titlebar As String, ByVal title As String) As MsgBoxResult
         Open(list_, titlebar, title, "", 0, False)
     End Function
@@ -71,6 +91,7 @@ Public Class MsgBox_List
         lblQuestion.Text = sQuestion
 
         lbList.Items.Clear()
+        lbList.SelectionMode = selMode
         ' Leading blank entries are dropped so the list does not open with empty rows.
         While list.Count > 0 AndAlso (list(0) = "" Or list(0).StartsWith(vbCrLf))
             If list(0) = "" Then

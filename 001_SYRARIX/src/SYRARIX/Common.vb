@@ -107,6 +107,10 @@ Module Common
     Friend nLat_Min_AP As Double
     Friend nLon_Max_AP As Double
     Friend nLon_Min_AP As Double
+    Friend nLat_Max_Data As Double
+    Friend nLat_Min_Data As Double
+    Friend nLon_Max_Data As Double
+    Friend nLon_Min_Data As Double
     Friend cosARP_Lat As Double
     Friend ARP_Elev As Double
 

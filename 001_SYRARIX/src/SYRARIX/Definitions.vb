@@ -126,6 +126,23 @@ Namespace SYRARIX
       RWY_LINK
       VEHICLE_PATH
       APRON
+      'names used by AirportSurfaces and Common
+      rwy = RUNWAY
+      Helipad = RUNWAY
+      Combo = RUNWAY
+      Strip = RUNWAY
+      RwyEnds = RWY_LINK
+      apr = APRON
+      wide = TAXI_WIDE
+      narrow = TAXI_NARROW
+      closed = TAXI_CLOSED
+      blank = TAXI_BLANK
+      TxyCL = TAXIPATH
+      TxyEdge = PARKINGPATH
+      hold = PARKINGPATH
+      park = PARKINGPATH
+      veh = VEHICLE_PATH
+      UNKNOWN = NONE
     End Enum
 
     Friend Enum LinkTypeNdx
@@ -226,6 +243,72 @@ Namespace SYRARIX
       LightsDone_Mask = &H7
       Selected = &H8
       LightsFail = &H10
+    End Enum
+    '
+    '   Other names for the flag and type values above, as the drawing, model and import code uses them
+    Friend Enum Flags_Segment
+      cSegment_Selected = SegmentFlag.Selected
+      cSegment_LightsFailed = SegmentFlag.LightsFail
+    End Enum
+    Friend Enum Surface_Type
+      cRwy = SurfaceType.RUNWAY
+      cHeli = SurfaceType.RUNWAY
+      cPvmt = SurfaceType.APRON
+      cShld = SurfaceType.APRON
+    End Enum
+    Friend Enum TwyLinkFlags
+      leftedgelighted = LinkFlag.Lights_L
+      centrelinelighted = LinkFlag.Lights_C
+      rightedgelighted = LinkFlag.Lights_R
+      rev = LinkFlag.Reversed
+      bar = LinkFlag.Used
+      edited = LinkFlag.LightsPlaced
+    End Enum
+    Friend Enum LinkType
+      hold = LinkTypeNdx.PARKING   'a parking link is named by the parking at its end
+    End Enum
+    Friend Enum SourceVersion     'ordered: older sources first
+      FS98_Western
+      FS9_Steam
+      FSX
+    End Enum
+    Friend Enum DisplayColor
+      apr = ColorNdx.BLUE
+    End Enum
+    Friend Enum Flags_Strip
+      cStrip_On4PCL = StripFlag.ON4PCL
+    End Enum
+    Friend Enum Flags_Placement
+      cOmni = PlacementFlag.OMNI
+      cRwy_Edge = PlacementFlag.SURFACE
+      cApchLightsOpposite = PlacementFlag.PV_LEFT
+    End Enum
+    Friend Enum FlagsPlacement
+      Intensity1 = PlacementFlag.INTENSITY_LO
+      Intensity2 = PlacementFlag.INTENSITY_MED
+      Slope1 = PlacementFlag.STROBE_SEQ_MASK
+      Slope2 = PlacementFlag.STROBE_SEQ_MASK
+      Wires = PlacementFlag.SURFACE
+    End Enum
+    Friend Enum FlagsStrip
+      Intensity1 = StripFlag.INTENSITY_LO
+      Intensity2 = StripFlag.INTENSITY_MED
+      Intensity3 = StripFlag.INTENSITY_HI
+      UnitsFeet = StripFlag.DIM_FT
+      ThresholdParentFirst = StripFlag.END_PRIMARY
+      Layout_2xN = StripFlag.BAR_STYLE_SINGLE
+      LayoutXN = StripFlag.BAR_SPREAD_SPACING
+      JustificationL = StripFlag.BAR_OFFSET_TO_CENTER
+      JustificationR = StripFlag.BAR_OFFSET_TO_OUTER
+      Slope1 = StripFlag.APP_STROBES_SEED_MASK
+      CF_Noise = StripFlag.IND_OBS_FLASH
+      PulseCluster1 = StripFlag.IND_STROBE
+      PulseCluster2 = StripFlag.IND_STROBE
+      PulseCluster3 = StripFlag.IND_STROBE
+      PulseCluster4 = StripFlag.IND_STROBE
+      PulseCluster5 = StripFlag.IND_STROBE
+      ClusterFrequency = StripFlag.IND_STROBE_FREQ_MASK
+      ClusterOffTime = StripFlag.IND_STROBE_SEED_MASK
     End Enum
     <Serializable()> _
     Friend Class Surface
@@ -497,6 +580,19 @@ Namespace SYRARIX
       Friend Spacing_Lights As Double  'M
       Friend Point As Point
       Friend Selected As Boolean
+      ''' <summary>
+      ''' The PlacementFlag and StripFlag bits under the names the approach placing uses. Fixed,
+      ''' ModelIsLight and NotEditable have no bit of their own and nothing reads them.
+      ''' </summary>
+      Friend Enum enumFlags
+        FlashGroup = PlacementFlag.STROBE_SEQ_MASK
+        FlashIndex = PlacementFlag.STROBE_SEQ_MASK
+        FlashInSimWhenOmnidirectional = PlacementFlag.OMNI
+        FlashREIL = StripFlag.APP_STROBES_REIL
+        Fixed = 0
+        ModelIsLight = 0
+        NotEditable = 0
+      End Enum
     End Class
     '
     <Serializable()> _
@@ -780,6 +876,29 @@ Namespace SYRARIX
       BAR_OTHER = 72
       BAR_HI = 72
       STRIPTYPE_MAX = 72
+      'names used by AirportSurfaces and PlaceAppLights
+      Rwy_Ctr_Hd = RWY_LO
+      Rwy_Ctr_Mkd = RWY_HI
+      Twy_Ctr_Mkd = LINE_LO
+      Twy_Hd_Mkd = TWY_LO
+      Twy_Angle_Mkd = TWY_HI
+      Twy_Angle_unMkd = TWY_EDGE_LEFT
+      Twy_Hold_unMkd = TWY_EDGE_RIGHT
+      Twy_TW_Edited = EDITED_TWY
+      Alignment_Bars = APP_LO
+      Sequence_Flashers = APP_HI
+      TZDZone = APP_TDZONE
+      LeadingEdge = APP_THRESHOLD
+      CLApproach = APP_CTRLINE
+      CLApproach1 = APP_CTRLINE_0_300
+      CLApproach2 = APP_CTRLINE_300_600
+      CLApproach3 = APP_CTRLINE_600_900
+      SideBars = APP_SIDEBARS
+      CrossBar = APP_TERMBARS
+      Strobes = APP_STROBES
+      PAPI = PV
+      Bar_Debrief = BAR_LO
+      Bar_Visual = BAR_HI
     End Enum
     'must match aStripType below
     Friend aStripType(72) As String
@@ -889,6 +1008,12 @@ Namespace SYRARIX
       Friend colorNdxB As Integer
       Friend needsControl As Boolean
       Friend lightSource As Integer   'BGL, Effect
+      Friend Enum TypeLightSource   'values of lightSource, as in LightSource
+        Mesh = Definitions.LightSource.BGL_LIGHTS
+        Strip_Effect = Definitions.LightSource.EFFECTS
+        Strip_EffectwLight = Definitions.LightSource.EFFECTS_MIPPED
+        Bahr = Definitions.LightSource.BAHR
+      End Enum
       Friend killShadows As Boolean
       Friend fFSVer_Mdl As Integer
       Friend listOffsets As New List(Of OffsetXYZ)

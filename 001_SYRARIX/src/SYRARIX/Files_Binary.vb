@@ -976,7 +976,7 @@ Module Files_Binary
                 If sList.Count > 1 Then
                     sList.Sort()
                     ' nSelect receives indices into the sorted list.
-                    MsgBox_List.Open(sList, "", "Please select desired airport (or none to cancel)", nSelect, False)
+                    FS_Airfield_Lights.MsgBox_List.Open(sList, "", "Please select desired airport (or none to cancel)", nSelect, False)
                     If nSelect.Count > 0 Then
                         sICAO = sList(nSelect(0))
                     Else

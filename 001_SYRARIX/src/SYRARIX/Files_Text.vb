@@ -208,7 +208,7 @@ Module Files_Text
         Dim bSuccess As Boolean
 
         'Create a backup file if necessary
-        If fBackup = 0 OrElse BackupFile(sPath, fBackup > 0) >= 0 Then
+        If fBackup = 0 OrElse BackupFile(sPath, fBackup > 0, False) >= 0 Then
             Try
                 ' As in WriteTextFile_List, the encoding is taken from the file as it is before
                 ' WriteAllText replaces it. A file that does not exist yet gets Encoding.Default.
@@ -256,14 +256,14 @@ ExitSub:
         bSuccess = False
 
         'Create a backup file if necessary
-        If fBackup = 0 OrElse BackupFile(sPath, fBackup > 0) >= 0 Then
+        If fBackup = 0 OrElse BackupFile(sPath, fBackup > 0, False) >= 0 Then
             Try
 
                 'If necessary, create the folder for the output file
                 sLine = Path.GetDirectoryName(sPath)
                 If Not FolderExists(sLine) Then
                     'Create the folder if it does not exist
-                    CreateFolder(sLine)
+                    CreateFolder(sLine, False)
                 End If
 
                 ' The encoding is read from the existing file before OpenTextFileWriter opens it.

@@ -335,7 +335,7 @@ Module Files_Zip
 
         Try
             'If specified, delete existing .zip file
-            If Not FileExists(sFile_Compressed) OrElse bDeleteOld AndAlso DeleteFile(sFile_Compressed) >= 0 Then
+            If Not FileExists(sFile_Compressed) OrElse bDeleteOld AndAlso DeleteFile(sFile_Compressed, False) >= 0 Then
                 'Zip sFolderToZip into sFile_Compressed
                 Using zip1 As New Ionic.Zip.ZipFile
                     zip1.AddDirectory(sFolderToZip, "")

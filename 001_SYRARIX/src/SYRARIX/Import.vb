@@ -292,7 +292,7 @@ Public Class Import
                 For Each no As NoImport In listNoImport
                     listStr.Add(no.type & " at " & FormatPos(no.posn.Lat, sUnits_Posn, True) & ", " & FormatPos(no.posn.Lon, sUnits_Posn, False))
                 Next
-                MsgBox_List.Open(listStr, "", "Unable to import:")
+                FS_Airfield_Lights.MsgBox_List.Open(listStr, "", "Unable to import:")
             End If
 
         End If

@@ -155,7 +155,7 @@ Module MakeLight_Att
                 sName = sName
             End If
         Else
-            If sBGL <> "" Then MultiLineMsg(sBGL, "", "Errors/Compiler Output")
+            If sBGL <> "" Then FS_Airfield_Lights.MsgBox_List.MultiLineMsg(sBGL, "", "Errors/Compiler Output")
             Application.DoEvents()
             iBGL_ONOFF = -1
         End If

@@ -68,7 +68,7 @@ Module MakeModel_9
                         If Not (WriteTextFile_List(sASM & ".asm", sASM_List) AndAlso CompileASM(sASM & ".asm", AdjustBaseModel)) OrElse _
                                 ReadDataFile(sASM & ".mdl", byASM, 0L, -1, True) <= 0 Then
                             If AdjustBaseModel <> "" Then
-                                MultiLineMsg(AdjustBaseModel, "", "Errors/Compiler Output")
+                                FS_Airfield_Lights.MsgBox_List.MultiLineMsg(AdjustBaseModel, "", "Errors/Compiler Output")
                             End If
                             AdjustBaseModel = "Unable to add ""day-glo"" or other ASM code"
                         End If
@@ -951,7 +951,7 @@ Module MakeModel_9
             ReadDataFile(sFile & "mdl", by, 0L, -1, True)
         ElseIf sTri <> "" Then
             'print compiler error
-            MultiLineMsg(sTri, "", "Errors/Compiler Output")
+            FS_Airfield_Lights.MsgBox_List.MultiLineMsg(sTri, "", "Errors/Compiler Output")
             sTri = "*"
         End If
     End Sub
