@@ -364,31 +364,31 @@ Module Initialization
                             ElseIf sKey.Equals(INI_PROJECT_ICAO) Then
                                 sProject_ICAO = sValue
                             ElseIf sKey.Equals(INI_SCENERY_FOLDER_PATH) Then
-                                sPath_SceneryFolder = sValue
+                                MakeLibrary.sPath_SceneryFolder = sValue
                             ElseIf sKey.Equals(INI_PCL_TRIGGER) Then
                                 sPCL_Trigger = sValue
                             ElseIf sKey.Equals(INI_PCL_VALUE) Then
                                 sPCL_Value = sValue
                             ElseIf sKey.Equals(INI_PCL_AUTO_OFF) Then
-                                sPCL_AutoOff = sValue
+                                MakeLibrary.sPCL_AutoOff = sValue
 
                             ElseIf sKey.Equals(INI_AIRPORT_24HR) Then
                                 ' CBool accepts "True"/"False" and numeric text, where nonzero is
                                 ' True. Anything else throws and ends the read.
                                 bAirport_24Hr = CBool(sValue)
                             ElseIf sKey.Equals(INI_AIRPORT_OPENS) Then
-                                sAirport_Opens = sValue
+                                MakeLibrary.sAirport_Opens = sValue
                             ElseIf sKey.Equals(INI_AIRPORT_CLOSES) Then
-                                sAirport_Closes = sValue
+                                MakeLibrary.sAirport_Closes = sValue
                             ElseIf sKey.Equals(INI_AIRPORT_UTC_OFFSET) Then
-                                sAirport_OffsetUTC = sValue
+                                MakeLibrary.sAirport_OffsetUTC = sValue
 
                             ElseIf sKey.Equals(INI_LIBRARY_MAKE_FOR) Then
                                 ' CInt rounds a fractional value half to even, e.g. "2.5" becomes
                                 ' 2 and "3.5" becomes 4. Non-numeric text throws.
-                                fFSVer = CInt(sValue)
+                                MakeLibrary.fFSVer = CInt(sValue)
                             ElseIf sKey.Equals(INI_LIGHT_SOURCE) Then
-                                fLightSource = CInt(sValue)
+                                MakeLibrary.fLightSource = CInt(sValue)
 
                                 '...View options
                             ElseIf sKey.Equals(INI_VIEW_ZOOM) Then
@@ -503,18 +503,18 @@ Module Initialization
         If FolderExists(sPath, False) Then
             ioFile.Add(INI_AIRPORT_REF & "=" & sPath_Airport_Ref)
             ioFile.Add(INI_PROJECT_ICAO & "=" & sProject_ICAO)
-            ioFile.Add(INI_SCENERY_FOLDER_PATH & "=" & sPath_SceneryFolder)
+            ioFile.Add(INI_SCENERY_FOLDER_PATH & "=" & MakeLibrary.sPath_SceneryFolder)
             ioFile.Add(INI_PCL_TRIGGER & "=" & sPCL_Trigger)
             ioFile.Add(INI_PCL_VALUE & "=" & sPCL_Value)
-            ioFile.Add(INI_PCL_AUTO_OFF & "=" & sPCL_AutoOff)
+            ioFile.Add(INI_PCL_AUTO_OFF & "=" & MakeLibrary.sPCL_AutoOff)
 
             ioFile.Add(INI_AIRPORT_24HR & "=" & bAirport_24Hr.ToString)
-            ioFile.Add(INI_AIRPORT_OPENS & "=" & sAirport_Opens.ToString)
-            ioFile.Add(INI_AIRPORT_CLOSES & "=" & sAirport_Closes.ToString)
-            ioFile.Add(INI_AIRPORT_UTC_OFFSET & "=" & sAirport_OffsetUTC.ToString)
+            ioFile.Add(INI_AIRPORT_OPENS & "=" & MakeLibrary.sAirport_Opens.ToString)
+            ioFile.Add(INI_AIRPORT_CLOSES & "=" & MakeLibrary.sAirport_Closes.ToString)
+            ioFile.Add(INI_AIRPORT_UTC_OFFSET & "=" & MakeLibrary.sAirport_OffsetUTC.ToString)
             ' fFSVer becomes text through &, and the reader takes it back with CInt.
-            ioFile.Add(INI_LIBRARY_MAKE_FOR & "=" & fFSVer)
-            ioFile.Add(INI_LIGHT_SOURCE & "=" & fLightSource.ToString)
+            ioFile.Add(INI_LIBRARY_MAKE_FOR & "=" & MakeLibrary.fFSVer)
+            ioFile.Add(INI_LIGHT_SOURCE & "=" & MakeLibrary.fLightSource.ToString)
 
             '...View options
             ioFile.Add(INI_VIEW_ZOOM & "=" & nZoom.ToString)
