@@ -364,7 +364,7 @@ Module Control
         Dim i As Integer
         Dim iRwy As Integer
         Dim apTmp As Airport
-        Dim xmlDoc As New Xml.XmlDocument
+        Dim xmlDoc As New System.Xml.XmlDocument
         Dim eBoolean As Boolean
 
         eTmp = Application.StartupPath & "\Control.xml"
@@ -381,7 +381,7 @@ Module Control
                     ' Runway children with an id attribute, and a Lights child whose attributes
                     ' hold ON, or any other value for off.
                     For Each parent As System.Xml.XmlNode In xmlDoc.DocumentElement.ChildNodes
-                        For Each attrib As Xml.XmlAttribute In parent.Attributes
+                        For Each attrib As System.Xml.XmlAttribute In parent.Attributes
                             ' Any other attribute on an airport element puts its name in s, stops
                             ' all parsing and raises the message below.
                             If attrib.Name.Equals("name", StringComparison.OrdinalIgnoreCase) Then          'So far so good
@@ -394,9 +394,9 @@ Module Control
                                 Next
                                 If i < 0 Then Continue For
                                 apTmp = listAirports(i)
-                                For Each eChild As Xml.XmlElement In parent.ChildNodes
+                                For Each eChild As System.Xml.XmlElement In parent.ChildNodes
                                     If eChild.Name.Equals("Runway", StringComparison.OrdinalIgnoreCase) Then
-                                        For Each attribC As Xml.XmlAttribute In eChild.Attributes
+                                        For Each attribC As System.Xml.XmlAttribute In eChild.Attributes
                                             If attribC.Name.Equals("id", StringComparison.OrdinalIgnoreCase) Then
                                                 sRwy_Id = attribC.Value
                                                 ' Same backward search; an unknown runway id is
@@ -405,9 +405,9 @@ Module Control
                                                     If apTmp.listRunways(iRwy).Name.Equals(sRwy_Id, StringComparison.OrdinalIgnoreCase) Then Exit For
                                                 Next
                                                 If iRwy >= 0 Then                        'Success for runway
-                                                    For Each parentC As Xml.XmlNode In eChild.ChildNodes
+                                                    For Each parentC As System.Xml.XmlNode In eChild.ChildNodes
                                                         If parentC.Name.Equals("Lights", StringComparison.OrdinalIgnoreCase) Then
-                                                            For Each attribCP As Xml.XmlAttribute In parentC.Attributes
+                                                            For Each attribCP As System.Xml.XmlAttribute In parentC.Attributes
                                                                 ' Any value other than ON, in any letter case, means
                                                                 ' off.
                                                                 eBoolean = attribCP.Value.Equals("ON", StringComparison.OrdinalIgnoreCase)                  'T or F

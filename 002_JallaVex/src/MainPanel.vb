@@ -168,6 +168,19 @@ Partial Public Class MainPanel
 
     End Sub
 
+    ' Sim reports 1 while the simulation runs and 0 when it stops. Once it runs, the objects of
+    ' airports near the eyepoint are spawned; a position change rescans and removes those left
+    ' out of range.
+    Private Sub sc_OnRecvEvent(sender As SimConnect, data As SIMCONNECT_RECV_EVENT)
+        Select Case data.uEventID
+            Case Event_ID.Sim
+                bSimRunning = (data.dwData = 1)
+                If bSimRunning Then SpawnSimObjects(True)
+            Case Event_ID.PositionChanged
+                If bSimRunning Then SpawnSimObjects(False)
+        End Select
+    End Sub
+
     Private Sub sc_OnRecvException(sender As SimConnect, data As SIMCONNECT_RECV_EXCEPTION)
         Dim sEx As String = ""
         ' Exception code 22 is ignored without a message. The index is added only when it is above
@@ -288,7 +301,7 @@ Partial Public Class MainPanel
             nTicks_20ms += 1
         End If
 
-        Control.c()
+        Control.Control()
 
     End Sub
 
