@@ -1,0 +1,150 @@
+Namespace SYRARIX
+Partial Public Class MainPanel
+
+#Region "Form start, close, size"
+    Private Const MAP_MARGIN_RIGHT As Integer = 173    'client width less the map's right edge, as designed
+    Private Const MAP_MARGIN_BOTTOM As Integer = 40
+    '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
+    ' PURPOSE:  Program start: settings, lists, simulator versions, project, view, sim link
+    '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
+    Private Sub Form_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        sDecSep = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+        colorBG = pbData.BackColor
+
+        InitializeSystem()
+        If rectForm.Width > 0 And rectForm.Height > 0 Then Me.Bounds = rectForm
+
+        sPath_Projects = Application.StartupPath & "\Projects"
+        sPath_ProjectFolder = sPath_Projects & "\" & sProject_ID
+        sPath_BaseModels = Application.StartupPath & "\BaseModels"
+        sPath_BaseModels_FS9 = sPath_BaseModels & "\FS9"
+        sPath_BaseModels_FSX = sPath_BaseModels & "\FSX"
+        sPath_BaseModels_P3D = sPath_BaseModels & "\P3D"
+        sPath_BaseModels_Textures = sPath_BaseModels & "\Textures"
+
+        If Not MakeColorsList() Then MsgBox("Unable to read ""Colors.txt""")
+        If Not MakeModelsList() Then MsgBox("Unable to read ""Lights.txt""")
+        FillStripType()
+        Initialize_OpCodes()
+        FindFSVersions(True, True, True, True)
+
+        sTitle = APP_NAME & " " & APP_VERSION
+        If sProject_ID <> "" AndAlso GetProjectINI() Then sTitle &= " - " & sProject_ID
+        Me.Text = sTitle
+        szLast = pbData.Size
+        Init_DataView(True, False)
+
+        OpenConnectionToSim()
+
+        ' the update check runs once the window is up
+        tmrStartup.Interval = 1000
+        AddHandler tmrStartup.Tick, AddressOf tmrStartup_Tick
+        tmrStartup.Start()
+    End Sub
+
+    Private Sub tmrStartup_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+        tmrStartup.Stop()
+        If bGenReleaseUpdates Or bDevelopmentUpdates Then CheckForUpdate(True, False, bGenReleaseUpdates, bDevelopmentUpdates)
+        bStartup = False
+    End Sub
+
+    Private Sub Form_Closing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        tmrStartup.Stop()
+        SaveSystemINI()
+        If sProject_ID <> "" Then SaveProjectINI(False)
+        If bConnected Then CloseConnection("")
+        MakeLibrary.CloseDialog()
+    End Sub
+
+    Private Sub Form_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+        If Minimized Then Exit Sub
+        If Me.WindowState = FormWindowState.Normal Then rectForm = Me.Bounds
+
+        ' the map takes up the change of size; the controls right of and below it move with the edges
+        Dim dx As Integer = ClientSize.Width - MAP_MARGIN_RIGHT - pbData.Right
+        Dim dy As Integer = ClientSize.Height - MAP_MARGIN_BOTTOM - pbData.Bottom
+        If dx = 0 And dy = 0 Or pbData.Width + dx < 100 Or pbData.Height + dy < 100 Then Exit Sub
+        For Each c As Control In Controls
+            If c Is pbData Or c Is mnu Then Continue For
+            If c.Left >= pbData.Right Then c.Left += dx
+            If c.Top >= pbData.Bottom Then c.Top += dy
+        Next
+        pbData.Size = New Size(pbData.Width + dx, pbData.Height + dy)
+        szLast = pbData.Size
+        If nInc_Lat <> 0 Then CalcScalingFactors(True) : DrawData()
+    End Sub
+
+    Private Sub Form_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+        If Me.WindowState = FormWindowState.Normal Then rectForm = Me.Bounds
+        If nInc_Lat <> 0 Then DrawData()
+    End Sub
+#End Region
+
+#Region "Members the modules call"
+    Friend ReadOnly Property Minimized As Boolean
+        Get
+            Return Me.WindowState = FormWindowState.Minimized
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Shows the size of the area in view, in the distance units.
+    ''' </summary>
+    Friend Sub DisplayArea()
+        If nInc_X = 0 Or nInc_Y = 0 Then Exit Sub
+        lblDisplayedArea.Text = "Displayed Area: " & (pbData.Width / nInc_X / k2M_Dist).ToString("#,0") & " x " &
+            (pbData.Height / nInc_Y / k2M_Dist).ToString("#,0") & " " & sUnits_Dist
+    End Sub
+
+    ''' <summary>
+    ''' Shows the position under the cursor (ptCursor, in map pixels).
+    ''' </summary>
+    Friend Sub CursorPos()
+        If nInc_Lat = 0 Or nInc_Lon = 0 Then Exit Sub
+        lblCursor.Text = "Cursor Pos'n: " & FormatPos(nLat_Orig - ptCursor.Y / nInc_Lat, sUnits_Posn, True) & "  " &
+            FormatPos(nLon_Orig + ptCursor.X / nInc_Lon, sUnits_Posn, False)
+    End Sub
+
+    ''' <summary>
+    ''' The slew, heading and elevation controls work only with a simulator connected.
+    ''' </summary>
+    Friend Sub EnableControls_Sim()
+        For Each c As Control In {btnSlewN, btnSlewS, btnSlewE, btnSlewW, gbSlewSpeed, gbHdgRef, chkNoPauseAfterSlew, lblSlew, tbGroundElev, lblGroundElev, lblGroundElev_Units}
+            c.Enabled = bConnected
+        Next
+        cmnuCenterOnAC.Enabled = bConnected
+        cmnuACtoMouse.Enabled = bConnected
+    End Sub
+
+    ''' <summary>
+    ''' The user aircraft's position from the simulator: kept, shown and drawn on the map.
+    ''' </summary>
+    Friend Sub SimPositionUpdate(nLat As Double, nLon As Double, nElev As Double, nHdg As Double, nAlt As Double)
+        nSim_Lat = nLat
+        nSim_Lon = nLon
+        nSim_GroundElev = nElev
+        nSim_Hdg = nHdg
+        nSim_Alt = nAlt
+        tbGroundElev.Text = (nElev / k2M_Elev).ToString("0")
+        lblGroundElev_Units.Text = "   " & sUnits_Elev & "."
+        If nLat = nPrev_Lat And nLon = nPrev_Lon And nHdg = nPrev_Hdg Then Exit Sub
+        nPrev_Lat = nLat : nPrev_Lon = nLon : nPrev_Hdg = nHdg
+        nSim_X = CInt((nLon - nLon_Orig) * nInc_Lon)
+        nSim_Y = CInt((nLat_Orig - nLat) * nInc_Lat)
+        If nInc_Lat <> 0 Then DrawData()
+    End Sub
+
+    Friend Sub MakeTitle_Sim()
+        Me.Text = sTitle & "  [" & sTitle_Communications & "]"
+    End Sub
+
+    Friend Sub LostConnection()
+        sTitle_Communications = "FlightSim not running"
+        MakeTitle_Sim()
+        EnableControls_Sim()
+        If nInc_Lat <> 0 Then DrawData()
+    End Sub
+#End Region
+
+End Class
+End Namespace
