@@ -176,9 +176,9 @@ Module Common
     Friend listMRU_Airports As New List(Of String)
 
     'View Toggles
-    Friend listStrips As List(Of Definitions.Strip) = listStrips_Data
     Friend listStrips_Stock As New List(Of Definitions.Strip)
     Friend listStrips_Data As New List(Of Definitions.Strip)
+    Friend listStrips As List(Of Definitions.Strip) = listStrips_Data
 
     Friend bAC_Selected As Boolean = False
     Friend bAC_Captured As Boolean = False

@@ -10,6 +10,7 @@ Partial Public Class MainPanel
     Private Sub Form_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         sDecSep = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
         colorBG = pbData.BackColor
+        lbFileSelect.Visible = False
 
         InitializeSystem()
         If rectForm.Width > 0 And rectForm.Height > 0 Then Me.Bounds = rectForm
@@ -92,8 +93,10 @@ Partial Public Class MainPanel
     ''' </summary>
     Friend Sub DisplayArea()
         If nInc_X = 0 Or nInc_Y = 0 Then Exit Sub
+        Dim nRight As Integer = lblDisplayedArea.Right    'the label grows to the left
         lblDisplayedArea.Text = "Displayed Area: " & (pbData.Width / nInc_X / k2M_Dist).ToString("#,0") & " x " &
             (pbData.Height / nInc_Y / k2M_Dist).ToString("#,0") & " " & sUnits_Dist
+        lblDisplayedArea.Left = nRight - lblDisplayedArea.Width
     End Sub
 
     ''' <summary>
