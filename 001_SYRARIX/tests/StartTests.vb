@@ -1,0 +1,91 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+Imports SYRARIX
+
+<CollectionDefinition("SYRARIX", DisableParallelization:=True)>
+Public Class SyrarixCollection
+End Class
+
+<Collection("SYRARIX")>
+Public Class StartTests
+
+    <Fact>
+    Public Sub Start_ReadsIniAndDataFiles()
+        TestEnv.CloseMainPanel()
+        TestEnv.WriteIni("Format - Position=DM", "Main Panel Size=10,20,900,650", "Check for General Release Updates=False", "Check For Development Updates=False")
+        Try
+            TestEnv.OnUI(Sub()
+                             Dim frm As MainPanel = TestEnv.MainPanel()
+                             Assert.Equal("DM", Common.sUnits_Posn)
+                             Assert.Equal(New Rectangle(10, 20, 900, 650), frm.Bounds)
+                             Assert.StartsWith(Common.APP_NAME, frm.Text)
+                             ' Colors.txt gives the colours in ColorNdx order, Lights.txt + BaseModels.txt the lights
+                             Assert.Equal("Blue", Common.listColor(Definitions.ColorNdx.BLUE).Name)
+                             Dim edge As Definitions.Light = Common.listLights(Lists.GetModelIndex("Edge"))
+                             Assert.Equal(Definitions.ModelType_Ndx.EDGE, CType(edge.TypeNdx, Definitions.ModelType_Ndx))
+                             Assert.Equal("Approach - Strobes", Definitions.aStripType(Definitions.StripType.APP_STROBES))
+                             ' the view is set up with no project data (listStrips was Nothing before)
+                             Assert.NotEqual(0.0, DisplayData.nInc_Lat)
+                         End Sub)
+        Finally
+            TestEnv.RestoreIni()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Closing_WritesIni()
+        TestEnv.OnUI(Sub()
+                         Common.sUnits_Posn = "DMS"
+                         TestEnv.MainPanel().Bounds = New Rectangle(30, 40, 950, 680)
+                     End Sub)
+        Dim sIni As String = Path.Combine(TestEnv.StartupPath, "EVMEREX.ini")
+        File.Copy(sIni, sIni & ".keep", True)
+        Try
+            TestEnv.CloseMainPanel()
+            Dim lines As String() = File.ReadAllLines(sIni)
+            Assert.Contains("Format - Position=DMS", lines)
+            Assert.Contains("Main Panel Size=30,40,950,680", lines)
+        Finally
+            File.Copy(sIni & ".keep", sIni, True) : File.Delete(sIni & ".keep")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MsgBoxList_Open_ReturnsSelectedIndices()
+        Dim frm As MainPanel = TestEnv.MainPanel()
+        Dim sel As New List(Of Integer)
+        Dim list As New List(Of String) From {"KSEA", "KBFI", "KPAE"}
+        frm.BeginInvoke(Sub() Call New FS_Airfield_Lights.MsgBox_List().Open(list, "", "Please select", sel, False))
+        Dim dlg As FS_Airfield_Lights.MsgBox_List = Nothing
+        For i As Integer = 1 To 100
+            frm.Invoke(Sub() dlg = Application.OpenForms.OfType(Of FS_Airfield_Lights.MsgBox_List).FirstOrDefault)
+            If dlg IsNot Nothing Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.NotNull(dlg)
+        frm.Invoke(Sub()
+                       dlg.lbList.SelectedIndex = 1
+                       dlg.btn1.PerformClick()
+                   End Sub)
+        frm.Invoke(Sub() Application.DoEvents())
+        Assert.Equal({1}, sel.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub StripFamilies_FollowStripType()
+        Dim st As New Definitions.Strip
+        Dim families As New Dictionary(Of Definitions.StripType, String) From {
+            {Definitions.StripType.RWY_EDGE_RIGHT, "rwy"}, {Definitions.StripType.TWY_CTRLINE, "twy"},
+            {Definitions.StripType.APP_SIDEBARS, "app"}, {Definitions.StripType.PV, "pv"},
+            {Definitions.StripType.BAR_DISPLACED, "bar"}, {Definitions.StripType.LIGHT, ""}}
+        For Each kv In families
+            st.Type = kv.Key
+            Assert.Equal(kv.Value = "rwy", AirportSurfaces.IsRwyStrip(st))
+            Assert.Equal(kv.Value = "twy", AirportSurfaces.IsTwyStrip(st))
+            Assert.Equal(kv.Value = "app", AirportSurfaces.IsAppStrip(st))
+            Assert.Equal(kv.Value = "pv", AirportSurfaces.IsPVStrip(st))
+            Assert.Equal(kv.Value = "bar", AirportSurfaces.IsBarStrip(st))
+        Next
+    End Sub
+
+End Class

@@ -1,0 +1,93 @@
+Imports System.Threading
+Imports System.Windows.Forms
+
+''' <summary>
+''' Shared helper for the SYRARIX tests: the program started as it starts itself, on a UI thread of
+''' its own (Application.Run of the default MainPanel, so Load has run). Run code on that thread
+''' with OnUI. Tests that use it go in the "SYRARIX" collection, one at a time.
+''' Under the test host Application.StartupPath is the test host's folder, not the test output, so
+''' the data files the build copies to the test output are copied there once; and the simulator
+''' stand-in gets a plain state file (SIMSTUB_STATE) unless one is set.
+''' </summary>
+Public Module TestEnv
+
+    Private uiThread As Thread
+    Private frmMain As SYRARIX.MainPanel
+    Private ReadOnly shown As New ManualResetEventSlim(False)
+    Private bPrepared As Boolean = False
+
+    ''' <summary>The program's start-up folder: EVMEREX.ini, Colors.txt, Lights.txt, BaseModels.txt.</summary>
+    Public ReadOnly Property StartupPath As String
+        Get
+            If Not bPrepared Then
+                bPrepared = True
+                Dim sOut As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+                For Each sFile As String In {"EVMEREX.ini", "Colors.txt", "Lights.txt", "BaseModels.txt"}
+                    If sOut <> Application.StartupPath Then File.Copy(Path.Combine(sOut, sFile), Path.Combine(Application.StartupPath, sFile), True)
+                Next
+                If Environment.GetEnvironmentVariable("SIMSTUB_STATE") = "" Then
+                    Dim sState As String = Path.Combine(Path.GetTempPath(), "syrarix_tests_sim.txt")
+                    File.WriteAllLines(sState, {"Simulator=P3D", "Plane Latitude=47.45", "Plane Longitude=-122.31", "Ground Altitude=130"})
+                    Environment.SetEnvironmentVariable("SIMSTUB_STATE", sState)
+                End If
+            End If
+            Return Application.StartupPath
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Writes EVMEREX.ini in the start-up folder from lines (the shipped one is kept aside and
+    ''' put back by RestoreIni).
+    ''' </summary>
+    Public Sub WriteIni(ParamArray lines() As String)
+        Dim sIni As String = Path.Combine(StartupPath, "EVMEREX.ini")
+        If Not File.Exists(sIni & ".orig") Then File.Copy(sIni, sIni & ".orig")
+        File.WriteAllLines(sIni, lines)
+    End Sub
+
+    Public Sub RestoreIni()
+        Dim sIni As String = Path.Combine(StartupPath, "EVMEREX.ini")
+        If File.Exists(sIni & ".orig") Then File.Copy(sIni & ".orig", sIni, True) : File.Delete(sIni & ".orig")
+    End Sub
+
+    ''' <summary>The started main window (started now if it is not running).</summary>
+    Public Function MainPanel() As SYRARIX.MainPanel
+        If uiThread Is Nothing OrElse Not uiThread.IsAlive Then
+            If StartupPath = "" Then Throw New InvalidOperationException("no start-up folder")
+            shown.Reset()
+            uiThread = New Thread(
+                Sub()
+                    frmMain = Global.My.MyProject.Forms.MainPanel
+                    AddHandler frmMain.Load, Sub() shown.Set()
+                    Application.Run(frmMain)
+                End Sub)
+            uiThread.SetApartmentState(ApartmentState.STA)
+            uiThread.IsBackground = True
+            uiThread.Start()
+            If Not shown.Wait(60000) Then Throw New TimeoutException("MainPanel did not start")
+        End If
+        Return frmMain
+    End Function
+
+    ''' <summary>Runs act on the program's UI thread and waits for it.</summary>
+    Public Sub OnUI(act As Action)
+        Dim frm As SYRARIX.MainPanel = MainPanel()
+        Dim exUI As Exception = Nothing
+        frm.Invoke(Sub()
+                       Try
+                           act()
+                       Catch ex As Exception
+                           exUI = ex
+                       End Try
+                   End Sub)
+        If exUI IsNot Nothing Then Throw New Exception(exUI.Message, exUI)
+    End Sub
+
+    ''' <summary>Closes the main window as the user does (FormClosing runs) and waits for the end.</summary>
+    Public Sub CloseMainPanel()
+        If uiThread Is Nothing OrElse Not uiThread.IsAlive Then Return
+        frmMain.Invoke(Sub() frmMain.Close())
+        uiThread.Join(30000)
+    End Sub
+
+End Module
