@@ -296,13 +296,13 @@ Module Communications
     Friend Sub CloseConnection(sMsg As String)
 
         bConnected = False
-        bSimConnect = False
 
         If bSimConnect Then
             CloseConnection_SimConnect()
         Else
             CloseConnection_FSUIPC()
         End If
+        bSimConnect = False
 
         MainPanel.LostConnection()
 

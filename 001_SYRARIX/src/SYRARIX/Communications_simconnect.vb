@@ -157,6 +157,14 @@ Partial Module Communications_SimConnect
     Private Sub fsx_simconnect_OnRecvQuit(ByVal sender As SimConnect, ByVal data As SIMCONNECT_RECV)
         CloseConnection("")
     End Sub
+
+    Private Sub fsx_simconnect_OnRecvSimobjectDataBytype(ByVal sender As SimConnect, ByVal data As SIMCONNECT_RECV_SIMOBJECT_DATA_BYTYPE)
+        ' The answer to tmrComms_Tick_SimConnect's request: the user aircraft's position.
+        If data.dwRequestID = DataRequests.Request_1 Then
+            Dim posn As structGetPosn = CType(data.dwData(0), structGetPosn)
+            SimPositionUpdate(posn.Latitude, posn.Longitude, posn.GroundElevation, posn.Heading, posn.Altitude)
+        End If
+    End Sub
 #End Region
 
     Friend Sub tmrComms_Tick_SimConnect()

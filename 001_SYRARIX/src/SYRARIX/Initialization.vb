@@ -19,6 +19,7 @@ Module Initialization
     Friend Const INI_SLEW_DIST_INC As String = "Slew Distance Increment"
     Friend Const INI_SLEWODE_HDG As String = "Slew Mode is Heading"
     Friend Const INI_PAUSE_AFTER_SLEW As String = "Pause After Slew"
+    Friend Const INI_POSN_AC_STARTUP As String = "Reposition A/C when Data Loaded"
     Friend Const INI_TWY_NARROW_WIDTH As String = "Twy Wide/Narrow Width"
     Friend Const INI_PATH_DISPLAY_WIDTH As String = "Path Display Width"
 
@@ -162,6 +163,8 @@ Module Initialization
                             My.Forms.MainPanel.bSlewMode_Hdg = sValue.Equals("True", StringComparison.OrdinalIgnoreCase)
                         ElseIf sKey.Equals(INI_PAUSE_AFTER_SLEW) Then
                             Communications.bPauseAfterSlew = sValue.Equals("True", StringComparison.OrdinalIgnoreCase)
+                        ElseIf sKey.Equals(INI_POSN_AC_STARTUP) Then
+                            My.Forms.MainPanel.bPosnACatStartup = sValue.Equals("True", StringComparison.OrdinalIgnoreCase)
 
                         ElseIf sKey.Equals(INI_TWY_NARROW_WIDTH) Then
                             ' A value that does not parse leaves 0 here, silently.
@@ -273,6 +276,7 @@ Module Initialization
         ioFile.Add(INI_SLEW_DIST_INC & "=" & My.Forms.MainPanel.nSlewDistInc.ToString)
         ioFile.Add(INI_SLEWODE_HDG & "=" & My.Forms.MainPanel.bSlewMode_Hdg.ToString)
         ioFile.Add(INI_PAUSE_AFTER_SLEW & "=" & Communications.bPauseAfterSlew.ToString)
+        ioFile.Add(INI_POSN_AC_STARTUP & "=" & My.Forms.MainPanel.bPosnACatStartup.ToString)
         ioFile.Add(INI_TWY_NARROW_WIDTH & "=" & nTwy_Width_Narrow.ToString)
         ioFile.Add(INI_PATH_DISPLAY_WIDTH & "=" & nPathWidth.ToString)
 

@@ -31,6 +31,9 @@ Partial Public Class MainPanel
 
     Public Sub New()
         InitializeComponent()
+        ' A slew step repeats every 300 ms while its button is held, so a plain click gives one step.
+        tmrSlew.Interval = 300
+        AddHandler tmrSlew.Tick, AddressOf tmrSlew_Tick
     End Sub
 
     <System.Diagnostics.DebuggerNonUserCode()>
