@@ -393,6 +393,8 @@ Module Initialization
                                 '...View options
                             ElseIf sKey.Equals(INI_VIEW_ZOOM) Then
                                 nZoom = Double.Parse(sValue)
+                            ElseIf sKey.Equals(INI_VIEW_TAXIWAYS) Then
+                                bView_Links_Wide = sValue.Equals("True", StringComparison.OrdinalIgnoreCase)
                             ElseIf sKey.Equals(INI_VIEW_CLOSED) Then
                                 bView_Links_Closed = sValue.Equals("True", StringComparison.OrdinalIgnoreCase)
                             ElseIf sKey.Equals(INI_VIEW_BLANK) Then
@@ -481,6 +483,9 @@ Module Initialization
             bError = True
         End If
 
+        ' the View menu follows the view settings just read
+        My.Forms.MainPanel.ShowViewTicks()
+
         ' True only when a project file gave lines and every line parsed.
         Return Not bError
 
@@ -520,6 +525,7 @@ Module Initialization
             ioFile.Add(INI_VIEW_ZOOM & "=" & nZoom.ToString)
             ' Joining a Boolean with & gives "True" or "False", which the reader compares against
             ' "True".
+            ioFile.Add(INI_VIEW_TAXIWAYS & "=" & bView_Links_Wide)
             ioFile.Add(INI_VIEW_CLOSED & "=" & bView_Links_Closed)
             ioFile.Add(INI_VIEW_BLANK & "=" & bView_Links_Blank)
             ioFile.Add(INI_VIEW_APRONS & "=" & bView_Aprons)
