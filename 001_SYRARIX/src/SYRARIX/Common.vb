@@ -107,6 +107,10 @@ Module Common
     Friend nLat_Min_AP As Double
     Friend nLon_Max_AP As Double
     Friend nLon_Min_AP As Double
+    Friend nLat_Max_Data As Double
+    Friend nLat_Min_Data As Double
+    Friend nLon_Max_Data As Double
+    Friend nLon_Min_Data As Double
     Friend cosARP_Lat As Double
     Friend ARP_Elev As Double
 
@@ -172,9 +176,9 @@ Module Common
     Friend listMRU_Airports As New List(Of String)
 
     'View Toggles
-    Friend listStrips As List(Of Definitions.Strip) = listStrips_Data
     Friend listStrips_Stock As New List(Of Definitions.Strip)
     Friend listStrips_Data As New List(Of Definitions.Strip)
+    Friend listStrips As List(Of Definitions.Strip) = listStrips_Data
 
     Friend bAC_Selected As Boolean = False
     Friend bAC_Captured As Boolean = False
