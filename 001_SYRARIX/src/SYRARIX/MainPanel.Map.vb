@@ -46,7 +46,7 @@ Partial Public Class MainPanel
     End Sub
 
     ' One scroll page is the visible map.
-    Private Sub SetScrollPages()
+    Private Sub SetScrollPages() Handles pbData.SizeChanged
         sb_H.LargeChange = Math.Max(1, pbData.Width)
         sb_V.LargeChange = Math.Max(1, pbData.Height)
     End Sub
@@ -168,6 +168,7 @@ Partial Public Class MainPanel
 
         If nInc_Lat = 0 OrElse nInc_Lon = 0 Then Exit Sub
 
+        ptCursor = e.Location
         nMouse_Lat = nLat_Orig - e.Y / nInc_Lat
         nMouse_Lon = nLon_Orig + e.X / nInc_Lon
 
