@@ -266,6 +266,7 @@ Module Initialization
         If listMRU_Airports.Count > 10 Then
             listMRU_Airports.RemoveRange(10, listMRU_Airports.Count - 10)
         End If
+        ioFile.Add(INI_MRU_AP_BGL & "=" & ListJoin(listMRU_Airports, "|"))
         ioFile.Add(INI_FORMAT_POSN & "=" & sUnits_Posn)
         ioFile.Add(INI_UNITS_ELEV & "=" & sUnits_Elev)
         ioFile.Add(INI_UNITS_DIST & "=" & sUnits_Dist)
