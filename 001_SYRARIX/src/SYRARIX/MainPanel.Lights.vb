@@ -56,7 +56,7 @@ Partial Public Class MainPanel
         cmnuPlaceLine.Visible = strip Is Nothing
         cmnuEditLinkLighting.Visible = bSurface And bTwy
         cmnuEdit_Light.Visible = bLight
-        cmnuEdit_Line.Visible = strip IsNot Nothing AndAlso IsLineStrip(strip)
+        cmnuEdit_Line.Visible = strip IsNot Nothing AndAlso (strip.Type >= StripType.LINE_LO And strip.Type <= StripType.Line_HI)
         cmnuInsertLight.Visible = cmnuEdit_Line.Visible
         cmnuEdit_RunwayEnd.Visible = strip IsNot Nothing AndAlso strip.Type = StripType.APP_THRESHOLD
         cmnuEdit_PAPI_VASI.Visible = strip IsNot Nothing AndAlso IsPVStrip(strip)

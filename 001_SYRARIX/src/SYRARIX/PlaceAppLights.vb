@@ -97,7 +97,7 @@ Partial Public Class PlaceAppLights
     ''' These Doubles are 0 when the form is created and remain 0 until assigned.
     ''' </summary>
     Dim rwyHeading, rwyWidth, rwyLength, lenAppCL As Double
-    Dim rwyPosn_Ctr, rwyPosn_Threshold As Geography.LatLon
+    Dim rwyPosn_Ctr As Geography.LatLon, rwyPosn_Threshold As New Geography.LatLon
     Dim bDisplaced As Boolean
 
 End Class
