@@ -56,12 +56,14 @@ Partial Public Class MainPanel
         cmnuPlaceLine.Visible = strip Is Nothing
         cmnuEditLinkLighting.Visible = bSurface And bTwy
         cmnuEdit_Light.Visible = bLight
-        cmnuEdit_Line.Visible = strip IsNot Nothing AndAlso (strip.Type >= StripType.LINE_LO And strip.Type <= StripType.Line_HI)
-        cmnuInsertLight.Visible = cmnuEdit_Line.Visible
-        cmnuEdit_RunwayEnd.Visible = strip IsNot Nothing AndAlso strip.Type = StripType.APP_THRESHOLD
+        Dim bLine As Boolean = strip IsNot Nothing AndAlso (strip.Type >= StripType.LINE_LO And strip.Type <= StripType.Line_HI)
+        Dim bEnd As Boolean = strip IsNot Nothing AndAlso strip.Type = StripType.APP_THRESHOLD
+        cmnuEdit_Line.Visible = bLine
+        cmnuInsertLight.Visible = bLine
+        cmnuEdit_RunwayEnd.Visible = bEnd
         cmnuEdit_PAPI_VASI.Visible = strip IsNot Nothing AndAlso IsPVStrip(strip)
         cmnuEdit_Edge_CL.Visible = strip IsNot Nothing AndAlso (IsRwyStrip(strip) Or IsTwyStrip(strip))
-        cmnuEdit_Approach.Visible = strip IsNot Nothing AndAlso IsAppStrip(strip) AndAlso Not cmnuEdit_RunwayEnd.Visible
+        cmnuEdit_Approach.Visible = strip IsNot Nothing AndAlso IsAppStrip(strip) AndAlso Not bEnd
         cmnuEdit_LightBar.Visible = strip IsNot Nothing AndAlso IsBarStrip(strip)
 
         cmnuDelete_Edge_CL.Visible = StripsOnSurface(Function(s) IsEdgeCLStrip(s)).Count > 0
