@@ -218,13 +218,18 @@ Partial Public Class MainPanel
 
     Private Sub sb_Scroll(ByVal sender As Object, ByVal e As ScrollEventArgs) Handles sb_H.Scroll, sb_V.Scroll
 
-        If e.NewValue = e.OldValue OrElse nInc_Lat = 0 OrElse nInc_Lon = 0 Then Exit Sub
+        Dim nValue As Integer
 
-        ' The value counts pixels from the top/left of the scroll range to the view's edge.
+        If nInc_Lat = 0 OrElse nInc_Lon = 0 Then Exit Sub
+
+        ' The value counts pixels from the top/left of the scroll range to the view's edge, as
+        ' CalcScalingFactors sets it for the view now shown.
         If sender Is sb_V Then
-            NewDisplayCenter(nLat_Ctr - (e.NewValue - e.OldValue) / nInc_Lat, nLon_Ctr)
+            nValue = CInt((Math.Max(nLat_Max, nLat_Orig) - nLat_Orig) * nInc_Lat)
+            If e.NewValue <> nValue Then NewDisplayCenter(nLat_Ctr - (e.NewValue - nValue) / nInc_Lat, nLon_Ctr)
         Else
-            NewDisplayCenter(nLat_Ctr, nLon_Ctr + (e.NewValue - e.OldValue) / nInc_Lon)
+            nValue = CInt((nLon_Orig - Math.Min(nLon_Min, nLon_Orig)) * nInc_Lon)
+            If e.NewValue <> nValue Then NewDisplayCenter(nLat_Ctr, nLon_Ctr + (e.NewValue - nValue) / nInc_Lon)
         End If
         ' the range may have grown with the view
         e.NewValue = CType(sender, ScrollBar).Value
