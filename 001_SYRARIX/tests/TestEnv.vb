@@ -6,8 +6,8 @@ Imports System.Windows.Forms
 ''' its own (Application.Run of the default MainPanel, so Load has run). Run code on that thread
 ''' with OnUI. Tests that use it go in the "SYRARIX" collection, one at a time.
 ''' Under the test host Application.StartupPath is the test host's folder, not the test output, so
-''' the data files the build copies to the test output are copied there once; and the simulator
-''' stand-in gets a plain state file (SIMSTUB_STATE) unless one is set.
+''' the data files the build copies to the test output are copied there once. No simulator is
+''' running unless SIMSTUB_STATE names a state file.
 ''' </summary>
 Public Module TestEnv
 
@@ -25,11 +25,6 @@ Public Module TestEnv
                 For Each sFile As String In {"EVMEREX.ini", "Colors.txt", "Lights.txt", "BaseModels.txt"}
                     If sOut <> Application.StartupPath Then File.Copy(Path.Combine(sOut, sFile), Path.Combine(Application.StartupPath, sFile), True)
                 Next
-                If Environment.GetEnvironmentVariable("SIMSTUB_STATE") = "" Then
-                    Dim sState As String = Path.Combine(Path.GetTempPath(), "syrarix_tests_sim.txt")
-                    File.WriteAllLines(sState, {"Simulator=P3D", "Plane Latitude=47.45", "Plane Longitude=-122.31", "Ground Altitude=130"})
-                    Environment.SetEnvironmentVariable("SIMSTUB_STATE", sState)
-                End If
             End If
             Return Application.StartupPath
         End Get

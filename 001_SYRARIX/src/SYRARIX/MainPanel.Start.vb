@@ -138,11 +138,11 @@ Partial Public Class MainPanel
     End Sub
 
     Friend Sub MakeTitle_Sim()
-        Me.Text = sTitle & "  [" & sTitle_Communications & "]"
+        Me.Text = sTitle & "  [" & Communications.sTitle_Communications & "]"   'set by the sim link
     End Sub
 
     Friend Sub LostConnection()
-        sTitle_Communications = "FlightSim not running"
+        Communications.sTitle_Communications = "FlightSim not running"
         MakeTitle_Sim()
         EnableControls_Sim()
         If nInc_Lat <> 0 Then DrawData()
