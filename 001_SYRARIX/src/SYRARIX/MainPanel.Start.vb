@@ -13,6 +13,7 @@ Partial Public Class MainPanel
         lbFileSelect.Visible = False
 
         InitializeSystem()
+        lblGroundElev_Units.Text = "   " & sUnits_Elev & "."
         If rectForm.Width > 0 And rectForm.Height > 0 Then Me.Bounds = rectForm
 
         sPath_Projects = Application.StartupPath & "\Projects"
@@ -68,11 +69,11 @@ Partial Public Class MainPanel
         For Each c As Control In Controls
             If c Is pbData Or c Is mnu Then Continue For
             If c.Left >= pbData.Right Then c.Left += dx
-            If c.Top >= pbData.Bottom Then c.Top += dy
+            If c.Bottom > pbData.Bottom Then c.Top += dy
         Next
         pbData.Size = New Size(pbData.Width + dx, pbData.Height + dy)
         szLast = pbData.Size
-        If nInc_Lat <> 0 Then CalcScalingFactors(True) : DrawData()
+        If nInc_Lat <> 0 Then CalcScalingFactors(True) : DrawData() : DisplayArea()
     End Sub
 
     Private Sub Form_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
