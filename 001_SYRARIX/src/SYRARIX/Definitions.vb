@@ -581,12 +581,12 @@ Namespace SYRARIX
       Friend Point As Point
       Friend Selected As Boolean
       ''' <summary>
-      ''' The PlacementFlag and StripFlag bits under the names the approach placing uses. Fixed,
-      ''' ModelIsLight and NotEditable have no bit of their own and nothing reads them.
+      ''' The PlacementFlag and StripFlag bits under the names the approach placing uses. FlashIndex,
+      ''' Fixed, ModelIsLight and NotEditable have no bit of their own and nothing reads them.
       ''' </summary>
       Friend Enum enumFlags
         FlashGroup = PlacementFlag.STROBE_SEQ_MASK
-        FlashIndex = PlacementFlag.STROBE_SEQ_MASK
+        FlashIndex = 0
         FlashInSimWhenOmnidirectional = PlacementFlag.OMNI
         FlashREIL = StripFlag.APP_STROBES_REIL
         Fixed = 0
