@@ -36,7 +36,7 @@ Public Module TestEnv
     ''' </summary>
     Public Sub WriteIni(ParamArray lines() As String)
         Dim sIni As String = Path.Combine(StartupPath, "EVMEREX.ini")
-        If Not File.Exists(sIni & ".orig") Then File.Copy(sIni, sIni & ".orig")
+        File.Copy(sIni, sIni & ".orig", True)
         File.WriteAllLines(sIni, lines)
     End Sub
 
