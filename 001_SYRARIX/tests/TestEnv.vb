@@ -50,10 +50,15 @@ Public Module TestEnv
         If uiThread Is Nothing OrElse Not uiThread.IsAlive Then
             If StartupPath = "" Then Throw New InvalidOperationException("no start-up folder")
             shown.Reset()
+            ' The modules' state outlives a closed window. With a scale left over, the Resize in
+            ' InitializeComponent would draw through the default instance still being made.
+            SYRARIX.DisplayData.nInc_Lat = 0
             uiThread = New Thread(
                 Sub()
                     frmMain = Global.My.MyProject.Forms.MainPanel
-                    AddHandler frmMain.Load, Sub() shown.Set()
+                    ' Shown, not Load: Mono raises Load before the window exists, and an Invoke made
+                    ' then ran off this thread.
+                    AddHandler frmMain.Shown, Sub() shown.Set()
                     Application.Run(frmMain)
                 End Sub)
             uiThread.SetApartmentState(ApartmentState.STA)
