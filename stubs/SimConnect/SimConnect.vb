@@ -176,7 +176,7 @@ Namespace LockheedMartin.Prepar3D.SimConnect
             Dim defs As List(Of Datum) = dictDefs(nDefine)
             Dim t As Type = Nothing
             If Not dictStructs.TryGetValue(nDefine, t) Then Return GetDatum(nObject, defs(0))
-            Dim o As Object = Activator.CreateInstance(t)
+            Dim o As ValueType = CType(Activator.CreateInstance(t), ValueType)     'Not Object: VB would set fields on a copy
             Dim fields As FieldInfo() = Fields_InOrder(t)
             For i As Integer = 0 To Math.Min(defs.Count, fields.Length) - 1
                 Dim v As Object = GetDatum(nObject, defs(i))
@@ -219,7 +219,7 @@ Namespace LockheedMartin.Prepar3D.SimConnect
 
         Private Shared Function Text(o As Object) As String
             If o Is Nothing OrElse o.GetType.IsPrimitive OrElse TypeOf o Is String Then Return Convert.ToString(o, CultureInfo.InvariantCulture)
-            Return String.Join(",", Fields_InOrder(o.GetType).Select(Function(f) Text(f.GetValue(o))))
+            Return String.Join(" ", Fields_InOrder(o.GetType).Select(Function(f) f.Name & "=" & Text(f.GetValue(o))))
         End Function
 
         Private Function Known(nObject As UInteger) As Boolean
