@@ -32,6 +32,8 @@ Public Class EVMEREXTests
         WriteAirport("FAR", "41.0", "", String.Format(SO_XML, "01", "edge", "41.0", "0F", "False", "Far", "EDGE"))
         listAirports.Clear()
         nLocalTime = -1                                                         'Airports open at the first minute seen
+        'Creations a closed window still waited for would count as missing (the program has one window a run)
+        CType(GetType(MainPanel).GetField("listLaunched", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), List(Of Integer)).Clear()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
