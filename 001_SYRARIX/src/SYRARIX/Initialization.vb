@@ -19,6 +19,7 @@ Module Initialization
     Friend Const INI_SLEW_DIST_INC As String = "Slew Distance Increment"
     Friend Const INI_SLEWODE_HDG As String = "Slew Mode is Heading"
     Friend Const INI_PAUSE_AFTER_SLEW As String = "Pause After Slew"
+    Friend Const INI_POSN_AC_STARTUP As String = "Reposition A/C when Data Loaded"
     Friend Const INI_TWY_NARROW_WIDTH As String = "Twy Wide/Narrow Width"
     Friend Const INI_PATH_DISPLAY_WIDTH As String = "Path Display Width"
 
@@ -162,6 +163,8 @@ Module Initialization
                             My.Forms.MainPanel.bSlewMode_Hdg = sValue.Equals("True", StringComparison.OrdinalIgnoreCase)
                         ElseIf sKey.Equals(INI_PAUSE_AFTER_SLEW) Then
                             Communications.bPauseAfterSlew = sValue.Equals("True", StringComparison.OrdinalIgnoreCase)
+                        ElseIf sKey.Equals(INI_POSN_AC_STARTUP) Then
+                            My.Forms.MainPanel.bPosnACatStartup = sValue.Equals("True", StringComparison.OrdinalIgnoreCase)
 
                         ElseIf sKey.Equals(INI_TWY_NARROW_WIDTH) Then
                             ' A value that does not parse leaves 0 here, silently.
@@ -273,6 +276,7 @@ Module Initialization
         ioFile.Add(INI_SLEW_DIST_INC & "=" & My.Forms.MainPanel.nSlewDistInc.ToString)
         ioFile.Add(INI_SLEWODE_HDG & "=" & My.Forms.MainPanel.bSlewMode_Hdg.ToString)
         ioFile.Add(INI_PAUSE_AFTER_SLEW & "=" & Communications.bPauseAfterSlew.ToString)
+        ioFile.Add(INI_POSN_AC_STARTUP & "=" & My.Forms.MainPanel.bPosnACatStartup.ToString)
         ioFile.Add(INI_TWY_NARROW_WIDTH & "=" & nTwy_Width_Narrow.ToString)
         ioFile.Add(INI_PATH_DISPLAY_WIDTH & "=" & nPathWidth.ToString)
 
@@ -364,31 +368,31 @@ Module Initialization
                             ElseIf sKey.Equals(INI_PROJECT_ICAO) Then
                                 sProject_ICAO = sValue
                             ElseIf sKey.Equals(INI_SCENERY_FOLDER_PATH) Then
-                                sPath_SceneryFolder = sValue
+                                MakeLibrary.sPath_SceneryFolder = sValue
                             ElseIf sKey.Equals(INI_PCL_TRIGGER) Then
                                 sPCL_Trigger = sValue
                             ElseIf sKey.Equals(INI_PCL_VALUE) Then
                                 sPCL_Value = sValue
                             ElseIf sKey.Equals(INI_PCL_AUTO_OFF) Then
-                                sPCL_AutoOff = sValue
+                                MakeLibrary.sPCL_AutoOff = sValue
 
                             ElseIf sKey.Equals(INI_AIRPORT_24HR) Then
                                 ' CBool accepts "True"/"False" and numeric text, where nonzero is
                                 ' True. Anything else throws and ends the read.
                                 bAirport_24Hr = CBool(sValue)
                             ElseIf sKey.Equals(INI_AIRPORT_OPENS) Then
-                                sAirport_Opens = sValue
+                                MakeLibrary.sAirport_Opens = sValue
                             ElseIf sKey.Equals(INI_AIRPORT_CLOSES) Then
-                                sAirport_Closes = sValue
+                                MakeLibrary.sAirport_Closes = sValue
                             ElseIf sKey.Equals(INI_AIRPORT_UTC_OFFSET) Then
-                                sAirport_OffsetUTC = sValue
+                                MakeLibrary.sAirport_OffsetUTC = sValue
 
                             ElseIf sKey.Equals(INI_LIBRARY_MAKE_FOR) Then
                                 ' CInt rounds a fractional value half to even, e.g. "2.5" becomes
                                 ' 2 and "3.5" becomes 4. Non-numeric text throws.
-                                fFSVer = CInt(sValue)
+                                MakeLibrary.fFSVer = CInt(sValue)
                             ElseIf sKey.Equals(INI_LIGHT_SOURCE) Then
-                                fLightSource = CInt(sValue)
+                                MakeLibrary.fLightSource = CInt(sValue)
 
                                 '...View options
                             ElseIf sKey.Equals(INI_VIEW_ZOOM) Then
@@ -503,18 +507,18 @@ Module Initialization
         If FolderExists(sPath, False) Then
             ioFile.Add(INI_AIRPORT_REF & "=" & sPath_Airport_Ref)
             ioFile.Add(INI_PROJECT_ICAO & "=" & sProject_ICAO)
-            ioFile.Add(INI_SCENERY_FOLDER_PATH & "=" & sPath_SceneryFolder)
+            ioFile.Add(INI_SCENERY_FOLDER_PATH & "=" & MakeLibrary.sPath_SceneryFolder)
             ioFile.Add(INI_PCL_TRIGGER & "=" & sPCL_Trigger)
             ioFile.Add(INI_PCL_VALUE & "=" & sPCL_Value)
-            ioFile.Add(INI_PCL_AUTO_OFF & "=" & sPCL_AutoOff)
+            ioFile.Add(INI_PCL_AUTO_OFF & "=" & MakeLibrary.sPCL_AutoOff)
 
             ioFile.Add(INI_AIRPORT_24HR & "=" & bAirport_24Hr.ToString)
-            ioFile.Add(INI_AIRPORT_OPENS & "=" & sAirport_Opens.ToString)
-            ioFile.Add(INI_AIRPORT_CLOSES & "=" & sAirport_Closes.ToString)
-            ioFile.Add(INI_AIRPORT_UTC_OFFSET & "=" & sAirport_OffsetUTC.ToString)
+            ioFile.Add(INI_AIRPORT_OPENS & "=" & MakeLibrary.sAirport_Opens.ToString)
+            ioFile.Add(INI_AIRPORT_CLOSES & "=" & MakeLibrary.sAirport_Closes.ToString)
+            ioFile.Add(INI_AIRPORT_UTC_OFFSET & "=" & MakeLibrary.sAirport_OffsetUTC.ToString)
             ' fFSVer becomes text through &, and the reader takes it back with CInt.
-            ioFile.Add(INI_LIBRARY_MAKE_FOR & "=" & fFSVer)
-            ioFile.Add(INI_LIGHT_SOURCE & "=" & fLightSource.ToString)
+            ioFile.Add(INI_LIBRARY_MAKE_FOR & "=" & MakeLibrary.fFSVer)
+            ioFile.Add(INI_LIGHT_SOURCE & "=" & MakeLibrary.fLightSource.ToString)
 
             '...View options
             ioFile.Add(INI_VIEW_ZOOM & "=" & nZoom.ToString)
