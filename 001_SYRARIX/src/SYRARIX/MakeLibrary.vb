@@ -18,7 +18,7 @@ Partial Public Class MakeLibrary
     Private bP3D As Boolean = False
     Private bFSX As Boolean = False
     Private bFS9 As Boolean = False
-    Friend bPCL As Boolean = False
+    Friend Shared bPCL As Boolean = False
     Private Shared frmMakeLibrary As MakeLibrary = Nothing
     Private Shared bMsg_NoSceneryPath As Boolean = False
 
