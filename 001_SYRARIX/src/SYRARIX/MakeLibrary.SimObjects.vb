@@ -33,9 +33,9 @@ Partial Public Class MakeLibrary
 
         Select Case mr.light.TypeNdx
             Case 5
-                ' Glide slope in degrees: the strip's value, else the placement's (radians).
+                ' Glide slope in degrees: the strip's value, else the placement's.
                 If Not Single.TryParse(mr.strip.GlideSlope, Globalization.NumberStyles.Float, ci, fSlope) OrElse fSlope <= 0 Then
-                    fSlope = CSng(mr.p.Slope * 180 / Math.PI)
+                    fSlope = CSng(mr.p.Slope)
                 End If
                 sXML &= "          <PAPI_VASI Slope=""" & fSlope.ToString("0.##", ci) & """ Type=""" & _
                         aPVType(Math.Min((mr.strip.Flags And StripFlag.PV_TYPE_MASK) >> StripFlag.PV_TYPE_SHIFT, aPVType.Count - 1)) & """/>" & vbCrLf

@@ -169,7 +169,7 @@ Module MakeLight_9
                 listASM.Add("    JUMP lightsOff" & vbCrLf & "backLight label BGLCODE")
                 listASM.AddRange(BGL_Lights(mr, -1, sColorB))
             Case 5 ' PAPI/VASI: each light white above its plane, red below; PAPI planes 1/3 degree apart.
-                fSlope = mr.p.Slope * 180 / Math.PI
+                fSlope = mr.p.Slope
                 If fSlope <= 0 Then fSlope = 3.0
                 If mr.light.Posn.Count > 2 Then fSlope -= 0.5
                 For j As Integer = 0 To mr.light.Posn.Count - 1

@@ -1,0 +1,232 @@
+Imports System.Windows.Forms
+Imports System.Xml
+Imports SYRARIX
+
+''' <summary>
+''' Compile (MakeLibrary): the form opened as the Project menu opens it, on a project with runway
+''' edge lights, an approach and a PAPI, saved with its own Save button; its message boxes are
+''' answered with their first button and their texts kept.
+''' </summary>
+<Collection("SYRARIX")>
+Public Class CompileTests
+
+    Private Shared ReadOnly sSim As String = Path.Combine(Path.GetTempPath(), "syrarix_sim")
+    Private Shared ReadOnly sScenery As String = Path.Combine(Path.GetTempPath(), "syrarix_scenery")
+    Private Shared ReadOnly sPackage As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Prepar3d v4 Add-ons", "EVMEREX for P3D")
+    Private Shared ReadOnly Property sProject As String
+        Get
+            Return Path.Combine(TestEnv.StartupPath, "Projects", "CMPL")
+        End Get
+    End Property
+
+    ''' <summary>Strips as the placing forms leave them: 4 left edge lights, 3 approach lights, a PAPI.</summary>
+    Private Shared Sub PlaceLights()
+        Common.listStrips_Data.Clear()
+        Dim add = Sub(type As Definitions.StripType, sModel As String, aColors As Integer(), n As Integer, fSlope As Double)
+                      Dim st As New Definitions.Strip With {.Type = type, .SurfaceRef = "18", .Flags = Definitions.StripFlag.ON4PCL}
+                      If type = Definitions.StripType.PV Then st.Config = "PAPI_4" : st.Flags = st.Flags Or (Definitions.PVType_Ndx.PAPI << Definitions.StripFlag.PV_TYPE_SHIFT)
+                      st.ModelName = sModel
+                      For i As Integer = 0 To n - 1
+                          Dim p As New Definitions.Placement With {.ModelIndex = Lists.GetModelIndex(sModel), .Flags = 1, .Hdg = 180, .Slope = fSlope, .Elev = 100}
+                          ' (Slope and Hdg in degrees, as the placing forms and Import set them)
+                          p.Posn = New Geography.LatLon(47.5 - 0.001 * i - 0.005 * CInt(type), -122.3 - 0.0002)
+                          p.ColorIndex.AddRange(aColors)
+                          st.Placements.Add(p)
+                      Next
+                      Common.listStrips_Data.Add(st)
+                  End Sub
+        add(Definitions.StripType.RWY_EDGE_LEFT, "Edge", {Definitions.ColorNdx.WHITE}, 4, 0)
+        add(Definitions.StripType.APP_CTRLINE, "Approach", {Definitions.ColorNdx.WHITE}, 3, 0)
+        add(Definitions.StripType.PV, "PAPI", {Definitions.ColorNdx.PAPI_WHITE, Definitions.ColorNdx.PAPI_RED}, 1, 3)
+    End Sub
+
+    ''' <summary>
+    ''' Opens Compile for sim fFSVer (its folder under sSim, bglcomp set as that sim's compiler path),
+    ''' lets setup fill the form, presses Save and returns the message boxes shown.
+    ''' </summary>
+    Private Shared Function Compile(fFSVer As Integer, fLightSource As Integer, sFolder As String, Optional setup As Action(Of MakeLibrary) = Nothing) As List(Of String)
+        Dim msgs As New List(Of String)
+        Dim frm As MakeLibrary = Nothing
+        Dim bDone As Boolean = False
+        Dim sStart As String = TestEnv.StartupPath
+        ' The build puts the compile's data files and tools beside the program; the test host runs from its own folder.
+        Dim dirOut As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Dim sApp As String = Path.GetFullPath(Path.Combine(dirOut.FullName, "..", "..", "..", "..", "src", "bin", dirOut.Parent.Name, dirOut.Name))
+        For Each sDir As String In {"Effects", "P3D Files", "BaseModels", "Textures", "FS9 Compilers"}
+            For Each sFile As String In Directory.GetFiles(Path.Combine(sApp, sDir), "*", SearchOption.AllDirectories)
+                Dim sTo As String = sStart & sFile.Substring(sApp.Length)
+                Directory.CreateDirectory(Path.GetDirectoryName(sTo))
+                File.Copy(sFile, sTo, True)
+            Next
+        Next
+        For Each sFile As String In {"LockheedMartin.Prepar3D.SimConnect.dll", "libWinAPIStub.so"}
+            File.Copy(Path.Combine(sApp, sFile), Path.Combine(sStart, sFile), True)
+        Next
+        For Each sDir As String In {Path.Combine(sStart, "Projects", "CMPL"), sPackage, sScenery}
+            If Directory.Exists(sDir) Then Directory.Delete(sDir, True)
+        Next
+        Directory.CreateDirectory(sScenery)
+        TestEnv.OnUI(Sub()
+                         Common.sProject_ID = "CMPL"
+                         Common.sPath_ProjectFolder = sStart & "\Projects\CMPL"
+                         Common.ARP_Lat = 47.5 : Common.ARP_Lon = -122.3
+                         For n As Integer = 0 To FSVersion.FSVER_TOP
+                             FSVersion.sPathFS(n) = If(n = fFSVer, Path.Combine(sSim, FSVersion.FSVER_STR(n)), "")
+                             FSVersion.sPath_BGLComp(n) = If(n = fFSVer Or n = FSVersion.FSVER_FS9, sStart & "\FS9 Compilers\bglcomp.exe", "")
+                         Next
+                         Directory.CreateDirectory(FSVersion.sPathFS(fFSVer))
+                         MakeLibrary.fFSVer = fFSVer
+                         MakeLibrary.fLightSource = fLightSource
+                         MakeLibrary.sPath_SceneryFolder = sFolder
+                         MakeLibrary.Open()
+                         frm = Application.OpenForms.OfType(Of MakeLibrary).First
+                         ' Activated fills the form from the shared settings (no window manager activates it here).
+                         GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {EventArgs.Empty})
+                         If setup IsNot Nothing Then setup(frm)
+                     End Sub)
+        Dim ui As Form = TestEnv.MainPanel()
+        ui.BeginInvoke(Sub()
+                           Try
+                               frm.btnGo.PerformClick()
+                           Catch ex As Exception
+                               msgs.Add("EXCEPTION " & ex.ToString)
+                           End Try
+                           bDone = True
+                       End Sub)
+        ' Boxes are answered until Save returns; then its closing note (non-modal) is read.
+        Dim nAfter As Integer = 0
+        For i As Integer = 1 To 600
+            ui.Invoke(Sub()
+                          For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+                              If TypeOf f Is MessageBox_NonModal Then
+                                  msgs.Add(CType(f, MessageBox_NonModal).lblMsg.Text) : f.Close()
+                              ElseIf f.GetType.Name = "MessageBoxForm" OrElse (f.Controls.OfType(Of Button).Any AndAlso Not (TypeOf f Is MainPanel Or TypeOf f Is MakeLibrary)) Then
+                                  Dim fi As Reflection.FieldInfo = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                  msgs.Add(If(fi IsNot Nothing, CStr(fi.GetValue(f)), f.Text))
+                                  Dim btn As Button = f.Controls.OfType(Of Button).OrderBy(Function(b) If(b.Text = "Cancel" And fi Is Nothing, -1, b.Left)).FirstOrDefault
+                                  If btn IsNot Nothing Then btn.PerformClick() Else f.Close()
+                              End If
+                          Next
+                      End Sub)
+            If bDone Then nAfter += 1
+            If nAfter > 10 Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        TestEnv.OnUI(Sub() MakeLibrary.CloseDialog())
+        Return msgs
+    End Function
+
+    ''' <summary>The SimObject entries read by the rules of EVMEREX's reader (XML.GetSimObjects).</summary>
+    Private Shared Function ReadPackageXML() As XmlDocument
+        Dim doc As New XmlDocument
+        doc.Load(Path.Combine(sPackage, "XML", "CMPL.xml"))
+        Assert.Equal("EVMEREX", doc.FirstChild.Name)
+        Assert.Equal("Airport", doc.FirstChild.FirstChild.Name)
+        Assert.Equal("CMPL", CType(doc.FirstChild.FirstChild, XmlElement).GetAttribute("ident"))
+        Return doc
+    End Function
+
+    <Fact>
+    Public Sub CompileP3D_WritesPackageWithOneSimObjectPerLight()
+        TestEnv.OnUI(AddressOf PlaceLights)
+        Dim msgs As List(Of String) = Compile(FSVersion.FSVER_PV4, 2, "")
+        Dim doc As XmlDocument = ReadPackageXML()
+        Dim titles As New HashSet(Of String)(File.ReadAllLines(Path.Combine(sPackage, "SimObjects", "CMPL", "Sim.cfg")).Where(Function(s) s.Trim.StartsWith("title=")).Select(Function(s) s.Trim.Substring(6)))
+        Dim objs As XmlNodeList = doc.GetElementsByTagName("SimObject")
+        Assert.Equal(8, objs.Count)
+        ' Each light's model is a sim.cfg title, of a type EVMEREX groups (EDGE, APPROACH, PAPI_VASI).
+        For Each o As XmlElement In objs
+            Dim m As XmlElement = CType(o.SelectSingleNode("Model"), XmlElement)
+            Assert.Contains(m.GetAttribute("SimTitle"), titles)
+            Assert.Contains(m.GetAttribute("Type"), {"EDGE", "APPROACH", "PAPI_VASI"})
+        Next
+        Dim pv As XmlElement = CType(doc.SelectSingleNode("//PAPI_VASI"), XmlElement)
+        Assert.Equal({"3", "PAPI"}, {pv.GetAttribute("Slope"), pv.GetAttribute("Type")})
+        Assert.True(File.Exists(Path.Combine(sPackage, "add-on.xml")))
+        Assert.True(File.Exists(Path.Combine(sPackage, "EVMEREX (SimObjects).exe")))
+        Assert.True(File.Exists(Path.Combine(sPackage, "Scenery", "scenery", "EVMEREX_CMPL_Bases_X.bgl")))
+        Assert.Contains(msgs, Function(s) s.StartsWith("P3Dv4 light libraries created"))
+    End Sub
+
+    <Fact>
+    Public Sub CompileP3D_OperatingHoursAndPCL_ReachTheXML()
+        TestEnv.OnUI(AddressOf PlaceLights)
+        Compile(FSVersion.FSVER_PV4, 2, "", Sub(frm)
+                                                frm.cbPCL_Trigger.SelectedIndex = frm.cbPCL_Trigger.Items.IndexOf("COMM Frequency")
+                                                frm.tbPCL_Value.Text = "122.8"
+                                                frm.tbPCL_AutoOff.Text = "10"
+                                                frm.tbOpHours_From.Text = "07:00"
+                                                frm.tbOpHours_To.Text = "22:30"
+                                                frm.chkOpHours_24.Checked = False
+                                            End Sub)
+        Dim doc As XmlDocument = ReadPackageXML()
+        Dim pcl As XmlElement = CType(doc.SelectSingleNode("/EVMEREX/Airport/PCL"), XmlElement)
+        Assert.Equal({"COMM Frequency", "122.8", "10"}, {pcl.GetAttribute("Trigger"), pcl.GetAttribute("Tune"), pcl.GetAttribute("AutoOff")})
+        Dim hours As XmlElement = CType(doc.SelectSingleNode("/EVMEREX/Airport/OperatingHours"), XmlElement)
+        Assert.Equal({"420", "1350"}, {hours.GetAttribute("Opens"), hours.GetAttribute("Closes")})
+        ' the lights of ON4PCL strips follow the radio
+        Assert.Equal("True", CType(doc.SelectSingleNode("//ConditionalVisibility"), XmlElement).GetAttribute("PCL"))
+        TestEnv.OnUI(Sub()
+                         Call New MakeLibrary().InitPCL()
+                         MakeLibrary.bPCL = False
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CompileFSX_MakesModelsAndBGLsInSceneryFolder()
+        TestEnv.OnUI(AddressOf PlaceLights)
+        Dim msgs As List(Of String) = Compile(FSVersion.FSVER_FSX, 1, sScenery)
+        Assert.NotEmpty(Directory.GetFiles(Path.Combine(sProject, "Lights", "FSX", "Mdls"), "*.mdl"))
+        ' bases in FSX format, BGL_LIGHT lights in FS9 format through BGLC_9
+        Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Bases_X.bgl")))
+        Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Lights_9.bgl")))
+        Assert.Contains(msgs, Function(s) s.StartsWith("FSX light libraries created"))
+    End Sub
+
+    <Fact>
+    Public Sub CompileFS9_MakesModelsAndBGLsThroughTheFS9Compilers()
+        TestEnv.OnUI(AddressOf PlaceLights)
+        Dim msgs As List(Of String) = Compile(FSVersion.FSVER_FS9, 1, sScenery)
+        Dim sMdls As String = Path.Combine(sProject, "Lights", "FS9", "Mdls")
+        Assert.True(File.Exists(Path.Combine(sMdls, "Edge_White_Lo_Light.mdl")))
+        Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Bases_9.bgl")))
+        Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Lights_9.bgl")))
+        Assert.Contains(msgs, Function(s) s.StartsWith("FS9 light libraries created"))
+    End Sub
+
+    <Fact>
+    Public Sub Compile_NoLightsOrNoSceneryFolder_FormMessages()
+        TestEnv.OnUI(Sub() Common.listStrips_Data.Clear())
+        Dim msgs As List(Of String) = Compile(FSVersion.FSVER_FSX, 1, sScenery)
+        Assert.Empty(Directory.GetFiles(sScenery, "*.bgl"))
+        Assert.Contains(msgs, Function(s) s.StartsWith("FSX light libraries created"))
+
+        TestEnv.OnUI(AddressOf PlaceLights)
+        msgs = Compile(FSVersion.FSVER_FSX, 1, "")
+        Assert.Contains(msgs, Function(s) s.StartsWith("Scenery Folder for FSX not specified"))
+        Assert.True(File.Exists(Path.Combine(sProject, "EVMEREX_CMPL_Bases_X.bgl")))
+    End Sub
+
+    <Fact>
+    Public Sub FS9LightCode_PCLValueAsBCD_HoursInUTC()
+        TestEnv.OnUI(Sub()
+                         PlaceLights()
+                         Dim mr As New Definitions.ModelRef With {.strip = Common.listStrips_Data(0), .p = Common.listStrips_Data(0).Placements(0)}
+                         mr.light = Common.listLights(mr.p.ModelIndex)
+                         MakeLibrary.bPCL = True
+                         Common.sPCL_Trigger = "NAV1 Frequency" : Common.sPCL_Value = "110.3" : Common.nPCL_AutoOff = 0
+                         Assert.Contains("NAV1_FREQ, 01030h, 01030h", String.Join(vbCrLf, MakeLight_9.MakePCL_9(mr, 0)))
+                         Common.sPCL_Trigger = "Transponder Code" : Common.sPCL_Value = "1200"
+                         Assert.Contains("XPNDR_CODE, 01200h, 01200h", String.Join(vbCrLf, MakeLight_9.MakePCL_9(mr, 0)))
+                         ' open 07:00-22:00 at UTC-5 is 12 to 02 UTC, across midnight
+                         Common.bAirport_24Hr = False : Common.nAirport_Opens = 420 : Common.nAirport_Closes = 1320 : Common.nAirport_OffsetUTC = -300
+                         Dim sHours As String = String.Join(vbCrLf, MakeLight_9.OperatingHours_9(mr))
+                         Assert.Contains("BGL_ZULU_HOUR, 12, 23", sHours)
+                         Assert.Contains("BGL_ZULU_HOUR, 0, 2", sHours)
+                         Common.bAirport_24Hr = True
+                         MakeLibrary.bPCL = False
+                         Common.sPCL_Trigger = "" : Common.sPCL_Value = ""
+                     End Sub)
+    End Sub
+
+End Class
