@@ -19,6 +19,41 @@ Public Class CompileTests
         End Get
     End Property
 
+    Private Shared frmUI As Form
+
+    ''' <summary>
+    ''' The thread the compile runs on: a window of these tests on a UI thread of their own (another
+    ''' test may have closed the program's window), after the program has started once (its lists).
+    ''' </summary>
+    Private Shared Function UI() As Form
+        If Common.listLights.Count = 0 Then TestEnv.MainPanel()
+        If frmUI Is Nothing Then
+            Dim shown As New Threading.ManualResetEventSlim(False)
+            Dim t As New Threading.Thread(Sub()
+                                              frmUI = New Form
+                                              AddHandler frmUI.Load, Sub() shown.Set()
+                                              Application.Run(frmUI)
+                                          End Sub)
+            t.SetApartmentState(Threading.ApartmentState.STA)
+            t.IsBackground = True
+            t.Start()
+            shown.Wait(30000)
+        End If
+        Return frmUI
+    End Function
+
+    Private Shared Sub OnUI(act As Action)
+        Dim exUI As Exception = Nothing
+        UI().Invoke(Sub()
+                        Try
+                            act()
+                        Catch ex As Exception
+                            exUI = ex
+                        End Try
+                    End Sub)
+        If exUI IsNot Nothing Then Throw New Exception(exUI.Message, exUI)
+    End Sub
+
     ''' <summary>Strips as the placing forms leave them: 4 left edge lights, 3 approach lights, a PAPI.</summary>
     Private Shared Sub PlaceLights()
         Common.listStrips_Data.Clear()
@@ -59,14 +94,14 @@ Public Class CompileTests
                 File.Copy(sFile, sTo, True)
             Next
         Next
-        For Each sFile As String In {"LockheedMartin.Prepar3D.SimConnect.dll", "libWinAPIStub.so"}
+        For Each sFile As String In {"LockheedMartin.Prepar3D.SimConnect.dll"}
             File.Copy(Path.Combine(sApp, sFile), Path.Combine(sStart, sFile), True)
         Next
         For Each sDir As String In {Path.Combine(sStart, "Projects", "CMPL"), sPackage, sScenery}
             If Directory.Exists(sDir) Then Directory.Delete(sDir, True)
         Next
         Directory.CreateDirectory(sScenery)
-        TestEnv.OnUI(Sub()
+        OnUI(Sub()
                          Common.sProject_ID = "CMPL"
                          Common.sPath_ProjectFolder = sStart & "\Projects\CMPL"
                          Common.ARP_Lat = 47.5 : Common.ARP_Lon = -122.3
@@ -84,8 +119,8 @@ Public Class CompileTests
                          GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {EventArgs.Empty})
                          If setup IsNot Nothing Then setup(frm)
                      End Sub)
-        Dim ui As Form = TestEnv.MainPanel()
-        ui.BeginInvoke(Sub()
+        Dim frmRun As Form = UI()
+        frmRun.BeginInvoke(Sub()
                            Try
                                frm.btnGo.PerformClick()
                            Catch ex As Exception
@@ -96,11 +131,11 @@ Public Class CompileTests
         ' Boxes are answered until Save returns; then its closing note (non-modal) is read.
         Dim nAfter As Integer = 0
         For i As Integer = 1 To 600
-            ui.Invoke(Sub()
+            frmRun.Invoke(Sub()
                           For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
                               If TypeOf f Is MessageBox_NonModal Then
                                   msgs.Add(CType(f, MessageBox_NonModal).lblMsg.Text) : f.Close()
-                              ElseIf f.GetType.Name = "MessageBoxForm" OrElse (f.Controls.OfType(Of Button).Any AndAlso Not (TypeOf f Is MainPanel Or TypeOf f Is MakeLibrary)) Then
+                              ElseIf f.GetType.Name = "MessageBoxForm" OrElse (f.Controls.OfType(Of Button).Any AndAlso Not (TypeOf f Is MainPanel Or TypeOf f Is MakeLibrary Or f Is frmUI)) Then
                                   Dim fi As Reflection.FieldInfo = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                   msgs.Add(If(fi IsNot Nothing, CStr(fi.GetValue(f)), f.Text))
                                   Dim btn As Button = f.Controls.OfType(Of Button).OrderBy(Function(b) If(b.Text = "Cancel" And fi Is Nothing, -1, b.Left)).FirstOrDefault
@@ -112,7 +147,7 @@ Public Class CompileTests
             If nAfter > 10 Then Exit For
             Threading.Thread.Sleep(100)
         Next
-        TestEnv.OnUI(Sub() MakeLibrary.CloseDialog())
+        OnUI(Sub() MakeLibrary.CloseDialog())
         Return msgs
     End Function
 
@@ -128,7 +163,7 @@ Public Class CompileTests
 
     <Fact>
     Public Sub CompileP3D_WritesPackageWithOneSimObjectPerLight()
-        TestEnv.OnUI(AddressOf PlaceLights)
+        OnUI(AddressOf PlaceLights)
         Dim msgs As List(Of String) = Compile(FSVersion.FSVER_PV4, 2, "")
         Dim doc As XmlDocument = ReadPackageXML()
         Dim titles As New HashSet(Of String)(File.ReadAllLines(Path.Combine(sPackage, "SimObjects", "CMPL", "Sim.cfg")).Where(Function(s) s.Trim.StartsWith("title=")).Select(Function(s) s.Trim.Substring(6)))
@@ -150,7 +185,7 @@ Public Class CompileTests
 
     <Fact>
     Public Sub CompileP3D_OperatingHoursAndPCL_ReachTheXML()
-        TestEnv.OnUI(AddressOf PlaceLights)
+        OnUI(AddressOf PlaceLights)
         Compile(FSVersion.FSVER_PV4, 2, "", Sub(frm)
                                                 frm.cbPCL_Trigger.SelectedIndex = frm.cbPCL_Trigger.Items.IndexOf("COMM Frequency")
                                                 frm.tbPCL_Value.Text = "122.8"
@@ -166,7 +201,7 @@ Public Class CompileTests
         Assert.Equal({"420", "1350"}, {hours.GetAttribute("Opens"), hours.GetAttribute("Closes")})
         ' the lights of ON4PCL strips follow the radio
         Assert.Equal("True", CType(doc.SelectSingleNode("//ConditionalVisibility"), XmlElement).GetAttribute("PCL"))
-        TestEnv.OnUI(Sub()
+        OnUI(Sub()
                          Call New MakeLibrary().InitPCL()
                          MakeLibrary.bPCL = False
                      End Sub)
@@ -174,7 +209,7 @@ Public Class CompileTests
 
     <Fact>
     Public Sub CompileFSX_MakesModelsAndBGLsInSceneryFolder()
-        TestEnv.OnUI(AddressOf PlaceLights)
+        OnUI(AddressOf PlaceLights)
         Dim msgs As List(Of String) = Compile(FSVersion.FSVER_FSX, 1, sScenery)
         Assert.NotEmpty(Directory.GetFiles(Path.Combine(sProject, "Lights", "FSX", "Mdls"), "*.mdl"))
         ' bases in FSX format, BGL_LIGHT lights in FS9 format through BGLC_9
@@ -185,7 +220,7 @@ Public Class CompileTests
 
     <Fact>
     Public Sub CompileFS9_MakesModelsAndBGLsThroughTheFS9Compilers()
-        TestEnv.OnUI(AddressOf PlaceLights)
+        OnUI(AddressOf PlaceLights)
         Dim msgs As List(Of String) = Compile(FSVersion.FSVER_FS9, 1, sScenery)
         Dim sMdls As String = Path.Combine(sProject, "Lights", "FS9", "Mdls")
         Assert.True(File.Exists(Path.Combine(sMdls, "Edge_White_Lo_Light.mdl")))
@@ -196,12 +231,12 @@ Public Class CompileTests
 
     <Fact>
     Public Sub Compile_NoLightsOrNoSceneryFolder_FormMessages()
-        TestEnv.OnUI(Sub() Common.listStrips_Data.Clear())
+        OnUI(Sub() Common.listStrips_Data.Clear())
         Dim msgs As List(Of String) = Compile(FSVersion.FSVER_FSX, 1, sScenery)
         Assert.Empty(Directory.GetFiles(sScenery, "*.bgl"))
         Assert.Contains(msgs, Function(s) s.StartsWith("FSX light libraries created"))
 
-        TestEnv.OnUI(AddressOf PlaceLights)
+        OnUI(AddressOf PlaceLights)
         msgs = Compile(FSVersion.FSVER_FSX, 1, "")
         Assert.Contains(msgs, Function(s) s.StartsWith("Scenery Folder for FSX not specified"))
         Assert.True(File.Exists(Path.Combine(sProject, "EVMEREX_CMPL_Bases_X.bgl")))
@@ -209,7 +244,7 @@ Public Class CompileTests
 
     <Fact>
     Public Sub FS9LightCode_PCLValueAsBCD_HoursInUTC()
-        TestEnv.OnUI(Sub()
+        OnUI(Sub()
                          PlaceLights()
                          Dim mr As New Definitions.ModelRef With {.strip = Common.listStrips_Data(0), .p = Common.listStrips_Data(0).Placements(0)}
                          mr.light = Common.listLights(mr.p.ModelIndex)
