@@ -138,9 +138,9 @@ Partial Public Class MainPanel
         Next
         iFileSelect = -1
         If lbFileSelect.Items.Count > 0 Then
-            ' beside the Project menu's drop-down, on the form
+            ' below the file name box, beside the Project menu's drop-down
             rect = RectangleToClient(mnuProject.DropDown.Bounds)
-            lbFileSelect.Location = New Point(rect.Right + 2, Math.Max(0, rect.Bottom - lbFileSelect.Height))
+            lbFileSelect.Location = New Point(rect.Right + 2, rect.Bottom + 2)
             lbFileSelect.Width = Math.Max(lbFileSelect.Width, pbData.Right - lbFileSelect.Left)
             lbFileSelect.Visible = True
             lbFileSelect.BringToFront()
