@@ -50,6 +50,10 @@ Public Module TestEnv
         If uiThread Is Nothing OrElse Not uiThread.IsAlive Then
             If StartupPath = "" Then Throw New InvalidOperationException("no start-up folder")
             shown.Reset()
+            ' A new MainPanel after a closed one: the map scale is back to unset, as at a real start
+            ' (with a scale, the form's Resize during InitializeComponent uses the default instance
+            ' it is being made for).
+            SYRARIX.DisplayData.nInc_Lat = 0
             uiThread = New Thread(
                 Sub()
                     frmMain = Global.My.MyProject.Forms.MainPanel
