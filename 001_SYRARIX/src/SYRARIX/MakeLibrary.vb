@@ -72,6 +72,7 @@ Partial Public Class MakeLibrary
         If Not FSControls_Register_RB(listRBs, gbSave, {4}, AddressOf rbSave_CheckedChanged, Me) Then
             MsgBox("No version of FlightSim found in System Registry.  EVMEREX cannot create object libraries.")
             Me.Close()
+            Exit Sub
         End If
 
         Text = "Airfield Lights Toolbox - " & "Make Object Library"
