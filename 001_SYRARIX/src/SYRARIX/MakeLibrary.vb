@@ -18,7 +18,7 @@ Partial Public Class MakeLibrary
     Private bP3D As Boolean = False
     Private bFSX As Boolean = False
     Private bFS9 As Boolean = False
-    Friend bPCL As Boolean = False
+    Friend Shared bPCL As Boolean = False
     Private Shared frmMakeLibrary As MakeLibrary = Nothing
     Private Shared bMsg_NoSceneryPath As Boolean = False
 
@@ -72,6 +72,7 @@ Partial Public Class MakeLibrary
         If Not FSControls_Register_RB(listRBs, gbSave, {4}, AddressOf rbSave_CheckedChanged, Me) Then
             MsgBox("No version of FlightSim found in System Registry.  EVMEREX cannot create object libraries.")
             Me.Close()
+            Exit Sub
         End If
 
         Text = "Airfield Lights Toolbox - " & "Make Object Library"
