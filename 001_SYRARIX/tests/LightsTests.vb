@@ -5,25 +5,73 @@ Imports System.Windows.Forms
 Imports SYRARIX
 
 ' Issue 6: placing, editing and deleting lights from the map's context menu; undo and redo.
+' Everything runs on the started program's UI thread (TestEnv) on the test airport XTST.
 <Collection("SYRARIX")>
 Public Class LightsTests
+    Implements IDisposable
     Private ReadOnly frm As MainPanel
-    Private ReadOnly posn0 As New Geography.LatLon(47.0, 8.0)
+    Private sPaths() As String
+    Private ReadOnly posn0 As New Geography.LatLon(47.5, -122.29)
 
     Public Sub New()
-        listStrips = listStrips_Data
-        listStrips.Clear() : listUndo.Clear() : listRedo.Clear()
-        listSurfaces.Clear() : listRunways.Clear()
-        listLights.Clear()
-        For Each s As String In {"Edge", "Split", "PAPI_VASI"}
-            listLights.Add(New Light With {.Name = s, .BaseModel = s, .Omni = s = "Edge"})
-        Next
-        frm = New MainPanel
+        frm = TestEnv.MainPanel()
+        TestEnv.OnUI(Sub()
+                         Dim sAirport As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data", "XTST.xml")
+                         Assert.True(GetAirportOutlines(Path.GetFullPath(sAirport), "XTST"))
+                         ' as a project's start does: the lighting values, the view on the airport
+                         Call New TwyLighting().ExtractParams()
+                         Init_DataView(True, True)
+                         ' the approach form lists the models found in the base model folders
+                         sPaths = {sPath_BaseModels_FS9, sPath_BaseModels_FSX, sPath_BaseModels_P3D}
+                         sPath_BaseModels_FS9 = Path.GetTempPath() : sPath_BaseModels_FSX = Path.GetTempPath() : sPath_BaseModels_P3D = Path.GetTempPath()
+                         listStrips.Clear() : listUndo.Clear() : listRedo.Clear()
+                         Capture(-1, -1, -1)
+                     End Sub)
     End Sub
 
-    Private Sub Handler(name As String, sender As Object, Optional e As EventArgs = Nothing)
-        GetType(MainPanel).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {sender, If(e, EventArgs.Empty)})
+    Public Sub Dispose() Implements IDisposable.Dispose
+        TestEnv.OnUI(Sub()
+                         sPath_BaseModels_FS9 = sPaths(0) : sPath_BaseModels_FSX = sPaths(1) : sPath_BaseModels_P3D = sPaths(2)
+                         listStrips.Clear() : listUndo.Clear() : listRedo.Clear()
+                     End Sub)
     End Sub
+
+    ' What the mouse hovers over when the context menu opens.
+    Private Sub Capture(iSurface As Integer, iStrip As Integer, iPlacement As Integer)
+        iSurface_Captured = iSurface : iStrip_Captured = iStrip : iPlacement_Captured = iPlacement : iSegment_Captured = -1
+        Dim e As New CancelEventArgs
+        GetType(MainPanel).GetMethod("cmnu_Opening", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {frm.cmnu, e})
+        Assert.False(e.Cancel)
+    End Sub
+    ''' <summary>Clicks item (which opens a T dialog); fill sets the dialog up and presses its Go.</summary>
+    Private Sub ClickWithDialog(Of T As Form)(item As ToolStripMenuItem, fill As Action(Of T))
+        Dim nTicks As Integer = 0
+        Dim tmr As New Timer With {.Interval = 100}
+        AddHandler tmr.Tick, Sub()
+                                 Dim dlg As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                 nTicks += 1
+                                 If dlg IsNot Nothing AndAlso dlg.Visible Then
+                                     tmr.Stop() : fill(dlg)
+                                 ElseIf nTicks > 50 Then
+                                     tmr.Stop()
+                                     For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot frm).ToList
+                                         f.Close()
+                                     Next
+                                 End If
+                             End Sub
+        tmr.Start()
+        item.PerformClick()
+        tmr.Dispose()
+    End Sub
+    Private Function Surface(isWanted As Func(Of Integer, Boolean)) As Integer
+        Return Enumerable.Range(0, listSurfaces.Count).First(isWanted)
+    End Function
+    Private Function Runway() As Integer
+        Return Surface(Function(i) GetRunway(listSurfaces(i).Name) IsNot Nothing)
+    End Function
+    Private Function Taxiway() As Integer
+        Return Surface(Function(i) IsTwySurface(i) AndAlso GetRunway(listSurfaces(i).Name) Is Nothing)
+    End Function
     Private Function Plc(sModel As String) As Placement
         Dim p As New Placement With {.ModelIndex = GetModelIndex(sModel), .Flags = 2}
         p.ColorIndex.Add(ColorIndex("White"))
@@ -34,114 +82,191 @@ Public Class LightsTests
         Geography.PositionFromDistAndHeading(posn0, dist, hdg, p)
         Return p
     End Function
+    Private Function Types() As StripType()
+        Return listStrips.Select(Function(s) CType(s.Type, StripType)).OrderBy(Function(n) n).ToArray
+    End Function
 
     <Fact>
-    Public Sub PlaceLight_UndoRemovesIt_RedoPutsItBack()
-        frm.PlaceLight(Plc("Edge"), posn0)
-        Dim strip As Strip = listStrips(0)
-        Assert.Equal(StripType.LIGHT, CType(strip.Type, StripType))
-        Assert.True(frm.btnUndo.Enabled) : Assert.False(frm.btnRedo.Enabled)
-
-        Handler("btnUndo_Click", frm.btnUndo)
-        Assert.Empty(listStrips)
-        Assert.False(frm.btnUndo.Enabled) : Assert.True(frm.btnRedo.Enabled)
-
-        Handler("btnRedo_Click", frm.btnRedo)
-        Assert.Same(strip, Assert.Single(listStrips))
+    Public Sub ContextMenu_FitsWhatIsUnderTheCursor()
+        TestEnv.OnUI(Sub()
+                         ' empty ground: only what needs no selection
+                         Assert.True(frm.cmnuPlaceLight.Available And frm.cmnuPlaceLine.Available)
+                         For Each item As ToolStripMenuItem In {frm.cmnuEdge_CL, frm.cmnuApproach, frm.cmnuPAPI_VASI, frm.cmnuEdit_Light, frm.cmnuEdit_Line,
+                                                                frm.cmnuInsertLight, frm.cmnuDelete_Light, frm.cmnuDelete_Edge_CL, frm.cmnuEditLinkLighting}
+                             Assert.False(item.Available, item.Text)
+                         Next
+                         Capture(Runway(), -1, -1)
+                         Assert.True(frm.cmnuEdge_CL.Available And frm.cmnuApproach.Available And frm.cmnuPAPI_VASI.Available And frm.cmnuLightBars.Available)
+                         Assert.False(frm.cmnuEditLinkLighting.Available)
+                         Capture(Taxiway(), -1, -1)
+                         Assert.True(frm.cmnuEdge_CL.Available And frm.cmnuEditLinkLighting.Available)
+                         Assert.False(frm.cmnuApproach.Available)
+                         ' a light of a line
+                         frm.StartLine(Plc("Edge"), posn0, "10") : frm.AddLinePoint(Posn(30, 90)) : frm.EndLine()
+                         Capture(-1, 0, 1)
+                         Assert.True(frm.cmnuEdit_Light.Available And frm.cmnuDelete_Light.Available And frm.cmnuEdit_Line.Available And frm.cmnuInsertLight.Available)
+                         Assert.False(frm.cmnuPlaceLight.Available)
+                     End Sub)
     End Sub
 
     <Fact>
-    Public Sub Line_FilledAtSpacing_InsertAndEditRefill()
-        frm.StartLine(Plc("Edge"), posn0, "10")
-        frm.AddLinePoint(Posn(100, 90))
-        frm.EndLine()
-        Dim strip As Strip = Assert.Single(listStrips)
-        Assert.Equal(11, strip.Placements.Count)            '2 ends and 9 lights between at 10 m
+    Public Sub RunwayForm_PlacesEdgeAndCentreLine_AgainReplaces_UndoRedo()
+        TestEnv.OnUI(Sub()
+                         Capture(Runway(), -1, -1)
+                         ClickWithDialog(Of PlaceRwyLights)(frm.cmnuEdge_CL, Sub(d)
+                                                                                 d.rbIntensity_Hi.Checked = True : d.chkCL.Checked = True
+                                                                                 d.btnGo.PerformClick()
+                                                                             End Sub)
+                         Assert.Equal({StripType.RWY_EDGE_LEFT, StripType.RWY_EDGE_RIGHT, StripType.RWY_CTRLINE}, Types())
+                         Assert.All(listStrips, Sub(s) Assert.True(s.Placements.Count > 10 And s.SurfaceRef = listSurfaces(Runway()).Name))
+                         Dim first As List(Of Strip) = listStrips.ToList
 
-        frm.InsertLight(0, Posn(50, 0))                      'a new corner off the line
-        Assert.Contains(listStrips(0).Placements, Function(p) Math.Abs(p.Posn.Lat - Posn(50, 0).Lat) < 0.0000001 And (p.Flags And &H8000) = 0)
+                         Capture(Runway(), -1, -1)
+                         ClickWithDialog(Of PlaceRwyLights)(frm.cmnuEdge_CL, Sub(d) d.btnGo.PerformClick())
+                         Assert.Equal({StripType.RWY_EDGE_LEFT, StripType.RWY_EDGE_RIGHT, StripType.RWY_CTRLINE}, Types())
+                         Assert.Empty(listStrips.Intersect(first))
 
-        frm.EditLine(0, Plc("Split"), "200")                 'longer than each leg: corners only
-        Assert.Equal(3, listStrips(0).Placements.Count)
-        Assert.All(listStrips(0).Placements, Sub(p) Assert.Equal(GetModelIndex("Split"), p.ModelIndex))
-
-        Handler("btnUndo_Click", frm.btnUndo) : Handler("btnUndo_Click", frm.btnUndo)
-        Assert.Same(strip, Assert.Single(listStrips))
+                         frm.btnUndo.PerformClick()
+                         Assert.Equal(first, listStrips)
+                         frm.btnUndo.PerformClick()
+                         Assert.Empty(listStrips)
+                         Assert.False(frm.btnUndo.Enabled)
+                         frm.btnRedo.PerformClick()
+                         Assert.Equal(first, listStrips)
+                     End Sub)
     End Sub
 
     <Fact>
-    Public Sub EditLight_ChangesOnlyThatLight_UndoRestores()
-        frm.StartLine(Plc("Edge"), posn0, "10")
-        frm.AddLinePoint(Posn(20, 90))
-        frm.EndLine()
-        Dim strip As Strip = listStrips(0)
-        Dim p As Placement = Plc("Split") : p.Hdg = 45
-
-        frm.EditLights({New KeyValuePair(Of Strip, Placement)(strip, strip.Placements(1))}.ToList, p)
-        Assert.Equal({0.0, 45.0, 0.0}, listStrips(0).Placements.Select(Function(x) x.Hdg))
-        Assert.Equal(0.0, strip.Placements(1).Hdg)
-
-        Handler("btnUndo_Click", frm.btnUndo)
-        Assert.Same(strip, listStrips(0))
+    Public Sub TaxiwayForm_LightsTheRowsChosen()
+        TestEnv.OnUI(Sub()
+                         Capture(Taxiway(), -1, -1)
+                         ClickWithDialog(Of PlaceTwyLights)(frm.cmnuEdge_CL, Sub(d)
+                                                                                 d.chkEdge_Left.Checked = True : d.chkCL.Checked = True
+                                                                                 d.btnGo.PerformClick()
+                                                                             End Sub)
+                         Assert.Equal({StripType.TWY_EDGE_LEFT, StripType.TWY_CTRLINE}, Types())
+                         Assert.All(listStrips, Sub(s) Assert.True(s.Placements.Count > 0 And s.SurfaceRef = listSurfaces(Taxiway()).Name))
+                     End Sub)
     End Sub
 
     <Fact>
-    Public Sub DeleteLight_LastLightTakesStrip_UndoPutsBackAtItsIndex()
-        frm.PlaceLight(Plc("Edge"), posn0)
-        frm.PlaceLight(Plc("Edge"), Posn(10, 0))
-        Dim strip As Strip = listStrips(0)
+    Public Sub ApproachAndPapiForms_PlaceForTheEnd_DeleteTakesThem_UndoBringsBack()
+        TestEnv.OnUI(Sub()
+                         Capture(Runway(), -1, -1)
+                         ClickWithDialog(Of PlaceAppLights)(frm.cmnuApproach, Sub(d)
+                                                                                  d.rbEnd_Pri.Checked = True
+                                                                                  d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("ODALS")
+                                                                                  d.btnGo.PerformClick()
+                                                                              End Sub)
+                         Dim strobes As Strip = Assert.Single(listStrips)
+                         Assert.Equal(StripType.APP_STROBES, CType(strobes.Type, StripType))
+                         Assert.Equal(5, strobes.Placements.Count)
 
-        frm.DeleteLights({New KeyValuePair(Of Strip, Placement)(strip, strip.Placements(0))}.ToList)
-        Assert.Single(listStrips)
-        Handler("btnUndo_Click", frm.btnUndo)
-        Assert.Same(strip, listStrips(0))
-        Handler("btnRedo_Click", frm.btnRedo)
-        Assert.DoesNotContain(strip, listStrips)
+                         Capture(Runway(), -1, -1)
+                         ClickWithDialog(Of PlacePAPI_VASI)(frm.cmnuPAPI_VASI, Sub(d)
+                                                                                   d.rbEnd_Pri.Checked = True
+                                                                                   d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("PAPI-4")
+                                                                                   d.btnGo.PerformClick()
+                                                                               End Sub)
+                         Assert.Equal({StripType.APP_STROBES, StripType.PV}, Types())
+
+                         Capture(Runway(), -1, -1)
+                         frm.cmnuDelete_Approach.PerformClick()
+                         Assert.Equal({StripType.PV}, Types())
+                         Capture(Runway(), -1, -1)
+                         frm.cmnuDelete_PAPI_VASI.PerformClick()
+                         Assert.Empty(listStrips)
+                         frm.btnUndo.PerformClick()
+                         frm.btnUndo.PerformClick()
+                         Assert.Same(strobes, listStrips(0))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LightBars_OnePerSideAcrossTheRunway()
+        TestEnv.OnUI(Sub()
+                         Dim rwy As Runway = GetRunway(listSurfaces(Runway()).Name)
+                         frm.PlaceLightBars(Runway(), rwy.Posn_Ctr, Plc("Edge"), "5", "1.5")
+                         Dim bars As Strip = Assert.Single(listStrips)
+                         Assert.True(IsBarStrip(bars))
+                         Dim dist, hdg As Double
+                         For Each p As Placement In bars.Placements
+                             Geography.CalcDistAndHeading(rwy.Posn_Ctr, p.Posn, dist, hdg, True)
+                             Assert.Equal(rwy.Width / 2 + nRwy_This_Offset_Edge, dist, 1)
+                             Assert.Equal(5, p.Qty_Lights)
+                         Next
+                         Assert.Equal(180.0, Math.Abs(bars.Placements(0).Hdg - bars.Placements(1).Hdg), 3)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SingleLight_Line_Insert_EditLine_EditLight()
+        TestEnv.OnUI(Sub()
+                         frm.PlaceLight(Plc("Edge"), posn0)
+                         Assert.Equal(StripType.LIGHT, CType(listStrips(0).Type, StripType))
+
+                         frm.StartLine(Plc("Edge"), posn0, (10 / k2M_Dist).ToString)
+                         frm.AddLinePoint(Posn(100, 90))
+                         frm.EndLine()
+                         Dim line As Strip = listStrips(1)
+                         Assert.Equal(11, line.Placements.Count)            '2 ends and 9 lights between at 10 m
+
+                         frm.InsertLight(1, Posn(50, 0))                      'a new corner off the line
+                         Assert.Contains(listStrips(1).Placements, Function(p) Math.Abs(p.Posn.Lat - Posn(50, 0).Lat) < 0.0000001 And (p.Flags And &H8000) = 0)
+
+                         frm.EditLine(1, Plc("Split"), (200 / k2M_Dist).ToString)   'longer than each leg: corners only
+                         Assert.Equal(3, listStrips(1).Placements.Count)
+                         Assert.All(listStrips(1).Placements, Sub(p) Assert.Equal(GetModelIndex("Split"), p.ModelIndex))
+
+                         Dim p1 As Placement = Plc("Edge") : p1.Hdg = 45
+                         frm.EditLights({New KeyValuePair(Of Strip, Placement)(listStrips(1), listStrips(1).Placements(1))}.ToList, p1)
+                         Assert.Equal({GetModelIndex("Split"), GetModelIndex("Edge"), GetModelIndex("Split")}, listStrips(1).Placements.Select(Function(x) x.ModelIndex))
+                         Assert.Equal(45.0, listStrips(1).Placements(1).Hdg)
+
+                         For i As Integer = 1 To 4
+                             frm.btnUndo.PerformClick()
+                         Next
+                         Assert.Same(line, listStrips(1))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteLight_SelectedLightsGo_LastLightTakesItsStrip_UndoPutsBackAtItsIndex()
+        TestEnv.OnUI(Sub()
+                         frm.PlaceLight(Plc("Edge"), posn0)
+                         frm.StartLine(Plc("Edge"), Posn(100, 0), "10") : frm.AddLinePoint(Posn(100, 90)) : frm.EndLine()
+                         Dim light As Strip = listStrips(0), line As Strip = listStrips(1)
+                         line.Placements(0).Selected = True : line.Placements(3).Selected = True
+
+                         Capture(-1, 1, 3)
+                         frm.cmnuDelete_Light.PerformClick()
+                         Assert.Equal(line.Placements.Count - 2, listStrips(1).Placements.Count)
+                         Capture(-1, 0, 0)
+                         frm.cmnuDelete_Light.PerformClick()
+                         Assert.DoesNotContain(light, listStrips)
+
+                         frm.btnUndo.PerformClick()
+                         Assert.Same(light, listStrips(0))
+                         frm.btnRedo.PerformClick()
+                         Assert.DoesNotContain(light, listStrips)
+                     End Sub)
     End Sub
 
     <Fact>
     Public Sub Undo_KeepsAtMostUndoMaxSteps_NewStepClearsRedo()
-        For i As Integer = 1 To 55
-            frm.PlaceLight(Plc("Edge"), Posn(i, 0))
-        Next
-        For i As Integer = 1 To 60
-            Handler("btnUndo_Click", frm.btnUndo)
-        Next
-        Assert.Equal(5, listStrips.Count)
-        Assert.False(frm.btnUndo.Enabled)
+        TestEnv.OnUI(Sub()
+                         For i As Integer = 1 To 55
+                             frm.PlaceLight(Plc("Edge"), Posn(i, 0))
+                         Next
+                         For i As Integer = 1 To 60
+                             frm.UndoRedoStep(listUndo, listRedo, True)
+                         Next
+                         Assert.Equal(5, listStrips.Count)
+                         Assert.False(frm.btnUndo.Enabled)
 
-        frm.PlaceLight(Plc("Edge"), posn0)
-        Assert.Empty(listRedo)
-        Assert.False(frm.btnRedo.Enabled)
-    End Sub
-
-    <Fact>
-    Public Sub ReplaceStrips_TakesOutOldCopies_ClosedDialogChangesNothing()
-        Dim old As New Strip With {.SurfaceRef = "09/27", .Type = StripType.PV, .Flags = 4}
-        old.Placements.Add(Plc("PAPI_VASI"))
-        listStrips.Add(old)
-        Dim stripNew As Strip = old.DeepCopy
-
-        frm.ReplaceStrips({old.DeepCopy}.ToList, New List(Of Strip))
-        Assert.Same(old, Assert.Single(listStrips))
-
-        frm.ReplaceStrips({old.DeepCopy}.ToList, {stripNew, New Strip}.ToList)
-        Assert.Same(stripNew, Assert.Single(listStrips))
-        Handler("btnUndo_Click", frm.btnUndo)
-        Assert.Same(old, Assert.Single(listStrips))
-    End Sub
-
-    <Fact>
-    Public Sub ContextMenu_OnEmptyGround_OffersNothingNeedingASelection()
-        iSurface_Captured = -1 : iStrip_Captured = -1 : iPlacement_Captured = -1
-        Dim e As New CancelEventArgs
-        Handler("cmnu_Opening", frm.cmnu, e)
-
-        Assert.False(e.Cancel)
-        Assert.True(frm.cmnuPlaceLight.Available And frm.cmnuPlaceLine.Available)
-        For Each item As ToolStripMenuItem In {frm.cmnuEdge_CL, frm.cmnuApproach, frm.cmnuPAPI_VASI, frm.cmnuEdit_Light, frm.cmnuEdit_Line,
-                                               frm.cmnuInsertLight, frm.cmnuDelete_Light, frm.cmnuDelete_Edge_CL, frm.cmnuDelete_Approach}
-            Assert.False(item.Available, item.Text)
-        Next
+                         frm.PlaceLight(Plc("Edge"), posn0)
+                         Assert.Empty(listRedo)
+                         Assert.False(frm.btnRedo.Enabled)
+                     End Sub)
     End Sub
 End Class
