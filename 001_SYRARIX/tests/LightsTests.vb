@@ -166,6 +166,7 @@ Public Class LightsTests
                          ClickWithDialog(Of PlacePAPI_VASI)(frm.cmnuPAPI_VASI, Sub(d)
                                                                                    d.rbEnd_Pri.Checked = True
                                                                                    d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("PAPI-4")
+                                                                                   d.chkLeft.Checked = True
                                                                                    d.btnGo.PerformClick()
                                                                                End Sub)
                          Assert.Equal({StripType.APP_STROBES, StripType.PV}, Types())
@@ -223,7 +224,7 @@ Public Class LightsTests
                          Assert.Equal({GetModelIndex("Split"), GetModelIndex("Edge"), GetModelIndex("Split")}, listStrips(1).Placements.Select(Function(x) x.ModelIndex))
                          Assert.Equal(45.0, listStrips(1).Placements(1).Hdg)
 
-                         For i As Integer = 1 To 4
+                         For i As Integer = 1 To 3
                              frm.btnUndo.PerformClick()
                          Next
                          Assert.Same(line, listStrips(1))
