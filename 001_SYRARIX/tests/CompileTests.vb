@@ -72,7 +72,7 @@ Public Class CompileTests
                   End Sub
         add(Definitions.StripType.RWY_EDGE_LEFT, "Edge", {Definitions.ColorNdx.WHITE}, 4, 0)
         add(Definitions.StripType.APP_CTRLINE, "Approach", {Definitions.ColorNdx.WHITE}, 3, 0)
-        add(Definitions.StripType.PV, "PAPI", {Definitions.ColorNdx.PAPI_WHITE, Definitions.ColorNdx.PAPI_RED}, 1, 3)
+        add(Definitions.StripType.PV, "PAPI_VASI", {Definitions.ColorNdx.PAPI_WHITE, Definitions.ColorNdx.PAPI_RED}, 1, 3)
     End Sub
 
     ''' <summary>
