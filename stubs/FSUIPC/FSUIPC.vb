@@ -2,7 +2,8 @@
 ' It serves the offsets 001_SYRARIX's Communications.vb uses from the plain simulator state of SimState.vb:
 ' each offset stands for one state key in plain units (degrees, metres), scaled to and from the encoding that
 ' Communications.vb converts. Process writes the offsets the program set since the last Process to the state, then
-' reads every offset from the state. Open fails with FSUIPC_ERR_NOFS when there is no simulator (no state file);
+' reads every offset from the state. Open fails with FSUIPC_ERR_NOFS when there is no simulator (no state file),
+' and with FSUIPC_ERR_NOTINSTALLED when the state says FSUIPC=0 (a simulator without FSUIPC, reached by SimConnect);
 ' Process fails with FSUIPC_ERR_SENDMSG when the connection is not open or the simulator has gone.
 Imports System.Globalization
 
@@ -11,6 +12,7 @@ Namespace FSUIPC
     Public Enum FSUIPCError
         FSUIPC_ERR_NOFS
         FSUIPC_ERR_SENDMSG
+        FSUIPC_ERR_NOTINSTALLED
     End Enum
 
     Public Class FSUIPCException
@@ -89,6 +91,7 @@ Namespace FSUIPC
 
         Public Shared Sub Open()
             If Not SimState.Running Then Throw New FSUIPCException(FSUIPCError.FSUIPC_ERR_NOFS, "No flight simulator is running")
+            If SimState.GetValue("FSUIPC", "1") = "0" Then Throw New FSUIPCException(FSUIPCError.FSUIPC_ERR_NOTINSTALLED, "FSUIPC is not installed in the simulator")
             bOpen = True
             SimState.Log("FSUIPC OPEN")
         End Sub

@@ -43,10 +43,15 @@ int GetWindowTextLengthA(void *hWnd)
 
 int GetWindowTextA(void *hWnd, char *lpString, int nMaxCount)
 {
+    size_t n;
+
     if (hWnd != (void *)1 || nMaxCount < 1) return 0;
-    strncpy(lpString, SimWindowTitle(), nMaxCount - 1);
-    lpString[nMaxCount - 1] = 0;
-    return (int)strlen(lpString);
+    /* Like the real one: the title (cut to nMaxCount - 1) and its end, nothing written past them. */
+    n = strlen(SimWindowTitle());
+    if (n > (size_t)nMaxCount - 1) n = (size_t)nMaxCount - 1;
+    memcpy(lpString, sTitle, n);
+    lpString[n] = 0;
+    return (int)n;
 }
 
 void *LoadLibraryW(const void *lpFileName)
