@@ -14,6 +14,15 @@ Partial Public Class MainPanel
 
         InitializeSystem()
         If rectForm.Width > 0 And rectForm.Height > 0 Then Me.Bounds = rectForm
+        ' the slew options as saved
+        rbSlew_Fast.Checked = (nSlewDistInc = SLEW_FAST)
+        rbSlewedium.Checked = (nSlewDistInc = SLEWEDIUM)
+        rbSlew_Slow.Checked = (nSlewDistInc = SLEW_SLOW)
+        rbSlew_Nudge.Checked = (nSlewDistInc = SLEW_NUDGE)
+        rbHdgRef_AC.Checked = bSlewMode_Hdg
+        rbHdgRef_Cardinal.Checked = Not bSlewMode_Hdg
+        chkNoPauseAfterSlew.Checked = Not bPauseAfterSlew
+        mnuOptions_RepositionAC.Checked = bPosnACatStartup
 
         sPath_Projects = Application.StartupPath & "\Projects"
         sPath_ProjectFolder = sPath_Projects & "\" & sProject_ID
@@ -45,6 +54,8 @@ Partial Public Class MainPanel
 
     Private Sub tmrStartup_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
         tmrStartup.Stop()
+        ' with the simulator's first positions in, a view without data is set around the user aircraft
+        If bConnected Then Init_DataView(True, False)
         If bGenReleaseUpdates Or bDevelopmentUpdates Then CheckForUpdate(True, False, bGenReleaseUpdates, bDevelopmentUpdates)
         bStartup = False
     End Sub
@@ -130,19 +141,22 @@ Partial Public Class MainPanel
         nSim_Alt = nAlt
         tbGroundElev.Text = (nElev / k2M_Elev).ToString("0")
         lblGroundElev_Units.Text = "   " & sUnits_Elev & "."
-        If nLat = nPrev_Lat And nLon = nPrev_Lon And nHdg = nPrev_Hdg Then Exit Sub
+        ' redrawn when the aircraft moves on the map, also when the view has moved under it
+        Dim nX As Integer = CInt((nLon - nLon_Orig) * nInc_Lon)
+        Dim nY As Integer = CInt((nLat_Orig - nLat) * nInc_Lat)
+        If nX = nSim_X And nY = nSim_Y And nHdg = nPrev_Hdg Then Exit Sub
         nPrev_Lat = nLat : nPrev_Lon = nLon : nPrev_Hdg = nHdg
-        nSim_X = CInt((nLon - nLon_Orig) * nInc_Lon)
-        nSim_Y = CInt((nLat_Orig - nLat) * nInc_Lat)
+        nSim_X = nX
+        nSim_Y = nY
         If nInc_Lat <> 0 Then DrawData()
     End Sub
 
     Friend Sub MakeTitle_Sim()
-        Me.Text = sTitle & "  [" & sTitle_Communications & "]"
+        Me.Text = sTitle & "  [" & Communications.sTitle_Communications & "]"
     End Sub
 
     Friend Sub LostConnection()
-        sTitle_Communications = "FlightSim not running"
+        Communications.sTitle_Communications = "FlightSim not running"
         MakeTitle_Sim()
         EnableControls_Sim()
         If nInc_Lat <> 0 Then DrawData()
