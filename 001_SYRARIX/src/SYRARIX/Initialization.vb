@@ -21,6 +21,8 @@ Module Initialization
     Friend Const INI_PAUSE_AFTER_SLEW As String = "Pause After Slew"
     Friend Const INI_TWY_NARROW_WIDTH As String = "Twy Wide/Narrow Width"
     Friend Const INI_PATH_DISPLAY_WIDTH As String = "Path Display Width"
+    Friend Const INI_SELECT_BDR As String = "Select Proximity (pixels)"
+    Friend Const INI_MOUSE_BREAKOUT As String = "Mouse Breakout (pixels)"
 
     Friend Const INI_AIRPORT_REF As String = "Airport .bgl/.xml"
     Friend Const INI_PROJECT_ICAO As String = "Airport ICAO"
@@ -169,6 +171,10 @@ Module Initialization
 
                         ElseIf sKey.Equals(INI_PATH_DISPLAY_WIDTH) Then
                             Double.TryParse(sValue, nPathWidth)
+                        ElseIf sKey.Equals(INI_SELECT_BDR) Then
+                            My.Forms.MainPanel.nSelectBdr = Integer.Parse(sValue)
+                        ElseIf sKey.Equals(INI_MOUSE_BREAKOUT) Then
+                            My.Forms.MainPanel.nMouseBreakout = Integer.Parse(sValue)
 
                         ElseIf sKey.Equals(INI_RECT_MAIN_PANEL) Then
                             ' RectFromString needs exactly four comma-separated numbers. Any other
@@ -275,6 +281,8 @@ Module Initialization
         ioFile.Add(INI_PAUSE_AFTER_SLEW & "=" & Communications.bPauseAfterSlew.ToString)
         ioFile.Add(INI_TWY_NARROW_WIDTH & "=" & nTwy_Width_Narrow.ToString)
         ioFile.Add(INI_PATH_DISPLAY_WIDTH & "=" & nPathWidth.ToString)
+        ioFile.Add(INI_SELECT_BDR & "=" & My.Forms.MainPanel.nSelectBdr.ToString)
+        ioFile.Add(INI_MOUSE_BREAKOUT & "=" & My.Forms.MainPanel.nMouseBreakout.ToString)
 
         '...Runway Light defaults
         ioFile.Add(INI_RWYLT_NOM_SPACING_M & "=" & nRwyLt_Nom_Spacing_M.ToString)
