@@ -17,7 +17,7 @@ Partial Public Class MainPanel
     ' Help text beside a menu item, only while tooltips are on
     Private Sub ShowMenuHelp(ByVal item As ToolStripItem, ByVal sHelp As String)
         If Not bTooltips OrElse item.Owner Is Nothing Then Exit Sub
-        tt.Show(sHelp, item.Owner, item.Bounds.Right, item.Bounds.Top, 5000)
+        tt.Show(sHelp, Me, PointToClient(item.Owner.PointToScreen(New Point(item.Bounds.Left + 20, item.Bounds.Bottom + 2))), 5000)
     End Sub
 
     Private Sub mnuOptions_Formats_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuOptions_Formats.Click
@@ -67,9 +67,10 @@ Partial Public Class MainPanel
         If Integer.TryParse(tb.Text, nValue) AndAlso nValue > 0 Then
             nPixels = nValue
         Else
-            InputError_TB(tb.TextBox, "Enter a whole number of pixels greater than 0")
+            ' The kept value goes back first: the message takes the focus and LostFocus comes here again
+            tb.Text = nPixels.ToString
+            MsgBox("Enter a whole number of pixels greater than 0")
         End If
-        tb.Text = nPixels.ToString
     End Sub
 
     Private Sub mnuOptions_TaxiwayLighting_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuOptions_TaxiwayLighting.Click

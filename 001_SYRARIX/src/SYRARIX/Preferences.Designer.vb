@@ -104,7 +104,7 @@ Partial Class Preferences
         Me.gbElev.Controls.Add(Me.rbElev_M)
         Me.gbElev.Location = New System.Drawing.Point(184, 12)
         Me.gbElev.Name = "gbElev"
-        Me.gbElev.Size = New System.Drawing.Size(110, 70)
+        Me.gbElev.Size = New System.Drawing.Size(130, 70)
         Me.gbElev.TabIndex = 1
         Me.gbElev.TabStop = False
         Me.gbElev.Text = "Elevation"
@@ -135,9 +135,9 @@ Partial Class Preferences
         '
         Me.gbDist.Controls.Add(Me.rbDist_Ft)
         Me.gbDist.Controls.Add(Me.rbDist_M)
-        Me.gbDist.Location = New System.Drawing.Point(306, 12)
+        Me.gbDist.Location = New System.Drawing.Point(326, 12)
         Me.gbDist.Name = "gbDist"
-        Me.gbDist.Size = New System.Drawing.Size(110, 70)
+        Me.gbDist.Size = New System.Drawing.Size(130, 70)
         Me.gbDist.TabIndex = 2
         Me.gbDist.TabStop = False
         Me.gbDist.Text = "Distance"
@@ -166,7 +166,7 @@ Partial Class Preferences
         '
         'btnGo
         '
-        Me.btnGo.Location = New System.Drawing.Point(224, 140)
+        Me.btnGo.Location = New System.Drawing.Point(264, 140)
         Me.btnGo.Name = "btnGo"
         Me.btnGo.Size = New System.Drawing.Size(90, 30)
         Me.btnGo.TabIndex = 3
@@ -175,7 +175,7 @@ Partial Class Preferences
         '
         'btnCancel
         '
-        Me.btnCancel.Location = New System.Drawing.Point(320, 140)
+        Me.btnCancel.Location = New System.Drawing.Point(360, 140)
         Me.btnCancel.Name = "btnCancel"
         Me.btnCancel.Size = New System.Drawing.Size(90, 30)
         Me.btnCancel.TabIndex = 4
@@ -188,7 +188,7 @@ Partial Class Preferences
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.btnCancel
-        Me.ClientSize = New System.Drawing.Size(428, 182)
+        Me.ClientSize = New System.Drawing.Size(468, 182)
         Me.Controls.Add(Me.btnCancel)
         Me.Controls.Add(Me.btnGo)
         Me.Controls.Add(Me.gbDist)
