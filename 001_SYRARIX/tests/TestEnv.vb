@@ -50,8 +50,17 @@ Public Module TestEnv
         If uiThread Is Nothing OrElse Not uiThread.IsAlive Then
             If StartupPath = "" Then Throw New InvalidOperationException("no start-up folder")
             shown.Reset()
+            DisplayData.nInc_Lat = 0    ' as in a new process: kept, Resize draws while the new window is made
             uiThread = New Thread(
                 Sub()
+                    ' Mono posts async completions (WebClient) through one hidden control made on the
+                    ' first UI thread; a window started again on a new thread needs its own
+                    Dim fi As Reflection.FieldInfo = GetType(WindowsFormsSynchronizationContext).GetField("invoke_control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+                    If fi IsNot Nothing AndAlso fi.GetValue(Nothing) IsNot Nothing Then
+                        Dim c As New Control
+                        c.CreateControl()
+                        fi.SetValue(Nothing, c)
+                    End If
                     frmMain = Global.My.MyProject.Forms.MainPanel
                     AddHandler frmMain.Load, Sub() shown.Set()
                     Application.Run(frmMain)
