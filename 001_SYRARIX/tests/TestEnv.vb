@@ -55,6 +55,14 @@ Public Module TestEnv
             GetType(SYRARIX.Communications).GetField("tmrComms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
             uiThread = New Thread(
                 Sub()
+                    ' Mono posts async completions (WebClient) through one hidden control made on the
+                    ' first UI thread; a window started again on a new thread needs its own
+                    Dim fi As Reflection.FieldInfo = GetType(WindowsFormsSynchronizationContext).GetField("invoke_control", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+                    If fi IsNot Nothing AndAlso fi.GetValue(Nothing) IsNot Nothing Then
+                        Dim c As New Control
+                        c.CreateControl()
+                        fi.SetValue(Nothing, c)
+                    End If
                     frmMain = Global.My.MyProject.Forms.MainPanel
                     ' Shown, not Load: Mono raises Load before the window exists, and an Invoke made
                     ' then ran off this thread.
