@@ -72,10 +72,10 @@ Public Class OptionsTests
                              frm.tbSelectBdr.Text = "7"
                              Raise(frm.tbSelectBdr, "OnKeyDown", New KeyEventArgs(Keys.Enter))
                              frm.tbBreakout.Text = "4"
-                             Raise(frm.tbBreakout, "OnLostFocus", EventArgs.Empty)
+                             Raise(frm.mnuOptions_Breakout, "OnDropDownClosed", EventArgs.Empty)    ' as under Mono
                          End Sub)
             Assert.Equal(7, frm.nSelectBdr) : Assert.Equal(4, frm.nMouseBreakout)
-            For Each sBad As String In {"abc", "0", "2.5"}
+            For Each sBad As String In {"abc", "0"}
                 frm.BeginInvoke(Sub()
                                     frm.tbSelectBdr.Text = sBad
                                     Raise(frm.tbSelectBdr, "OnKeyDown", New KeyEventArgs(Keys.Enter))

@@ -43,7 +43,8 @@ Partial Public Class MainPanel
     Private Sub tbSelectBdr_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tbSelectBdr.KeyDown
         If e.KeyCode = Keys.Enter Then SetPixels(tbSelectBdr, nSelectBdr)
     End Sub
-    Private Sub tbSelectBdr_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbSelectBdr.LostFocus
+    ' Mono gives a text box in a menu neither Enter's KeyDown nor LostFocus: there the closing submenu applies the value
+    Private Sub tbSelectBdr_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbSelectBdr.LostFocus, mnuOptions_Select.DropDownClosed
         SetPixels(tbSelectBdr, nSelectBdr)
     End Sub
 
@@ -53,7 +54,7 @@ Partial Public Class MainPanel
     Private Sub tbBreakout_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tbBreakout.KeyDown
         If e.KeyCode = Keys.Enter Then SetPixels(tbBreakout, nMouseBreakout)
     End Sub
-    Private Sub tbBreakout_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbBreakout.LostFocus
+    Private Sub tbBreakout_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbBreakout.LostFocus, mnuOptions_Breakout.DropDownClosed
         SetPixels(tbBreakout, nMouseBreakout)
     End Sub
 
