@@ -43,15 +43,7 @@ Public Class CompileTests
     End Function
 
     Private Shared Sub OnUI(act As Action)
-        Dim exUI As Exception = Nothing
-        UI().Invoke(Sub()
-                        Try
-                            act()
-                        Catch ex As Exception
-                            exUI = ex
-                        End Try
-                    End Sub)
-        If exUI IsNot Nothing Then Throw New Exception(exUI.Message, exUI)
+        TestEnv.OnUI(act, UI())
     End Sub
 
     ''' <summary>Strips as the placing forms leave them: 4 left edge lights, 3 approach lights, a PAPI.</summary>
@@ -116,7 +108,7 @@ Public Class CompileTests
                          MakeLibrary.Open()
                          frm = Application.OpenForms.OfType(Of MakeLibrary).First
                          ' Activated fills the form from the shared settings (no window manager activates it here).
-                         GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {EventArgs.Empty})
+                         TestEnv.Raise(frm, "OnActivated", EventArgs.Empty)
                          If setup IsNot Nothing Then setup(frm)
                      End Sub)
         Dim frmRun As Form = UI()

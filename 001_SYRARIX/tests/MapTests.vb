@@ -1,5 +1,4 @@
 Imports System.Drawing
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports SYRARIX
 
@@ -33,10 +32,6 @@ Public Class MapTests
     End Function
 
     ' Raises a control's event as the control itself does (its protected On... method).
-    Private Shared Sub Raise(target As Object, sOn As String, e As EventArgs)
-        target.GetType().GetMethod(sOn, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(target, {e})
-    End Sub
-
     Private Shared Function Mouse(x As Integer, y As Integer) As MouseEventArgs
         Return New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)
     End Function

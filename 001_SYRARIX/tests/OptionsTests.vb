@@ -173,15 +173,6 @@ Public Class OptionsTests
     End Sub
 
 #Region "Helpers"
-    ' Raises a protected event method of a menu item or its text box, as the mouse or keyboard does
-    Private Shared Sub Raise(item As ToolStripItem, sMethod As String, e As EventArgs)
-        Dim t As Type = item.GetType
-        Do Until t.GetMethod(sMethod, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly) IsNot Nothing
-            t = t.BaseType
-        Loop
-        t.GetMethod(sMethod, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).Invoke(item, {e})
-    End Sub
-
     ' The text of the tooltip on screen, "" if none (Mono's ToolTip keeps its window in tooltip_window)
     Private Shared Function TipShown(tt As ToolTip) As String
         Dim w As Control = CType(GetType(ToolTip).GetField("tooltip_window", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(tt), Control)

@@ -76,8 +76,7 @@ Public Class ProjectTests
     Private Shared Sub TypeAirportFile(sPath As String)
         Dim frm As MainPanel = TestEnv.MainPanel()
         TestEnv.OnUI(Sub()
-                         GetType(ToolStripItem).GetMethod("OnMouseEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                             Invoke(frm.mnuProject_GetAirportData, {EventArgs.Empty})
+                         TestEnv.Raise(frm.mnuProject_GetAirportData, "OnMouseEnter", EventArgs.Empty)
                          frm.tbFileAP.Text = sPath
                      End Sub)
     End Sub

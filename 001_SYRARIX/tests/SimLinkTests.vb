@@ -1,5 +1,4 @@
 Imports System.Globalization
-Imports System.Reflection
 Imports System.Threading
 Imports System.Windows.Forms
 Imports SYRARIX
@@ -57,7 +56,7 @@ Public Class SimLinkTests
     ' A mouse press on a slew button, as the control raises it.
     Private Sub PressSlew(btn As Button)
         Dim nLat As Double = Common.nSim_Lat, nLon As Double = Common.nSim_Lon
-        TestEnv.OnUI(Sub() GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(btn, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)}))
+        TestEnv.OnUI(Sub() TestEnv.Raise(btn, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)))
         Assert.True(WaitFor(Function() Common.nSim_Lat <> nLat Or Common.nSim_Lon <> nLon))
     End Sub
 
@@ -95,7 +94,7 @@ Public Class SimLinkTests
         TestEnv.OnUI(Sub()
                          frm.rbSlewedium.PerformClick()
                          frm.rbHdgRef_Cardinal.PerformClick()
-                         If frm.chkNoPauseAfterSlew.Checked Then GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm.chkNoPauseAfterSlew, {EventArgs.Empty})
+                         If frm.chkNoPauseAfterSlew.Checked Then TestEnv.Raise(frm.chkNoPauseAfterSlew, "OnClick", EventArgs.Empty)
                      End Sub)
         For i As Integer = 1 To 3
             PressSlew(frm.btnSlewN)
@@ -114,7 +113,7 @@ Public Class SimLinkTests
         TestEnv.OnUI(Sub()
                          frm.rbSlew_Fast.PerformClick()
                          frm.rbHdgRef_AC.PerformClick()
-                         If Not frm.chkNoPauseAfterSlew.Checked Then GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm.chkNoPauseAfterSlew, {EventArgs.Empty})
+                         If Not frm.chkNoPauseAfterSlew.Checked Then TestEnv.Raise(frm.chkNoPauseAfterSlew, "OnClick", EventArgs.Empty)
                      End Sub)
         PressSlew(frm.btnSlewN)
         ' "N" with the aircraft heading 90 is 30 m east

@@ -77,11 +77,11 @@ Public Module TestEnv
         Return frmMain
     End Function
 
-    ''' <summary>Runs act on the program's UI thread and waits for it.</summary>
-    Public Sub OnUI(act As Action)
-        Dim frm As SYRARIX.MainPanel = MainPanel()
+    ''' <summary>Runs act on the program's UI thread (or on target's) and waits for it.</summary>
+    Public Sub OnUI(act As Action, Optional target As Control = Nothing)
+        Dim ctl As Control = If(target, MainPanel())
         Dim exUI As Exception = Nothing
-        frm.Invoke(Sub()
+        ctl.Invoke(Sub()
                        Try
                            act()
                        Catch ex As Exception
@@ -89,6 +89,11 @@ Public Module TestEnv
                        End Try
                    End Sub)
         If exUI IsNot Nothing Then Throw New Exception(exUI.Message, exUI)
+    End Sub
+
+    ''' <summary>Raises a protected event method (OnMouseDown, OnClick, ...) of a control or menu item, as the mouse or keyboard does.</summary>
+    Public Sub Raise(target As Object, sOn As String, e As EventArgs)
+        target.GetType().GetMethod(sOn, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(target, {e})
     End Sub
 
     ''' <summary>Closes the main window as the user does (FormClosing runs) and waits for the end.</summary>
