@@ -97,7 +97,7 @@ Public Class MapTests
                          Assert.Equal("3", frm.tbSetNarrow.Text)
                          ' 20 m: spur B (18 m) is rebuilt as a narrow link
                          frm.tbSetNarrow.Text = "20"
-                         Raise(frm.tbSetNarrow, "OnLostFocus", EventArgs.Empty)
+                         Raise(frm.mnuView_SetNarrow, "OnDropDownClosed", EventArgs.Empty)    ' as under Mono
                          Assert.Equal(20.0, Common.nTwy_Width_Narrow)
                          Assert.Equal(1, Common.listSurfaces.Where(Function(s) s.Type = Definitions.SurfaceType.TAXI_NARROW).Count)
                          frm.tbSetNarrow.Text = "3"

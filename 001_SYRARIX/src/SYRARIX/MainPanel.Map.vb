@@ -22,8 +22,6 @@ Partial Public Class MainPanel
         tmrZoom.Interval = 300
         AddHandler tmrZoom.Tick, AddressOf tmrZoom_Tick
 
-        ShowViewTicks()
-
     End Sub
 
     ''' <summary>
@@ -96,15 +94,17 @@ Partial Public Class MainPanel
         CreateBaseImage()
     End Sub
 
-    Private Sub tbSetNarrow_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbSetNarrow.LostFocus
+    ' Mono gives a text box in a menu no LostFocus: there the closing submenu applies the width
+    Private Sub tbSetNarrow_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbSetNarrow.LostFocus, mnuView_SetNarrow.DropDownClosed
 
         Dim nWidth As Double
 
         Try
             nWidth = Double.Parse(tbSetNarrow.Text)
         Catch ex As Exception
-            MsgBox("Must be a number")
+            ' The kept width goes back first: the message closes the menu, which comes here again
             tbSetNarrow.Text = nTwy_Width_Narrow.ToString
+            MsgBox("Must be a number")
             Exit Sub
         End Try
 

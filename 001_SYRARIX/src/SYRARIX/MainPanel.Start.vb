@@ -13,6 +13,7 @@ Partial Public Class MainPanel
         lbFileSelect.Visible = False
 
         InitializeSystem()
+        ShowViewTicks()    'the view and narrow width as read
         lblGroundElev_Units.Text = "   " & sUnits_Elev & "."
         If rectForm.Width > 0 And rectForm.Height > 0 Then Me.Bounds = rectForm
         ' the slew options as saved
