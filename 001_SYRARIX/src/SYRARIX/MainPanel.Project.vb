@@ -272,7 +272,7 @@ Partial Public Class MainPanel
     Private Sub ShowProject()
         sTitle = APP_NAME & " " & APP_VERSION
         If sProject_ID <> "" Then sTitle &= " - " & sProject_ID
-        If sTitle_Communications <> "" Then MakeTitle_Sim() Else Me.Text = sTitle
+        If Communications.sTitle_Communications <> "" Then MakeTitle_Sim() Else Me.Text = sTitle
 
         GetDataBounds()
         Init_DataView(True, False)
