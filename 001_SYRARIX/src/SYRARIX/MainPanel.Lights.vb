@@ -62,7 +62,7 @@ Partial Public Class MainPanel
         cmnuInsertLight.Visible = bLine
         cmnuEdit_RunwayEnd.Visible = bEnd
         cmnuEdit_PAPI_VASI.Visible = strip IsNot Nothing AndAlso IsPVStrip(strip)
-        cmnuEdit_Edge_CL.Visible = strip IsNot Nothing AndAlso (IsRwyStrip(strip) Or IsTwyStrip(strip))
+        cmnuEdit_Edge_CL.Visible = strip IsNot Nothing AndAlso IsEdgeCLStrip(strip)
         cmnuEdit_Approach.Visible = strip IsNot Nothing AndAlso IsAppStrip(strip) AndAlso Not bEnd
         cmnuEdit_LightBar.Visible = strip IsNot Nothing AndAlso IsBarStrip(strip)
 
@@ -444,7 +444,7 @@ Partial Public Class MainPanel
         plc.Spacing_Lights = GetNumericString_Dist(sSpacing)
         ' The point on the centre line abeam the cursor.
         Geography.CalcDistAndHeading(rwy.Posn_Ctr, posn, dist, hdg, True)
-        Geography.PositionFromDistAndHeading(rwy.Posn_Ctr, dist * Math.Cos((hdg - rwy.Heading) * Math.PI / 180.0), rwy.Heading, posnCL)
+        Geography.PositionFromDistAndHeading(rwy.Posn_Ctr, dist * Geography.MyCos(hdg - rwy.Heading), rwy.Heading, posnCL)
         For Each nSide As Double In {-90.0, 90.0}
             Dim p As Placement = plc.DeepCopy
             p.Hdg = rwy.Heading + nSide

@@ -43,7 +43,6 @@ Partial Public Class MainPanel
         sTitle = APP_NAME & " " & APP_VERSION
         If sProject_ID <> "" AndAlso GetProjectINI() Then sTitle &= " - " & sProject_ID
         Me.Text = sTitle
-        szLast = pbData.Size
         Init_DataView(True, False)
 
         OpenConnectionToSim()
@@ -84,8 +83,7 @@ Partial Public Class MainPanel
             If c.Bottom > pbData.Bottom Then c.Top += dy
         Next
         pbData.Size = New Size(pbData.Width + dx, pbData.Height + dy)
-        szLast = pbData.Size
-        If nInc_Lat <> 0 Then CalcScalingFactors(True) : DrawData() : DisplayArea()
+        If nInc_Lat <> 0 Then CalcScalingFactors(True) : DisplayArea()
     End Sub
 
     Private Sub Form_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
@@ -147,7 +145,7 @@ Partial Public Class MainPanel
         Dim nX As Integer = CInt((nLon - nLon_Orig) * nInc_Lon)
         Dim nY As Integer = CInt((nLat_Orig - nLat) * nInc_Lat)
         If nX = nSim_X And nY = nSim_Y And nHdg = nPrev_Hdg Then Exit Sub
-        nPrev_Lat = nLat : nPrev_Lon = nLon : nPrev_Hdg = nHdg
+        nPrev_Hdg = nHdg
         nSim_X = nX
         nSim_Y = nY
         If nInc_Lat <> 0 Then DrawData()
@@ -160,7 +158,6 @@ Partial Public Class MainPanel
     Friend Sub LostConnection()
         Communications.sTitle_Communications = "FlightSim not running"
         MakeTitle_Sim()
-        EnableControls_Sim()
         If nInc_Lat <> 0 Then DrawData()
     End Sub
 #End Region
