@@ -43,11 +43,11 @@ Module MakeModel_X
             iOffset = MakeFSXHeader(byMdl_Adjusted, mr.guid.ToString, mr.name, byBBOX, byRADI, byCRAS)
             iHeader = iOffset
             For Each by As Byte() In {byTEXT, byMATE, byINDE, byVERB, byTRAN, byAMAP, bySCEN, bySGAL, bySGVL, bySGJC, bySGBR, byVISL, byLODT, byANIB, byPLAL, byREFL, byATTO}
-                If by.Length >= 8 Then CopySection(by, byMdl_Adjusted, 0, iOffset)
+                CopySection(by, byMdl_Adjusted, 0, iOffset)    'an empty buffer adds nothing
             Next
             'update "MDLD" length; SHAM follows outside it, as MakeLight_Att_X writes it
             CopyBytes(BitConverter.GetBytes(iOffset - iHeader), byMdl_Adjusted, 0, iHeader - 4, 4)
-            If bySHAM.Length >= 8 Then CopySection(bySHAM, byMdl_Adjusted, 0, iOffset)
+            CopySection(bySHAM, byMdl_Adjusted, 0, iOffset)
             'update file length word
             CopyBytes(BitConverter.GetBytes(iOffset - 8), byMdl_Adjusted, 0, 4, 4)
         End If
@@ -107,9 +107,9 @@ Module MakeModel_X
         CopyBytes(BitConverter.GetBytes(0), byMdl, 0, iOffset, 4 - (sName.Length Mod 4))
         CopyBytes(BitConverter.GetBytes(iOffset - iName), byMdl, 0, iName - 4, 4)
 
-        If byRADI.Length >= 8 Then CopySection(byRADI, byMdl, 0, iOffset)
-        If byBBOX.Length >= 8 Then CopySection(byBBOX, byMdl, 0, iOffset)
-        If byCRAS.Length >= 8 Then CopySection(byCRAS, byMdl, 0, iOffset)
+        CopySection(byRADI, byMdl, 0, iOffset)
+        CopySection(byBBOX, byMdl, 0, iOffset)
+        CopySection(byCRAS, byMdl, 0, iOffset)
 
         CopyBytes(GetBytesFromString_ASCII("MDLD"), byMdl, 0, iOffset, 4)
         Return iOffset + 4
@@ -129,6 +129,7 @@ Module MakeModel_X
         Dim iIndex As Integer
         Dim iTRAN As Integer, iAMAP As Integer, iSCEN As Integer, iREFL As Integer
         Dim iTRAN_Src As Integer, iSCEN_Rec As Integer, iOffset As Integer
+        Dim nSCEN_First As Integer    'index of the first scene added
         Dim nSibling As Integer, nParent As Integer
         Dim sName As String
 
@@ -189,6 +190,7 @@ Module MakeModel_X
 
         iAMAP = SectionLength(byAMAP, 0)
         iSCEN = SectionLength(bySCEN, 0)
+        nSCEN_First = (iSCEN - 8) \ 8
         For iIndex = 1 To listAttPt.Count - 1
             ' New matrix: copy of the attach matrix with this point's x.
             iOffset = iTRAN_Src
@@ -206,7 +208,7 @@ Module MakeModel_X
             End If
             CopyBytes(BitConverter.GetBytes(CShort(iAMAP - 16)), bySCEN, 0, iSCEN + 4, 2)
             CopyBytes(BitConverter.GetBytes(CShort(nParent)), bySCEN, 0, iSCEN + 6, 2)
-            If iIndex = 1 Then CopyBytes(BitConverter.GetBytes(CShort((iSCEN - 8) \ 8)), bySCEN, 0, iSCEN_Rec + 2, 2)
+            If iIndex = 1 Then CopyBytes(BitConverter.GetBytes(CShort(nSCEN_First)), bySCEN, 0, iSCEN_Rec + 2, 2)
             iSCEN += 8
         Next
         CopyBytes(BitConverter.GetBytes(iTRAN - 8), byTRAN, 0, 4, 4)
@@ -226,11 +228,7 @@ Module MakeModel_X
             Else
                 sName = "attachpt_Head_" & (iIndex - nPosts + 1).ToString
             End If
-            If iIndex = 0 Then
-                iSCEN_Rec = nSCEN_AttPt
-            Else
-                iSCEN_Rec = (SectionLength(bySCEN, 0) - 8) \ 8 - (listAttPt.Count - iIndex)
-            End If
+            iSCEN_Rec = If(iIndex = 0, nSCEN_AttPt, nSCEN_First + iIndex - 1)
             CopyBytes(GetBytesFromString_ASCII("REFP"), byREFL, 0, iREFL, 4)
             CopyBytes(BitConverter.GetBytes(8 + sName.Length + 1), byREFL, 0, iREFL, 4)
             CopyBytes(BitConverter.GetBytes(iSCEN_Rec), byREFL, 0, iREFL, 4)
@@ -245,11 +243,12 @@ Module MakeModel_X
     Private Sub SetSupportBarLength(ByVal lenBar As Single)
         Dim iBuffer As Integer = 8
         Dim iEnd As Integer
+        Dim iVERB_End As Integer = SectionEnd(byVERB, 0)    'only x values change, not the length
         Dim fValue As Single = (lenBar / 2) + BAR_EXTENSION
 
         ' Every vertex x of each VERT buffer in VERB is set to plus or minus the half bar length,
         ' sign kept, as the FS9 build does with its single buffer.
-        Do While iBuffer < SectionEnd(byVERB, 0)
+        Do While iBuffer < iVERB_End
             If GetStringFromBytes(byVERB, iBuffer, 4).Equals("VERT") Then
                 iEnd = SectionEnd(byVERB, iBuffer)
                 For iOffset As Integer = iBuffer + 8 To iEnd - 31 Step 32
