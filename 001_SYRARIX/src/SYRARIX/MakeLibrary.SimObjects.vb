@@ -14,6 +14,8 @@ Partial Public Class MakeLibrary
         Dim fSlope As Single
         Dim nFreq As Integer
         Dim nSeqNum As Integer
+        Dim sHdg As String = ((mr.p.Hdg + 360.0) Mod 360.0).ToString("0.###", ci)
+        Dim nSeed As Integer = (mr.strip.Flags And StripFlag.IND_STROBE_SEED_MASK) >> StripFlag.IND_STROBE_SEED_SHIFT
 
         If mr.light.TypeNdx > 0 And mr.light.TypeNdx < aModelType.Count Then sType = aModelType(mr.light.TypeNdx)
 
@@ -21,12 +23,12 @@ Partial Public Class MakeLibrary
                "      <Runway ID=""" & GetRunwayID_SO(mr.strip) & """ Use=""" & GetUse_SO(mr.strip) & """/>" & vbCrLf & _
                "      <Placement Lat=""" & mr.p.Posn.Lat.ToString("G", ci) & """ Lon=""" & mr.p.Posn.Lon.ToString("G", ci) & _
                """ Alt=""" & mr.p.Elev.ToString("0.00", ci) & "M"" AGL=""" & ((mr.p.Flags And 8192) <> 0).ToString & _
-               """ Hdg=""" & ((mr.p.Hdg + 360.0) Mod 360.0).ToString("0.###", ci) & """/>" & vbCrLf & _
+               """ Hdg=""" & sHdg & """/>" & vbCrLf & _
                "      <Model SimTitle=""" & sProject_ID & "_" & mr.name & """ Type=""" & sType & """>" & vbCrLf
         nID_SO += 1
 
         ' An omni light has no horizontal limit (Spread_H 0 is read as none).
-        sXML &= "          <ConditionalVisibility Heading=""" & ((mr.p.Hdg + 360.0) Mod 360.0).ToString("0.###", ci) & _
+        sXML &= "          <ConditionalVisibility Heading=""" & sHdg & _
                 """ Spread_H=""" & If(mr.light.Omni, 0, mr.light.Spread_H).ToString & """ Spread_V=""" & mr.light.Spread_V.ToString & _
                 """ AlwaysOn=""" & ((mr.strip.Flags And StripFlag.ON24HRS) <> 0).ToString & _
                 """ PCL=""" & (bPCL And (mr.strip.Flags And StripFlag.ON4PCL) <> 0).ToString & """/>" & vbCrLf
@@ -43,12 +45,12 @@ Partial Public Class MakeLibrary
                 ' Strobes take their place in the strip's sequence (0 to 23, after the seed);
                 ' beacons and flashing obstruction lights their period and on time in
                 ' milliseconds.
-                nSeqNum = (mr.strip.Placements.IndexOf(mr.p) + ((mr.strip.Flags And StripFlag.IND_STROBE_SEED_MASK) >> StripFlag.IND_STROBE_SEED_SHIFT)) Mod 24
+                nSeqNum = (mr.strip.Placements.IndexOf(mr.p) + nSeed) Mod 24
                 If nSeqNum < 0 Then nSeqNum = 0
                 nFreq = (mr.strip.Flags And StripFlag.IND_STROBE_FREQ_MASK) >> StripFlag.IND_STROBE_FREQ_SHIFT
                 sXML &= "          <Flash Duration_Seq=""" & SecondsToMs(mr.strip.Period) & """ Duration_Flash=""" & SecondsToMs(mr.strip.OnFor) & _
                         """ Flashes=""" & mr.strip.Placements.Count.ToString & """ SeqNum=""" & nSeqNum.ToString & _
-                        """ Seed=""" & ((mr.strip.Flags And StripFlag.IND_STROBE_SEED_MASK) >> StripFlag.IND_STROBE_SEED_SHIFT).ToString & _
+                        """ Seed=""" & nSeed.ToString & _
                         """ Beacon_Strobes=""" & If(mr.light.TypeNdx = 10 And (mr.strip.Flags And StripFlag.IND_STROBE) <> 0, nFreq, 0).ToString & """/>" & vbCrLf
         End Select
 
@@ -70,9 +72,7 @@ Partial Public Class MakeLibrary
     ''' other strips.
     ''' </summary>
     Private Function GetRunwayID_SO(ByRef strip As Strip) As String
-        If (strip.Type >= StripType.RWY_LO And strip.Type <= StripType.RWY_HI) Or _
-           (strip.Type >= StripType.APP_LO And strip.Type <= StripType.APP_HI) Or _
-           strip.Type = StripType.PV Or (strip.Type >= StripType.BAR_LO And strip.Type <= StripType.BAR_HI) Then
+        If IsRwyStrip(strip) Or IsAppStrip(strip) Or IsPVStrip(strip) Or IsBarStrip(strip) Then
             Return strip.SurfaceRef
         Else
             Return ""
