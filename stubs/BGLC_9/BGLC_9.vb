@@ -27,6 +27,7 @@ Module BGLC_9
         "TIME_ZONE_OFS", "COM1_FREQ", "NAV1_FREQ", "NAV2_FREQ", "ADF1_FREQ", "XPNDR_CODE", "BGL_LIGHT_TYPE_SMALL_HALO"}
     Private labels As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
     Private symbols As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    Private defined As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)    'labels and symbols met in pass 2
     Private errors As New List(Of String)
     Private nLine As Integer
     Private sFile As String = ""
@@ -69,13 +70,20 @@ Module BGLC_9
         Dim parts As String() = sLine.Split(New Char() {" "c, vbTab(0)}, 2, StringSplitOptions.RemoveEmptyEntries)
         Dim sRest As String = If(parts.Length > 1, parts(1).Trim, "")
         If sRest.StartsWith("label ", StringComparison.OrdinalIgnoreCase) Then
+            ' a doubled name is reported in pass 2, whose errors are the ones kept
             If pass = 1 Then
-                If labels.ContainsKey(parts(0)) Then Fail("label '" & parts(0) & "' defined twice") Else labels.Add(parts(0), CInt(out.Position))
+                If Not labels.ContainsKey(parts(0)) Then labels.Add(parts(0), CInt(out.Position))
+            ElseIf Not defined.Add(parts(0)) Then
+                Fail("label '" & parts(0) & "' defined twice")
             End If
             Return
         End If
         If sRest.StartsWith("EQU ", StringComparison.OrdinalIgnoreCase) Then
-            If pass = 1 Then symbols(parts(0)) = sRest.Substring(4).Trim
+            If pass = 1 Then
+                symbols(parts(0)) = sRest.Substring(4).Trim
+            ElseIf Not defined.Add(parts(0)) Then
+                Fail("symbol '" & parts(0) & "' defined twice")
+            End If
             Return
         End If
         Dim args As List(Of String) = SplitArgs(sRest)
