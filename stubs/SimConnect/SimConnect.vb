@@ -59,6 +59,7 @@ Namespace LockheedMartin.Prepar3D.SimConnect
         Private ReadOnly hWnd As IntPtr
         Private ReadOnly iMsg As Integer
         Private ReadOnly oLock As New Object
+        Private Shared ReadOnly miWndProc As MethodInfo = GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
         Private ReadOnly queueReplies As New Queue(Of Action)
         Private ReadOnly dictDefs As New Dictionary(Of UInteger, List(Of Datum))
         Private ReadOnly dictStructs As New Dictionary(Of UInteger, Type)
@@ -93,7 +94,7 @@ Namespace LockheedMartin.Prepar3D.SimConnect
             End SyncLock
             Dim ctl As Control = Control.FromHandle(hWnd)
             If ctl IsNot Nothing Then ctl.BeginInvoke(New Action(
-                Sub() GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, New Object() {Message.Create(hWnd, iMsg, IntPtr.Zero, IntPtr.Zero)})))
+                Sub() miWndProc.Invoke(ctl, New Object() {Message.Create(hWnd, iMsg, IntPtr.Zero, IntPtr.Zero)})))
         End Sub
 
         ''' <summary>Raises the event of the oldest waiting reply.</summary>
@@ -325,8 +326,9 @@ Namespace LockheedMartin.Prepar3D.SimConnect
             Dim nRequest As UInteger = Id(RequestID)
             Dim rg(CInt(dwGridWidth * dwGridHeight) - 1) As Object
             SyncLock oLock
+                Dim fAlt As Double = SimState.GetNumber("Ground Altitude") / 0.3048
                 For i As Integer = 0 To rg.Length - 1
-                    rg(i) = New SIMCONNECT_DATA_GROUND_INFO With {.fAlt = SimState.GetNumber("Ground Altitude") / 0.3048}
+                    rg(i) = New SIMCONNECT_DATA_GROUND_INFO With {.fAlt = fAlt}
                 Next
             End SyncLock
             Post(Sub() RaiseEvent OnRecvGroundInfo(Me, New SIMCONNECT_RECV_GROUND_INFO With {.dwRequestID = nRequest, .rgData = rg}))
