@@ -369,14 +369,18 @@ Partial Public Class MainPanel
         strip.Flags = (strip.Flags And Not StripFlag.INTENSITY_MASK) Or (plc.Flags And StripFlag.INTENSITY_MASK)
         strip.Spacing_Lights = sSpacing
         For Each p As Placement In strip.Placements
-            p.ModelIndex = plc.ModelIndex
-            p.Flags = (p.Flags And Not (PlacementFlag.INTENSITY_MASK Or PlacementFlag.OMNI)) Or (plc.Flags And (PlacementFlag.INTENSITY_MASK Or PlacementFlag.OMNI))
-            p.ColorIndex = New List(Of Integer)(plc.ColorIndex)
+            TakeLook(p, plc)
         Next
         FillLine(strip, GetNumericString_Dist(sSpacing))
         MakePoints_Strip(strip)
         listStrips(iStrip) = strip
         RecordUndo(snap)
+    End Sub
+    ' p takes the model, intensity, omni setting and colours of plc
+    Private Sub TakeLook(p As Placement, plc As Placement)
+        p.ModelIndex = plc.ModelIndex
+        p.Flags = (p.Flags And Not (PlacementFlag.INTENSITY_MASK Or PlacementFlag.OMNI)) Or (plc.Flags And (PlacementFlag.INTENSITY_MASK Or PlacementFlag.OMNI))
+        p.ColorIndex = New List(Of Integer)(plc.ColorIndex)
     End Sub
     Private Sub cmnuEdit_Light_Click(sender As Object, e As EventArgs) Handles cmnuEdit_Light.Click
 
@@ -399,12 +403,8 @@ Partial Public Class MainPanel
             For i As Integer = 0 To strip.Placements.Count - 1
                 Dim p As Placement = strip.Placements(i)
                 If list.Exists(Function(kv) kv.Value Is p) Then
-                    With stripEdited.Placements(i)
-                        .ModelIndex = plc.ModelIndex
-                        .Flags = (.Flags And Not (PlacementFlag.INTENSITY_MASK Or PlacementFlag.OMNI)) Or (plc.Flags And (PlacementFlag.INTENSITY_MASK Or PlacementFlag.OMNI))
-                        .ColorIndex = New List(Of Integer)(plc.ColorIndex)
-                        .Hdg = plc.Hdg
-                    End With
+                    TakeLook(stripEdited.Placements(i), plc)
+                    stripEdited.Placements(i).Hdg = plc.Hdg
                 End If
             Next
             If stripEdited.Type = StripType.LIGHT Then stripEdited.ModelName = listLights(plc.ModelIndex).Name
