@@ -243,6 +243,8 @@ Module Control
                             End If
                             ' True becomes 1 here, unlike the -1 sent for Omni.
                             Value = CInt(bOnOff) And 1
+                        Else
+                            Value = 0
                         End If
                     End If
                     If Value <> listSimObjects(s).LastValue Then

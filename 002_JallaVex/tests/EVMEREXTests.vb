@@ -101,10 +101,12 @@ Public Class EVMEREXTests
 
     <Fact>
     Public Sub Control_FollowsNightDayAndPCL()
+        WriteAirport("BCN", "40.0", "", "<SimObject><Model SimTitle=""Tower"" Type=""BEACON""><ConditionalVisibility AlwaysOn=""True""/></Model></SimObject>" &
+                String.Format(SO_XML, "09", "edge", "40.0", "0F", "False", "Beacon", "BEACON"))    'Tower, always on, is handled first
         Start()
-        Assert.True(Pump(Function() Light("Edge", "09").LastValue = -1))       'Night, airport open
+        Assert.True(Pump(Function() Light("Edge", "09").LastValue = -1 AndAlso Light("Beacon", "09").LastValue = 1))   'Night, airport open
         SetState("Time of Day", "1")
-        Assert.True(Pump(Function() Light("Edge", "09").LastValue = 0))        'Day: PCL lights off
+        Assert.True(Pump(Function() Light("Edge", "09").LastValue = 0 AndAlso Light("Beacon", "09").LastValue = 0))    'Day: PCL lights and beacon off
         SetState("COM Active Frequency:1", "122.80")
         SetState("COM Transmit:1", "1")
         Assert.True(Pump(Function() Light("Edge", "09").LastValue = -1))       'Clicked on the tuned frequency
