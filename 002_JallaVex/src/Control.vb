@@ -322,7 +322,7 @@ Module Control
         Dim iResult As Integer = 0
         Dim dLat As Double = nEyepoint_Lat - simobject.Lat
 
-        dLon = nEyepoint_Lon - simobject.Lon
+        dLon = (nEyepoint_Lon - simobject.Lon) * nCos_Eyepoint_Lat
         dAlt = nEyepoint_Alt_F - simobject.Alt_F
         distance = Math.Sqrt(dLat * dLat + dLon * dLon) * 20890067.59995093
         ' Zero distance returns off instead of dividing by zero.

@@ -113,6 +113,16 @@ Public Class EVMEREXTests
     End Sub
 
     <Fact>
+    Public Sub Control_PAPIShowsEachUnitsSlope_EastAt51N()
+        Const PAPI_XML As String = "<SimObject><Runway ID=""27""/><Placement Lat=""51.0"" Lon=""-75.0"" Alt=""0F""/><Model SimTitle=""{0}"" Type=""PAPI_VASI""><PAPI_VASI Slope=""{1}""/></Model></SimObject>"
+        WriteAirport("PAP", "51.0", "<OperatingHours Opens=""360"" Closes=""1320""/>", String.Format(PAPI_XML, "Low", "2.5") & String.Format(PAPI_XML, "High", "3.5"))
+        SetState("Active Eyepoint LLA", "51.0,-74.99,120")                     '2294 ft east, 120 ft up: 3 degrees
+        panel = New MainPanel
+        panel.Show()
+        Assert.True(Pump(Function() Light("Low", "27").LastValue = 1 AndAlso Light("High", "27").LastValue = 2))   'Above 2.5, below 3.5
+    End Sub
+
+    <Fact>
     Public Sub ControlXml_SwitchesOneRunwayOff()
         Start()
         File.WriteAllText(sControl, "<Control><Airport name=""KTST""><Runway id=""09""><Lights edge=""OFF""/></Runway></Airport></Control>")
