@@ -31,9 +31,9 @@ Partial Public Class MainPanel
 
         bStarted = False
 
-        OpenConnection()
         GetSimObjects()
         GetLightChanges()
+        OpenConnection()
 
     End Sub
 
