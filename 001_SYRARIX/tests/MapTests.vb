@@ -100,6 +100,11 @@ Public Class MapTests
                          Raise(frm.mnuView_SetNarrow, "OnDropDownClosed", EventArgs.Empty)    ' as under Mono
                          Assert.Equal(20.0, Common.nTwy_Width_Narrow)
                          Assert.Equal(1, Common.listSurfaces.Where(Function(s) s.Type = Definitions.SurfaceType.TAXI_NARROW).Count)
+                         ' drawn from its corners, at the path width, with Links - Narrow on
+                         DisplayData.Zoom(True, 3, False)
+                         frm.mnuView_Links_Narrow.PerformClick()
+                         Dim pt As Point = Px(47.5, -122.29615)
+                         Assert.Equal(DisplayData.colorSurface.ToArgb, CType(frm.pbData.BackgroundImage, Bitmap).GetPixel(pt.X, pt.Y).ToArgb)
                          frm.tbSetNarrow.Text = "3"
                          Raise(frm.tbSetNarrow, "OnLostFocus", EventArgs.Empty)
                          Assert.Equal(0, Common.listSurfaces.Where(Function(s) s.Type = Definitions.SurfaceType.TAXI_NARROW).Count)

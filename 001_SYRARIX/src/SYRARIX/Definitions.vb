@@ -139,7 +139,7 @@ Namespace SYRARIX
       blank = TAXI_BLANK
       TxyCL = TAXIPATH
       TxyEdge = PARKINGPATH
-      hold = PARKINGPATH
+      hold = TAXI_NARROW
       park = PARKINGPATH
       veh = VEHICLE_PATH
       UNKNOWN = NONE
