@@ -172,6 +172,20 @@ Public Class MapTests
     End Sub
 
     <Fact>
+    Public Sub Resize_MapTakesTheChange_SameSizeSameLayout()
+        Dim frm As MainPanel = TestEnv.MainPanel()
+        TestEnv.OnUI(Sub()
+                         ' right and bottom edges: the displayed area's text (and width) follows the view
+                         Dim layout As Func(Of Point()) = Function() frm.Controls.Cast(Of Control).Select(Function(c) New Point(c.Right, c.Bottom)).ToArray
+                         Dim sz As Size = frm.Size, before As Point() = layout()
+                         frm.Size = New Size(sz.Width - 102, sz.Height - 73)
+                         Assert.True(frm.lblDisplayedArea.Right < frm.btnUndo.Left)
+                         frm.Size = sz
+                         Assert.Equal(before, layout())
+                     End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ScrollBar_PansTheMap()
         Dim frm As MainPanel = LoadAirport()
         TestEnv.OnUI(Sub()

@@ -77,10 +77,14 @@ Partial Public Class MainPanel
         Dim dx As Integer = ClientSize.Width - MAP_MARGIN_RIGHT - pbData.Right
         Dim dy As Integer = ClientSize.Height - MAP_MARGIN_BOTTOM - pbData.Bottom
         If dx = 0 And dy = 0 Or pbData.Width + dx < 100 Or pbData.Height + dy < 100 Then Exit Sub
+        ' which controls move is taken once, from the layout as designed, so a size always gives the same layout;
+        ' the displayed area keeps its right edge (DisplayArea), so it moves with the map's right edge
+        Static ctlsRight() As Control = Controls.Cast(Of Control).Where(Function(c) c.Left >= pbData.Right Or c Is lblDisplayedArea).ToArray
+        Static ctlsBelow() As Control = Controls.Cast(Of Control).Where(Function(c) c.Bottom > pbData.Bottom).ToArray
         For Each c As Control In Controls
             If c Is pbData Or c Is mnu Then Continue For
-            If c.Left >= pbData.Right Then c.Left += dx
-            If c.Bottom > pbData.Bottom Then c.Top += dy
+            If ctlsRight.Contains(c) Then c.Left += dx
+            If ctlsBelow.Contains(c) Then c.Top += dy
         Next
         pbData.Size = New Size(pbData.Width + dx, pbData.Height + dy)
         If nInc_Lat <> 0 Then CalcScalingFactors(True) : DisplayArea()
