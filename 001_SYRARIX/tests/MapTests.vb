@@ -162,6 +162,7 @@ Public Class MapTests
                          Assert.Contains(Geography.FormatPos(DisplayData.nLat_Orig - 200 / DisplayData.nInc_Lat, Common.sUnits_Posn, True), frm.lblCursor.Text)
                          Raise(frm.pbData, "OnMouseDown", Mouse(300, 200))
                          Raise(frm.pbData, "OnMouseMove", Mouse(302, 202))      ' within the breakout: a click
+                         Raise(frm.pbData, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 200, 250, 0))  ' no button held (a message box took the mouse-up): no pan
                          Assert.Equal(nLon, DisplayData.nLon_Ctr)
                          Raise(frm.pbData, "OnMouseMove", Mouse(200, 250))
                          Raise(frm.pbData, "OnMouseUp", Mouse(200, 250))

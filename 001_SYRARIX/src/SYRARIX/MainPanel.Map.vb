@@ -172,7 +172,8 @@ Partial Public Class MainPanel
         nMouse_Lat = nLat_Orig - e.Y / nInc_Lat
         nMouse_Lon = nLon_Orig + e.X / nInc_Lon
 
-        If bMouseDown Then
+        ' a message box that took the mouse-up leaves bMouseDown set with no button held
+        If bMouseDown And e.Button = MouseButtons.Left Then
             ' a move beyond the breakout distance turns the click into a drag
             If Not bDrag AndAlso Not bSelectBox AndAlso
                (Math.Abs(e.X - nMouse_X) > nMouseBreakout OrElse Math.Abs(e.Y - nMouse_Y) > nMouseBreakout) Then
