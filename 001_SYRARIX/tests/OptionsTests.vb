@@ -32,6 +32,7 @@ Public Class OptionsTests
                              pref.rbDist_M.Checked = True : pref.rbElev_M.Checked = True : pref.rbPosn_DM.Checked = True
                              pref.btnGo.PerformClick()
                              Assert.EndsWith(" M", frm.lblDisplayedArea.Text)
+                             Assert.Equal("   M.", frm.lblGroundElev_Units.Text)
                              Assert.Matches("Cursor Pos'n: [NS]\d+ \d\d\.\d{6}  [EW]\d+ \d\d\.\d{6}", frm.lblCursor.Text)
                              ' closing writes the ini, the next start reads it
                              Initialization.SaveSystemINI()

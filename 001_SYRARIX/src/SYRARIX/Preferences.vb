@@ -24,6 +24,7 @@ Public Class Preferences
         If bRedisplay Then
             My.Forms.MainPanel.DisplayArea()
             My.Forms.MainPanel.CursorPos()
+            My.Forms.MainPanel.lblGroundElev_Units.Text = "   " & sUnits_Elev & "."
         End If
     End Sub
 
