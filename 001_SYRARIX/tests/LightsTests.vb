@@ -119,6 +119,13 @@ Public Class LightsTests
                                                                              End Sub)
                          Assert.Equal({StripType.RWY_EDGE_LEFT, StripType.RWY_EDGE_RIGHT, StripType.RWY_CTRLINE}, Types())
                          Assert.All(listStrips, Sub(s) Assert.True(s.Placements.Count > 10 And s.SurfaceRef = listSurfaces(Runway()).Name))
+                         ' the centre line runs end to end at one spacing, across the centre too
+                         Dim cl As List(Of Placement) = listStrips.Single(Function(s) s.Type = StripType.RWY_CTRLINE).Placements, dist, hdg, dist0 As Double
+                         Geography.CalcDistAndHeading(cl(0).Posn, cl(1).Posn, dist0, hdg, True)
+                         For i As Integer = 2 To cl.Count - 1
+                             Geography.CalcDistAndHeading(cl(i - 1).Posn, cl(i).Posn, dist, hdg, True)
+                             Assert.Equal(dist0, dist, 1)
+                         Next
                          Dim first As List(Of Strip) = listStrips.ToList
 
                          Capture(Runway(), -1, -1)

@@ -603,7 +603,7 @@ AGAIN:
             bPrimary = False
             placement.Hdg = rwy.Heading + 180.0#
             lightLength_Overrun = rwy.Overrun_Length_Sec
-            dxL = spacing - dxL_Start
+            dxL = -spacing - dxL_Start
             GoTo AGAIN
         End If
     End Sub
