@@ -159,12 +159,15 @@ Public Class LightsTests
     <Fact>
     Public Sub ApproachAndPapiForms_PlaceForTheEnd_DeleteTakesThem_UndoBringsBack()
         TestEnv.OnUI(Sub()
-                         Capture(Runway(), -1, -1)
-                         ClickWithDialog(Of PlaceAppLights)(frm.cmnuApproach, Sub(d)
-                                                                                  d.rbEnd_Pri.Checked = True
-                                                                                  d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("ODALS")
-                                                                                  d.btnGo.PerformClick()
-                                                                              End Sub)
+                         Dim placeApproach As Action(Of String) = Sub(sConfig)
+                                                                      Capture(Runway(), -1, -1)
+                                                                      ClickWithDialog(Of PlaceAppLights)(frm.cmnuApproach, Sub(d)
+                                                                                                                               d.rbEnd_Pri.Checked = True
+                                                                                                                               d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf(sConfig)
+                                                                                                                               d.btnGo.PerformClick()
+                                                                                                                           End Sub)
+                                                                  End Sub
+                         placeApproach("ODALS")
                          Dim strobes As Strip = Assert.Single(listStrips)
                          Assert.Equal(StripType.APP_STROBES, CType(strobes.Type, StripType))
                          Assert.Equal(5, strobes.Placements.Count)
@@ -187,6 +190,16 @@ Public Class LightsTests
                          frm.btnUndo.PerformClick()
                          frm.btnUndo.PerformClick()
                          Assert.Same(strobes, listStrips(0))
+
+                         ' a threshold bar with its centre light: the runway end's edit with no change gives the same bar
+                         placeApproach("ALSF2")
+                         Dim bar As Strip = listStrips.Single(Function(s) s.Type = StripType.APP_THRESHOLD)
+                         Assert.Equal(1, bar.Placements.Count Mod 2)
+                         Capture(-1, listStrips.IndexOf(bar), 0)
+                         ClickWithDialog(Of PlaceAppLights)(frm.cmnuEdit_RunwayEnd, Sub(d) d.btnGo.PerformClick())
+                         Dim bar2 As Strip = listStrips.Single(Function(s) s.Type = StripType.APP_THRESHOLD)
+                         Assert.NotSame(bar, bar2)
+                         Assert.Equal({bar.Length, bar.Placements.Count.ToString}, {bar2.Length, bar2.Placements.Count.ToString})
                      End Sub)
     End Sub
 

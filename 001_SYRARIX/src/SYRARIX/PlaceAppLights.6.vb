@@ -136,12 +136,21 @@ Partial Public Class PlaceAppLights
             ' to the other.
             distLimit += rwy.Width + distLimit ' start in from each side of runway CL to clear the runway
 
+            ' This takes the nearest whole count of lights spanning distLimit. For example, 65
+            ' with a spacing of 3 gives 68 / 3 = 22.67, so 23 lights.
+            nLights = ((((distLimit + lightSpacing) / lightSpacing)))
+
+            ' adjust the length to fit lights
+            ' (taken before the center light widens the line: an edit reads the extension back from it)
+            newStrip.Length = (distLimit / k2M_Dist).ToString(sFormat_Dist) ' reset length in case lights don't completely fit in distLimit
+
             ' add center light option
             If chkThreshold_Cntr.Checked Then
                 newStrip.Flags = newStrip.Flags Or 65536
                 If nLights Mod 2 = 0 Then
                     ' make the light line wider if the center light is specified as well
                     distLimit += lightSpacing
+                    nLights += 1
                 End If
             End If
 
@@ -151,12 +160,6 @@ Partial Public Class PlaceAppLights
             End If
 
 
-            ' This takes the nearest whole count of lights spanning distLimit. For example, 65
-            ' with a spacing of 3 gives 68 / 3 = 22.67, so 23 lights.
-            nLights = ((((distLimit + lightSpacing) / lightSpacing)))
-
-            ' adjust the length to fit lights
-            newStrip.Length = (distLimit / k2M_Dist).ToString(sFormat_Dist) ' reset length in case lights don't completely fit in distLimit
             newStrip.Qty_Lights = nLights
 
             place.ModelIndex = GetModelIndex(newStrip.ModelName)
