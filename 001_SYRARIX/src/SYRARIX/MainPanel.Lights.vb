@@ -388,7 +388,7 @@ Partial Public Class MainPanel
         If list.Count = 0 Then Exit Sub
         Dim plc As Placement = AskPlacement(list(0).Value)
         If plc Is Nothing Then Exit Sub
-        Dim sHdg As String = AskNumber("Heading (deg True)", list(0).Value.Hdg.ToString(FORMAT_HDG))
+        Dim sHdg As String = AskNumber("Heading (deg True)", list(0).Value.Hdg.ToString(FORMAT_HDG), True)
         If sHdg <> "" Then plc.Hdg = GetNumericString(sHdg) : EditLights(list, plc)
     End Sub
     ''' <summary>
@@ -506,15 +506,16 @@ Partial Public Class MainPanel
         Return plc
     End Function
     ''' <summary>
-    ''' "" when cancelled; a value that is not a number above zero is refused and asked again.
+    ''' "" when cancelled; a value that is not a number above zero (with bZero: zero or more, as for a
+    ''' heading) is refused and asked again.
     ''' </summary>
-    Private Function AskNumber(sPrompt As String, sDefault As String) As String
+    Private Function AskNumber(sPrompt As String, sDefault As String, Optional bZero As Boolean = False) As String
         Dim f As Single
 
         Do
             sDefault = InputBox(sPrompt, "", sDefault)
-            If sDefault = "" OrElse (Single.TryParse(sDefault, f) AndAlso f > 0) Then Return sDefault
-            MsgBox("Please enter a number above zero.")
+            If sDefault = "" OrElse (Single.TryParse(sDefault, f) AndAlso (f > 0 Or bZero And f = 0)) Then Return sDefault
+            MsgBox("Please enter a number " & If(bZero, "of zero or more.", "above zero."))
         Loop
     End Function
 
