@@ -204,6 +204,27 @@ Public Class LightsTests
     End Sub
 
     <Fact>
+    Public Sub LinkLightingForm_SetsTheLinksLights_UndoTakesBothBack()
+        TestEnv.OnUI(Sub()
+                         Dim iTwy As Integer = Taxiway()
+                         Dim link As TwyLink = listTwyLinks(listSurfaces(iTwy).Segments(0).Index)
+                         Dim nFlags As Integer = link.Flags
+                         listSurfaces(iTwy).Segments(0).Flags = listSurfaces(iTwy).Segments(0).Flags Or SegmentFlag.Selected    ' clicked on the map
+                         Capture(iTwy, -1, -1)
+                         ClickWithDialog(Of EditLinkLights)(frm.cmnuEditLinkLighting, Sub(d)
+                                                                                         d.chkLights_C.Checked = Not d.chkLights_C.Checked
+                                                                                         d.btnGo.PerformClick()
+                                                                                     End Sub)
+                         Assert.NotEqual(nFlags, link.Flags)
+                         frm.btnUndo.PerformClick()
+                         Assert.Equal(nFlags, link.Flags)
+                         Assert.Empty(listStrips)
+                         frm.btnRedo.PerformClick()
+                         Assert.NotEqual(nFlags, link.Flags)
+                     End Sub)
+    End Sub
+
+    <Fact>
     Public Sub LightBars_OnePerSideAcrossTheRunway()
         TestEnv.OnUI(Sub()
                          Dim rwy As Runway = GetRunway(listSurfaces(Runway()).Name)

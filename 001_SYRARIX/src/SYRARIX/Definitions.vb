@@ -1319,6 +1319,8 @@ Namespace SYRARIX
       Public Index As Integer
       Friend Strip_New As Strip
       Friend Strip_Old As Strip
+      Friend Link As TwyLink        'a link whose light flags the step changed; LinkFlags holds those it had on the other side of the step
+      Friend LinkFlags As Integer
 
     End Class
 

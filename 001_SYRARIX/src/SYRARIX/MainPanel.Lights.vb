@@ -172,11 +172,12 @@ Partial Public Class MainPanel
         If iSegment_Context >= 0 AndAlso Not listSurfaces(iSurface_Selected).Segments.Exists(Function(sg) (sg.Flags And SegmentFlag.Selected) <> 0) Then
             listSurfaces(iSurface_Selected).Segments(iSegment_Context).Flags = listSurfaces(iSurface_Selected).Segments(iSegment_Context).Flags Or SegmentFlag.Selected
         End If
+        Dim links As List(Of UndoRedo) = listSurfaces(iSurface_Selected).Segments.ConvertAll(Function(sg) New UndoRedo(0, Nothing, Nothing) With {.Link = listTwyLinks(sg.Index), .LinkFlags = listTwyLinks(sg.Index).Flags})
         Dim frm As New EditLinkLights
         If frm.Open() Then
             Dim snap As New List(Of Strip)(listStrips)
             GetTwyLights(listStrips, iSurface_Selected)
-            RecordUndo(snap)
+            RecordUndo(snap, links.FindAll(Function(u) ((u.Link.Flags Xor u.LinkFlags) And LinkFlag.Lights_Mask) <> 0))
         End If
         frm.Dispose()
     End Sub
@@ -581,12 +582,14 @@ Partial Public Class MainPanel
     '==========================================================================================================
     ''' <summary>
     ''' One step is the strips taken out of listStrips (Strip_Old, at their index before) and put in
-    ''' (Strip_New, at their index after), closed by an entry with Index -1. At most UNDO_MAX steps
+    ''' (Strip_New, at their index after), and the links whose light flags it changed (Link, with
+    ''' LinkFlags as before), closed by an entry with Index -1. At most UNDO_MAX steps
     ''' are kept; a new step clears Redo.
     ''' </summary>
-    Friend Sub RecordUndo(snap As List(Of Strip))
+    Friend Sub RecordUndo(snap As List(Of Strip), Optional links As List(Of UndoRedo) = Nothing)
         Dim nEntries As Integer = listUndo.Count
 
+        If links IsNot Nothing Then listUndo.AddRange(links)
         For i As Integer = 0 To snap.Count - 1
             If Not listStrips.Contains(snap(i)) Then listUndo.Add(New UndoRedo(i, Nothing, snap(i)))
         Next
@@ -614,7 +617,8 @@ Partial Public Class MainPanel
     End Sub
     ''' <summary>
     ''' Takes the last step off listFrom and onto listTo. Undo takes out the strips the step put in
-    ''' and puts back those it took out, each at its old index; Redo does the reverse.
+    ''' and puts back those it took out, each at its old index; Redo does the reverse. A link of the
+    ''' step swaps its light flags with those the step kept.
     ''' </summary>
     Friend Sub UndoRedoStep(listFrom As List(Of UndoRedo), listTo As List(Of UndoRedo), bUndo As Boolean)
 
@@ -626,6 +630,10 @@ Partial Public Class MainPanel
 
         For Each u As UndoRedo In listStep
             listStrips.Remove(If(bUndo, u.Strip_New, u.Strip_Old))
+            If u.Link IsNot Nothing Then
+                Dim nFlags As Integer = u.Link.Flags
+                u.Link.Flags = u.LinkFlags : u.LinkFlags = nFlags
+            End If
         Next
         For Each u As UndoRedo In listStep
             Dim strip As Strip = If(bUndo, u.Strip_Old, u.Strip_New)
