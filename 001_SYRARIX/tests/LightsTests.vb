@@ -119,6 +119,13 @@ Public Class LightsTests
                                                                              End Sub)
                          Assert.Equal({StripType.RWY_EDGE_LEFT, StripType.RWY_EDGE_RIGHT, StripType.RWY_CTRLINE}, Types())
                          Assert.All(listStrips, Sub(s) Assert.True(s.Placements.Count > 10 And s.SurfaceRef = listSurfaces(Runway()).Name))
+                         ' the centre line runs end to end at one spacing, across the centre too
+                         Dim cl As List(Of Placement) = listStrips.Single(Function(s) s.Type = StripType.RWY_CTRLINE).Placements, dist, hdg, dist0 As Double
+                         Geography.CalcDistAndHeading(cl(0).Posn, cl(1).Posn, dist0, hdg, True)
+                         For i As Integer = 2 To cl.Count - 1
+                             Geography.CalcDistAndHeading(cl(i - 1).Posn, cl(i).Posn, dist, hdg, True)
+                             Assert.Equal(dist0, dist, 1)
+                         Next
                          Dim first As List(Of Strip) = listStrips.ToList
 
                          Capture(Runway(), -1, -1)
@@ -152,12 +159,15 @@ Public Class LightsTests
     <Fact>
     Public Sub ApproachAndPapiForms_PlaceForTheEnd_DeleteTakesThem_UndoBringsBack()
         TestEnv.OnUI(Sub()
-                         Capture(Runway(), -1, -1)
-                         ClickWithDialog(Of PlaceAppLights)(frm.cmnuApproach, Sub(d)
-                                                                                  d.rbEnd_Pri.Checked = True
-                                                                                  d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("ODALS")
-                                                                                  d.btnGo.PerformClick()
-                                                                              End Sub)
+                         Dim placeApproach As Action(Of String) = Sub(sConfig)
+                                                                      Capture(Runway(), -1, -1)
+                                                                      ClickWithDialog(Of PlaceAppLights)(frm.cmnuApproach, Sub(d)
+                                                                                                                               d.rbEnd_Pri.Checked = True
+                                                                                                                               d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf(sConfig)
+                                                                                                                               d.btnGo.PerformClick()
+                                                                                                                           End Sub)
+                                                                  End Sub
+                         placeApproach("ODALS")
                          Dim strobes As Strip = Assert.Single(listStrips)
                          Assert.Equal(StripType.APP_STROBES, CType(strobes.Type, StripType))
                          Assert.Equal(5, strobes.Placements.Count)
@@ -180,6 +190,37 @@ Public Class LightsTests
                          frm.btnUndo.PerformClick()
                          frm.btnUndo.PerformClick()
                          Assert.Same(strobes, listStrips(0))
+
+                         ' a threshold bar with its centre light: the runway end's edit with no change gives the same bar
+                         placeApproach("ALSF2")
+                         Dim bar As Strip = listStrips.Single(Function(s) s.Type = StripType.APP_THRESHOLD)
+                         Assert.Equal(1, bar.Placements.Count Mod 2)
+                         Capture(-1, listStrips.IndexOf(bar), 0)
+                         ClickWithDialog(Of PlaceAppLights)(frm.cmnuEdit_RunwayEnd, Sub(d) d.btnGo.PerformClick())
+                         Dim bar2 As Strip = listStrips.Single(Function(s) s.Type = StripType.APP_THRESHOLD)
+                         Assert.NotSame(bar, bar2)
+                         Assert.Equal({bar.Length, bar.Placements.Count.ToString}, {bar2.Length, bar2.Placements.Count.ToString})
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub LinkLightingForm_SetsTheLinksLights_UndoTakesBothBack()
+        TestEnv.OnUI(Sub()
+                         Dim iTwy As Integer = Taxiway()
+                         Dim link As TwyLink = listTwyLinks(listSurfaces(iTwy).Segments(0).Index)
+                         Dim nFlags As Integer = link.Flags
+                         listSurfaces(iTwy).Segments(0).Flags = listSurfaces(iTwy).Segments(0).Flags Or SegmentFlag.Selected    ' clicked on the map
+                         Capture(iTwy, -1, -1)
+                         ClickWithDialog(Of EditLinkLights)(frm.cmnuEditLinkLighting, Sub(d)
+                                                                                         d.chkLights_C.Checked = Not d.chkLights_C.Checked
+                                                                                         d.btnGo.PerformClick()
+                                                                                     End Sub)
+                         Assert.NotEqual(nFlags, link.Flags)
+                         frm.btnUndo.PerformClick()
+                         Assert.Equal(nFlags, link.Flags)
+                         Assert.Empty(listStrips)
+                         frm.btnRedo.PerformClick()
+                         Assert.NotEqual(nFlags, link.Flags)
                      End Sub)
     End Sub
 

@@ -100,6 +100,11 @@ Public Class MapTests
                          Raise(frm.mnuView_SetNarrow, "OnDropDownClosed", EventArgs.Empty)    ' as under Mono
                          Assert.Equal(20.0, Common.nTwy_Width_Narrow)
                          Assert.Equal(1, Common.listSurfaces.Where(Function(s) s.Type = Definitions.SurfaceType.TAXI_NARROW).Count)
+                         ' drawn from its corners, at the path width, with Links - Narrow on
+                         DisplayData.Zoom(True, 3, False)
+                         frm.mnuView_Links_Narrow.PerformClick()
+                         Dim pt As Point = Px(47.5, -122.29615)
+                         Assert.Equal(DisplayData.colorSurface.ToArgb, CType(frm.pbData.BackgroundImage, Bitmap).GetPixel(pt.X, pt.Y).ToArgb)
                          frm.tbSetNarrow.Text = "3"
                          Raise(frm.tbSetNarrow, "OnLostFocus", EventArgs.Empty)
                          Assert.Equal(0, Common.listSurfaces.Where(Function(s) s.Type = Definitions.SurfaceType.TAXI_NARROW).Count)
@@ -157,12 +162,27 @@ Public Class MapTests
                          Assert.Contains(Geography.FormatPos(DisplayData.nLat_Orig - 200 / DisplayData.nInc_Lat, Common.sUnits_Posn, True), frm.lblCursor.Text)
                          Raise(frm.pbData, "OnMouseDown", Mouse(300, 200))
                          Raise(frm.pbData, "OnMouseMove", Mouse(302, 202))      ' within the breakout: a click
+                         Raise(frm.pbData, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 200, 250, 0))  ' no button held (a message box took the mouse-up): no pan
                          Assert.Equal(nLon, DisplayData.nLon_Ctr)
                          Raise(frm.pbData, "OnMouseMove", Mouse(200, 250))
                          Raise(frm.pbData, "OnMouseUp", Mouse(200, 250))
                          Assert.Equal(nLon + 100 / DisplayData.nInc_Lon, DisplayData.nLon_Ctr, 9)
                          Assert.Equal(nLat + 50 / DisplayData.nInc_Lat, DisplayData.nLat_Ctr, 9)
                          Assert.False(frm.bDrag)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Resize_MapTakesTheChange_SameSizeSameLayout()
+        Dim frm As MainPanel = TestEnv.MainPanel()
+        TestEnv.OnUI(Sub()
+                         ' right and bottom edges: the displayed area's text (and width) follows the view
+                         Dim layout As Func(Of Point()) = Function() frm.Controls.Cast(Of Control).Select(Function(c) New Point(c.Right, c.Bottom)).ToArray
+                         Dim sz As Size = frm.Size, before As Point() = layout()
+                         frm.Size = New Size(sz.Width - 102, sz.Height - 73)
+                         Assert.True(frm.lblDisplayedArea.Right < frm.btnUndo.Left)
+                         frm.Size = sz
+                         Assert.Equal(before, layout())
                      End Sub)
     End Sub
 
