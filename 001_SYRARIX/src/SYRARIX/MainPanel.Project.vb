@@ -157,6 +157,16 @@ Partial Public Class MainPanel
         LoadAirportFile(sPath)
     End Sub
 
+    ' Mono leaves the key focus in the closed menu's file box: the form's control takes it back, so that Ctrl-C
+    ' reaches the form's KeyDown; the box then takes it again only when clicked.
+    Private Sub mnuProject_GetAirportData_DropDownClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuProject_GetAirportData.DropDownClosed
+        If ActiveControl IsNot Nothing Then ActiveControl.Focus()
+    End Sub
+
+    Private Sub tbFileAP_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles tbFileAP.MouseDown
+        tbFileAP.Focus()
+    End Sub
+
     Private Sub lbFileSelect_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lbFileSelect.SelectedIndexChanged
         iFileSelect = lbFileSelect.SelectedIndex
         If iFileSelect < 0 Then Exit Sub
