@@ -11,7 +11,7 @@ Imports SYRARIX
 <Collection("SYRARIX")>
 Public Class ProjectTests
 
-    Private Shared Function AirportFile(<CallerFilePath> Optional sSource As String = "") As String
+    Friend Shared Function AirportFile(<CallerFilePath> Optional sSource As String = "") As String
         Return Path.Combine(Path.GetDirectoryName(sSource), "data", "XTST.xml")
     End Function
 

@@ -10,9 +10,14 @@ End Class
 Public Class StartTests
 
     <Fact>
-    Public Sub Start_ReadsIniAndDataFiles()
+    Public Sub Start_ReadsIniAndDataFiles_OpensLastProject()
         TestEnv.CloseMainPanel()
-        TestEnv.WriteIni("Format - Position=DM", "Main Panel Size=10,20,900,650", "Check for General Release Updates=False", "Check For Development Updates=False")
+        ' the last project: its airport file and one placed strip
+        Dim sFolder As String = Path.Combine(TestEnv.StartupPath, "Projects", "ST_LAST1")
+        Directory.CreateDirectory(sFolder)
+        File.WriteAllLines(Path.Combine(sFolder, "Project.ini"), {"Airport .bgl/.xml=" & ProjectTests.AirportFile(), "Airport ICAO=XTST"})
+        XMLData.SavePlacements(sFolder, New List(Of Definitions.Strip) From {New Definitions.Strip With {.Type = Definitions.StripType.LIGHT}})
+        TestEnv.WriteIni("Format - Position=DM", "Main Panel Size=10,20,900,650", "Check for General Release Updates=False", "Check For Development Updates=False", "Last Project=ST_LAST1")
         Try
             TestEnv.OnUI(Sub()
                              Dim frm As MainPanel = TestEnv.MainPanel()
@@ -24,11 +29,16 @@ Public Class StartTests
                              Dim edge As Definitions.Light = Common.listLights(Lists.GetModelIndex("Edge"))
                              Assert.Equal(Definitions.ModelType_Ndx.EDGE, CType(edge.TypeNdx, Definitions.ModelType_Ndx))
                              Assert.Equal("Approach - Strobes", Definitions.aStripType(Definitions.StripType.APP_STROBES))
-                             ' the view is set up with no project data (listStrips was Nothing before)
+                             ' the view is set up (listStrips was Nothing before)
                              Assert.NotEqual(0.0, DisplayData.nInc_Lat)
+                             ' the last project is opened as Select opens it
+                             Assert.Contains(" - ST_LAST1", frm.Text)
+                             Assert.Equal(1, Common.listRunways.Count)
+                             Assert.Single(Common.listStrips_Data)
                          End Sub)
         Finally
             TestEnv.RestoreIni()
+            Directory.Delete(sFolder, True)
         End Try
     End Sub
 

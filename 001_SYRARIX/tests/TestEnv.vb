@@ -50,8 +50,9 @@ Public Module TestEnv
         If uiThread Is Nothing OrElse Not uiThread.IsAlive Then
             If StartupPath = "" Then Throw New InvalidOperationException("no start-up folder")
             shown.Reset()
-            ' a later start is as in a new process: no view yet, and the comms timer made anew on the new UI thread
+            ' a later start is as in a new process: no view, airport or placed lights yet, and the comms timer made anew on the new UI thread
             SYRARIX.DisplayData.nInc_Lat = 0
+            SYRARIX.AirportSurfaces.ClearAllAirportData() : SYRARIX.Common.listStrips_Data.Clear()
             GetType(SYRARIX.Communications).GetField("tmrComms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
             uiThread = New Thread(
                 Sub()

@@ -214,7 +214,7 @@ Partial Public Class MainPanel
 
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
     ' PURPOSE:  Make a project current: its settings, its airport outlines and its placed lights
-    ' CALLED BY: cbProjects_SelectedIndexChanged()
+    ' CALLED BY: cbProjects_SelectedIndexChanged(), Form_Load()
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
     Friend Sub OpenProject(ByVal sName As String)
         sProject_ID = sName

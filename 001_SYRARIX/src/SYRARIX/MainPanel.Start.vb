@@ -41,9 +41,9 @@ Partial Public Class MainPanel
         FindFSVersions(True, True, True, True)
 
         sTitle = APP_NAME & " " & APP_VERSION
-        If sProject_ID <> "" AndAlso GetProjectINI() Then sTitle &= " - " & sProject_ID
         Me.Text = sTitle
-        Init_DataView(True, False)
+        ' the last project is opened as Select opens it: settings, airport and placed lights
+        If sProject_ID <> "" AndAlso FolderExists(sPath_ProjectFolder) Then OpenProject(sProject_ID) Else Init_DataView(True, False)
 
         OpenConnectionToSim()
 
