@@ -246,7 +246,11 @@ Partial Public Class MainPanel
     ' PURPOSE:  Read an airport file's outlines into the current project, remember it, draw it
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
     Friend Function LoadAirportFile(ByVal sPath As String) As Boolean
-        If Not GetAirportOutlines(sPath, "") Then Return False
+        If Not GetAirportOutlines(sPath, "") Then
+            ' a refused file has cleared the airport: the project's own is read again
+            If FileExists(sPath_Airport_Ref) Then GetAirportOutlines(sPath_Airport_Ref, sProject_ICAO)
+            Return False
+        End If
 
         sPath_Airport_Ref = sPath
         sProject_ICAO = sAirport_ICAO
