@@ -207,11 +207,13 @@ Public Class ProjectTests
                          Common.listStrips_Data.Add(strip)
                          Common.listUndo.Add(New Definitions.UndoRedo(0, strip, Nothing))
                          Common.listRedo.Add(New Definitions.UndoRedo(0, Nothing, strip))
+                         TestEnv.MainPanel().btnUndo.Enabled = True
                      End Sub)
         ClickAndAnswer(TestEnv.MainPanel().mnuProject_ClearData)
         Assert.Empty(Common.listStrips_Data)
         Assert.Empty(Common.listUndo)
         Assert.Empty(Common.listRedo)
+        Assert.False(TestEnv.MainPanel().btnUndo.Enabled)
     End Sub
 
     <Fact>

@@ -273,6 +273,8 @@ Partial Public Class MainPanel
         listStrips_Data.Clear()
         listUndo.Clear()
         listRedo.Clear()
+        btnUndo.Enabled = False
+        btnRedo.Enabled = False
         iStrip_Selected = -1
         iStrip_Captured = -1
         iStrip_LastSelected = -1
