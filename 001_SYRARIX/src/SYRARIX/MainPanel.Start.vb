@@ -158,6 +158,7 @@ Partial Public Class MainPanel
     Friend Sub LostConnection()
         Communications.sTitle_Communications = "FlightSim not running"
         MakeTitle_Sim()
+        nPrev_Hdg = -1    'no heading: the aircraft is drawn again as soon as the simulator is back
         If nInc_Lat <> 0 Then DrawData()
     End Sub
 #End Region
