@@ -123,21 +123,42 @@ Public Class SimLinkTests
     End Sub
 
     <Fact>
-    Public Sub RepositionAC_SavedInIni()
+    Public Sub RepositionAC_SavedInIni_MovesACToAirportWhenLoaded()
         Dim sIni As String = Path.Combine(TestEnv.StartupPath, "EVMEREX.ini")
+        Dim sFolder As String = Path.Combine(TestEnv.StartupPath, "Projects", "SL_POSN1")
         Dim frm As MainPanel = TestEnv.MainPanel()
         File.Copy(sIni, sIni & ".keep", True)
+        Directory.CreateDirectory(sFolder)
         Try
+            ' ticked, with a last project on the tests' airport (reference point 47.5, -122.3 at 100 m)
             TestEnv.OnUI(Sub()
                              If frm.mnuOptions_RepositionAC.Checked Then frm.mnuOptions_RepositionAC.PerformClick()
                              frm.mnuOptions_RepositionAC.PerformClick()
+                             Common.sProject_ID = "SL_POSN1"
+                             Common.sPath_Airport_Ref = ProjectTests.AirportFile()
+                             Common.sProject_ICAO = "XTST"
                          End Sub)
+            SetState(STATE)
             Restart()
             Assert.Contains("Reposition A/C when Data Loaded=True", File.ReadAllLines(sIni))
             TestEnv.OnUI(Sub() Assert.True(TestEnv.MainPanel().mnuOptions_RepositionAC.Checked And TestEnv.MainPanel().bPosnACatStartup))
+            ' at start the aircraft goes to the airport
+            Assert.True(WaitFor(Function() Near(StateValue("Plane Latitude"), 47.5) And Near(StateValue("Plane Longitude"), -122.3)))
+            Assert.Equal(100.0, StateValue("Indicated Altitude"), 3)
+            ' and again, its heading kept, when the airport file is typed into the Project menu
+            SetState(STATE.Replace("True=0", "True=90"))
+            Assert.True(WaitFor(Function() Near(Common.nSim_Hdg, 90)))
+            TestEnv.OnUI(Sub()
+                             TestEnv.Raise(TestEnv.MainPanel().mnuProject_GetAirportData, "OnMouseEnter", EventArgs.Empty)
+                             TestEnv.MainPanel().tbFileAP.Text = ""    'the box shows this same file: typed anew
+                             TestEnv.MainPanel().tbFileAP.Text = ProjectTests.AirportFile()
+                         End Sub)
+            Assert.True(Near(StateValue("Plane Latitude"), 47.5) And Near(StateValue("Plane Longitude"), -122.3))
+            Assert.Equal(90.0, StateValue("Plane Heading Degrees True"), 3)
         Finally
             TestEnv.CloseMainPanel()
             File.Copy(sIni & ".keep", sIni, True) : File.Delete(sIni & ".keep")
+            Directory.Delete(sFolder, True)
         End Try
     End Sub
 

@@ -225,7 +225,7 @@ Partial Public Class MainPanel
         GetProjectINI()
 
         ClearAllAirportData()
-        If FileExists(sPath_Airport_Ref, True) Then GetAirportOutlines(sPath_Airport_Ref, sProject_ICAO)
+        If FileExists(sPath_Airport_Ref, True) AndAlso GetAirportOutlines(sPath_Airport_Ref, sProject_ICAO) Then PosnACatAirport()
         ClearPlacements()
         ReadPlacements(sPath_ProjectFolder, listStrips_Data)
         ShowProject()
@@ -251,6 +251,7 @@ Partial Public Class MainPanel
             If FileExists(sPath_Airport_Ref) Then GetAirportOutlines(sPath_Airport_Ref, sProject_ICAO)
             Return False
         End If
+        PosnACatAirport()
 
         sPath_Airport_Ref = sPath
         sProject_ICAO = sAirport_ICAO
@@ -260,6 +261,11 @@ Partial Public Class MainPanel
         ShowProject()
         Return True
     End Function
+
+    ' Options → Reposition A/C when Data Loaded: the aircraft goes to the airport's reference point, on the ground
+    Private Sub PosnACatAirport()
+        If bPosnACatStartup Then SetUserACPosn(ARP_Lat, ARP_Lon, nSim_Hdg, ARP_Elev, False, False)
+    End Sub
 
     Private Function IsAirportFile(ByVal sPath As String) As Boolean
         Dim sExt As String = Path.GetExtension(sPath)

@@ -57,6 +57,7 @@ Partial Public Class MainPanel
         tmrStartup.Stop()
         ' with the simulator's first positions in, a view without data is set around the user aircraft
         If bConnected Then Init_DataView(True, False)
+        If bConnected And listSurfaces.Count > 0 Then PosnACatAirport()    'the airport loaded at start, now that the heading is known
         If bGenReleaseUpdates Or bDevelopmentUpdates Then CheckForUpdate(True, False, bGenReleaseUpdates, bDevelopmentUpdates)
         bStartup = False
     End Sub
