@@ -164,12 +164,10 @@ Public Class OptionsTests
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sName), Path.Combine(TestEnv.StartupPath, sName), True)
         Dim frm As MainPanel = TestEnv.MainPanel()
         frm.BeginInvoke(Sub() frm.mnuHelp_Manual.PerformClick())
-        ' with no viewer on the machine the handler says which file it could not open
-        Dim sMsg As String = AnswerMsgBox(frm, DialogResult.OK, 3000)
-        If sMsg <> "" Then
-            Dim sPath As String = sMsg.Split(""""c)(1)
-            Assert.Equal(Path.Combine(TestEnv.StartupPath, sName), sPath.Replace("\", Path.DirectorySeparatorChar))
-        End If
+        ' under this Mono Process.Start of a document always fails: the handler says which file it could not open
+        Dim sMsg As String = AnswerMsgBox(frm, DialogResult.OK)
+        Assert.StartsWith("Unable to open """, sMsg)
+        Assert.Equal(Path.Combine(TestEnv.StartupPath, sName), sMsg.Split(""""c)(1).Replace("\", Path.DirectorySeparatorChar))
     End Sub
 
 #Region "Helpers"

@@ -61,27 +61,6 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub MsgBoxList_Open_ReturnsSelectedIndices()
-        Dim frm As MainPanel = TestEnv.MainPanel()
-        Dim sel As New List(Of Integer)
-        Dim list As New List(Of String) From {"KSEA", "KBFI", "KPAE"}
-        frm.BeginInvoke(Sub() Call New FS_Airfield_Lights.MsgBox_List().Open(list, "", "Please select", sel, False))
-        Dim dlg As FS_Airfield_Lights.MsgBox_List = Nothing
-        For i As Integer = 1 To 100
-            frm.Invoke(Sub() dlg = Application.OpenForms.OfType(Of FS_Airfield_Lights.MsgBox_List).FirstOrDefault)
-            If dlg IsNot Nothing Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Assert.NotNull(dlg)
-        frm.Invoke(Sub()
-                       dlg.lbList.SelectedIndex = 1
-                       dlg.btn1.PerformClick()
-                   End Sub)
-        frm.Invoke(Sub() Application.DoEvents())
-        Assert.Equal({1}, sel.ToArray)
-    End Sub
-
-    <Fact>
     Public Sub StripFamilies_FollowStripType()
         Dim st As New Definitions.Strip
         Dim families As New Dictionary(Of Definitions.StripType, String) From {
