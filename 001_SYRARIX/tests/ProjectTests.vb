@@ -11,7 +11,7 @@ Imports SYRARIX
 <Collection("SYRARIX")>
 Public Class ProjectTests
 
-    Private Shared Function AirportFile(<CallerFilePath> Optional sSource As String = "") As String
+    Friend Shared Function AirportFile(<CallerFilePath> Optional sSource As String = "") As String
         Return Path.Combine(Path.GetDirectoryName(sSource), "data", "XTST.xml")
     End Function
 
@@ -207,11 +207,13 @@ Public Class ProjectTests
                          Common.listStrips_Data.Add(strip)
                          Common.listUndo.Add(New Definitions.UndoRedo(0, strip, Nothing))
                          Common.listRedo.Add(New Definitions.UndoRedo(0, Nothing, strip))
+                         TestEnv.MainPanel().btnUndo.Enabled = True
                      End Sub)
         ClickAndAnswer(TestEnv.MainPanel().mnuProject_ClearData)
         Assert.Empty(Common.listStrips_Data)
         Assert.Empty(Common.listUndo)
         Assert.Empty(Common.listRedo)
+        Assert.False(TestEnv.MainPanel().btnUndo.Enabled)
     End Sub
 
     <Fact>

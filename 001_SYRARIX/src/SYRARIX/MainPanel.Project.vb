@@ -157,6 +157,16 @@ Partial Public Class MainPanel
         LoadAirportFile(sPath)
     End Sub
 
+    ' Mono leaves the key focus in the closed menu's file box: the form's control takes it back, so that Ctrl-C
+    ' reaches the form's KeyDown; the box then takes it again only when clicked.
+    Private Sub mnuProject_GetAirportData_DropDownClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuProject_GetAirportData.DropDownClosed
+        If ActiveControl IsNot Nothing Then ActiveControl.Focus()
+    End Sub
+
+    Private Sub tbFileAP_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles tbFileAP.MouseDown
+        tbFileAP.Focus()
+    End Sub
+
     Private Sub lbFileSelect_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lbFileSelect.SelectedIndexChanged
         iFileSelect = lbFileSelect.SelectedIndex
         If iFileSelect < 0 Then Exit Sub
@@ -204,7 +214,7 @@ Partial Public Class MainPanel
 
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
     ' PURPOSE:  Make a project current: its settings, its airport outlines and its placed lights
-    ' CALLED BY: cbProjects_SelectedIndexChanged()
+    ' CALLED BY: cbProjects_SelectedIndexChanged(), Form_Load()
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
     Friend Sub OpenProject(ByVal sName As String)
         sProject_ID = sName
@@ -215,7 +225,7 @@ Partial Public Class MainPanel
         GetProjectINI()
 
         ClearAllAirportData()
-        If FileExists(sPath_Airport_Ref, True) Then GetAirportOutlines(sPath_Airport_Ref, sProject_ICAO)
+        If FileExists(sPath_Airport_Ref, True) AndAlso GetAirportOutlines(sPath_Airport_Ref, sProject_ICAO) Then PosnACatAirport()
         ClearPlacements()
         ReadPlacements(sPath_ProjectFolder, listStrips_Data)
         ShowProject()
@@ -236,7 +246,12 @@ Partial Public Class MainPanel
     ' PURPOSE:  Read an airport file's outlines into the current project, remember it, draw it
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
     Friend Function LoadAirportFile(ByVal sPath As String) As Boolean
-        If Not GetAirportOutlines(sPath, "") Then Return False
+        If Not GetAirportOutlines(sPath, "") Then
+            ' a refused file has cleared the airport: the project's own is read again
+            If FileExists(sPath_Airport_Ref) Then GetAirportOutlines(sPath_Airport_Ref, sProject_ICAO)
+            Return False
+        End If
+        PosnACatAirport()
 
         sPath_Airport_Ref = sPath
         sProject_ICAO = sAirport_ICAO
@@ -246,6 +261,11 @@ Partial Public Class MainPanel
         ShowProject()
         Return True
     End Function
+
+    ' Options → Reposition A/C when Data Loaded: the aircraft goes to the airport's reference point, on the ground
+    Private Sub PosnACatAirport()
+        If bPosnACatStartup Then SetUserACPosn(ARP_Lat, ARP_Lon, nSim_Hdg, ARP_Elev, False, False)
+    End Sub
 
     Private Function IsAirportFile(ByVal sPath As String) As Boolean
         Dim sExt As String = Path.GetExtension(sPath)
@@ -259,6 +279,8 @@ Partial Public Class MainPanel
         listStrips_Data.Clear()
         listUndo.Clear()
         listRedo.Clear()
+        btnUndo.Enabled = False
+        btnRedo.Enabled = False
         iStrip_Selected = -1
         iStrip_Captured = -1
         iStrip_LastSelected = -1

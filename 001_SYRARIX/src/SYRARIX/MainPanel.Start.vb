@@ -41,9 +41,9 @@ Partial Public Class MainPanel
         FindFSVersions(True, True, True, True)
 
         sTitle = APP_NAME & " " & APP_VERSION
-        If sProject_ID <> "" AndAlso GetProjectINI() Then sTitle &= " - " & sProject_ID
         Me.Text = sTitle
-        Init_DataView(True, False)
+        ' the last project is opened as Select opens it: settings, airport and placed lights
+        If sProject_ID <> "" AndAlso FolderExists(sPath_ProjectFolder) Then OpenProject(sProject_ID) Else Init_DataView(True, False)
 
         OpenConnectionToSim()
 
@@ -57,6 +57,7 @@ Partial Public Class MainPanel
         tmrStartup.Stop()
         ' with the simulator's first positions in, a view without data is set around the user aircraft
         If bConnected Then Init_DataView(True, False)
+        If bConnected And listSurfaces.Count > 0 Then PosnACatAirport()    'the airport loaded at start, now that the heading is known
         If bGenReleaseUpdates Or bDevelopmentUpdates Then CheckForUpdate(True, False, bGenReleaseUpdates, bDevelopmentUpdates)
         bStartup = False
     End Sub
@@ -162,6 +163,7 @@ Partial Public Class MainPanel
     Friend Sub LostConnection()
         Communications.sTitle_Communications = "FlightSim not running"
         MakeTitle_Sim()
+        nPrev_Hdg = -1    'no heading: the aircraft is drawn again as soon as the simulator is back
         If nInc_Lat <> 0 Then DrawData()
     End Sub
 #End Region
