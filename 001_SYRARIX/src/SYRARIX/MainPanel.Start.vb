@@ -43,7 +43,12 @@ Partial Public Class MainPanel
         sTitle = APP_NAME & " " & APP_VERSION
         Me.Text = sTitle
         ' the last project is opened as Select opens it: settings, airport and placed lights
-        If sProject_ID <> "" AndAlso FolderExists(sPath_ProjectFolder) Then OpenProject(sProject_ID) Else Init_DataView(True, False)
+        If sProject_ID <> "" AndAlso FolderExists(sPath_ProjectFolder) Then
+            OpenProject(sProject_ID)
+        Else
+            If sProject_ID <> "" Then GetProjectINI()    'its "Can't read Project Data Folder"
+            Init_DataView(True, False)
+        End If
 
         OpenConnectionToSim()
 
