@@ -35,10 +35,9 @@ Partial Public Class MakeLibrary
 
         Select Case mr.light.TypeNdx
             Case 5
-                ' Glide slope in degrees: the strip's value, else the placement's.
-                If Not Single.TryParse(mr.strip.GlideSlope, Globalization.NumberStyles.Float, ci, fSlope) OrElse fSlope <= 0 Then
-                    fSlope = CSng(mr.p.Slope)
-                End If
+                ' Glide slope in degrees: the unit's own, else the strip's.
+                fSlope = CSng(mr.p.Slope)
+                If fSlope <= 0 Then Single.TryParse(mr.strip.GlideSlope, Globalization.NumberStyles.Float, ci, fSlope)
                 sXML &= "          <PAPI_VASI Slope=""" & fSlope.ToString("0.##", ci) & """ Type=""" & _
                         aPVType(Math.Min((mr.strip.Flags And StripFlag.PV_TYPE_MASK) >> StripFlag.PV_TYPE_SHIFT, aPVType.Count - 1)) & """/>" & vbCrLf
             Case 6, 7, 9, 10
