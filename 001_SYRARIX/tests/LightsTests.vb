@@ -190,13 +190,14 @@ Public Class LightsTests
                          frm.PlaceLightBars(Runway(), rwy.Posn_Ctr, Plc("Edge"), "5", "1.5")
                          Dim bars As Strip = Assert.Single(listStrips)
                          Assert.True(IsBarStrip(bars))
-                         Dim dist, hdg As Double
-                         For Each p As Placement In bars.Placements
-                             Geography.CalcDistAndHeading(rwy.Posn_Ctr, p.Posn, dist, hdg, True)
+                         Assert.Equal(10, bars.Placements.Count)    ' one per light; the last pair at the edges
+                         Dim dist As Double, hdgs(1) As Double
+                         For i As Integer = 0 To 1
+                             Geography.CalcDistAndHeading(rwy.Posn_Ctr, bars.Placements(8 + i).Posn, dist, hdgs(i), True)
                              Assert.Equal(rwy.Width / 2 + nRwy_This_Offset_Edge, dist, 1)
-                             Assert.Equal(5, p.Qty_Lights)
+                             Assert.Equal(5, bars.Placements(8 + i).Qty_Lights)
                          Next
-                         Assert.Equal(180.0, Math.Abs(bars.Placements(0).Hdg - bars.Placements(1).Hdg), 3)
+                         Assert.Equal(180.0, Math.Abs(hdgs(0) - hdgs(1)), 3)
                      End Sub)
     End Sub
 

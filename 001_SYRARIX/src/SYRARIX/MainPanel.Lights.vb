@@ -423,8 +423,8 @@ Partial Public Class MainPanel
         If sSpacing <> "" Then PlaceLightBars(iSurface_Context, posnContext, plc, sQty, sSpacing)
     End Sub
     ''' <summary>
-    ''' Two bars across the runway at the point given, one out from each edge (BAR_OTHER, bars
-    ''' offset to their inner end, lights spread at the spacing).
+    ''' Two bars across the runway at the point given, one out from each edge (BAR_OTHER, each bar
+    ''' from its offset outward, lights spread at the spacing; offset and spacing in display units).
     ''' </summary>
     Friend Sub PlaceLightBars(iSurface As Integer, posn As Geography.LatLon, plc As Placement, sQty As String, sSpacing As String)
         Dim snap As New List(Of Strip)(listStrips)
@@ -437,7 +437,8 @@ Partial Public Class MainPanel
         strip.SurfaceRef = listSurfaces(iSurface).Name
         strip.Config = listLights(plc.ModelIndex).BaseModel
         strip.ModelName = listLights(plc.ModelIndex).Name
-        strip.Flags = strip.Flags Or (plc.Flags And StripFlag.INTENSITY_MASK) Or StripFlag.BAR_OFFSET_TO_INNER Or StripFlag.BAR_SPREAD_SPACING
+        strip.Flags = strip.Flags Or (plc.Flags And StripFlag.INTENSITY_MASK) Or StripFlag.BAR_OFFSET_TO_OUTER Or StripFlag.BAR_SPREAD_SPACING
+        strip.Offset_FromCL = ((rwy.Width / 2 + nRwy_This_Offset_Edge) / k2M_Dist).ToString(sFormat_Dist)
         strip.Qty_Lights = sQty
         strip.Spacing_Lights = sSpacing
         plc.Qty_Lights = GetIntegerString(sQty)
@@ -445,11 +446,15 @@ Partial Public Class MainPanel
         ' The point on the centre line abeam the cursor.
         Geography.CalcDistAndHeading(rwy.Posn_Ctr, posn, dist, hdg, True)
         Geography.PositionFromDistAndHeading(rwy.Posn_Ctr, dist * Geography.MyCos(hdg - rwy.Heading), rwy.Heading, posnCL)
-        For Each nSide As Double In {-90.0, 90.0}
-            Dim p As Placement = plc.DeepCopy
-            p.Hdg = rwy.Heading + nSide
-            Geography.PositionFromDistAndHeading(posnCL, rwy.Width / 2 + nRwy_This_Offset_Edge, p.Hdg, p.Posn)
-            strip.Placements.Add(p)
+        plc.Hdg = rwy.Heading
+        ' One placement per light, in the order of the compile's offsets: outermost pair first,
+        ' each pair left then right of the centre line.
+        For i As Integer = plc.Qty_Lights - 1 To 0 Step -1
+            For Each nSide As Double In {-90.0, 90.0}
+                Dim p As Placement = plc.DeepCopy
+                Geography.PositionFromDistAndHeading(posnCL, rwy.Width / 2 + nRwy_This_Offset_Edge + i * plc.Spacing_Lights, rwy.Heading + nSide, p.Posn)
+                strip.Placements.Add(p)
+            Next
         Next
         MakePoints_Strip(strip)
         listStrips.Add(strip)
