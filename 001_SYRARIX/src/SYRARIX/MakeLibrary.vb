@@ -972,7 +972,7 @@ Partial Public Class MakeLibrary
                 ' Old libraries whose names start with this project's prefix are deleted first, so
                 ' a library this run does not produce does not linger. E.g. prefix EVMEREX_KXYZ
                 ' removes EVMEREX_KXYZ_Bases_9.bgl.
-                DeleteFile(f, True)
+                DeleteFile(f, False)
             Next
 
             ' Set up the library path
