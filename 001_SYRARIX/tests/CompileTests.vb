@@ -46,12 +46,12 @@ Public Class CompileTests
         TestEnv.OnUI(act, UI())
     End Sub
 
-    ''' <summary>Strips as the placing forms leave them: 4 left edge lights, 3 approach lights, a PAPI.</summary>
+    ''' <summary>Strips as the placing forms leave them: 4 left edge lights, 3 approach lights on the approach form's default model, a PAPI unit with its own slope.</summary>
     Private Shared Sub PlaceLights()
         Common.listStrips_Data.Clear()
         Dim add = Sub(type As Definitions.StripType, sModel As String, aColors As Integer(), n As Integer, fSlope As Double)
-                      Dim st As New Definitions.Strip With {.Type = type, .SurfaceRef = "18", .Flags = Definitions.StripFlag.ON4PCL}
-                      If type = Definitions.StripType.PV Then st.Config = "PAPI_4" : st.Flags = st.Flags Or (Definitions.PVType_Ndx.PAPI << Definitions.StripFlag.PV_TYPE_SHIFT)
+                      Dim st As New Definitions.Strip With {.Type = type, .SurfaceRef = "18", .Flags = Definitions.StripFlag.ON4PCL, .Qty_Lights = "1"}
+                      If type = Definitions.StripType.PV Then st.Config = "PAPI_4" : st.GlideSlope = "3.2" : st.Flags = st.Flags Or (Definitions.PVType_Ndx.PAPI << Definitions.StripFlag.PV_TYPE_SHIFT)
                       st.ModelName = sModel
                       For i As Integer = 0 To n - 1
                           Dim p As New Definitions.Placement With {.ModelIndex = Lists.GetModelIndex(sModel), .Flags = 1, .Hdg = 180, .Slope = fSlope, .Elev = 100}
@@ -63,15 +63,27 @@ Public Class CompileTests
                       Common.listStrips_Data.Add(st)
                   End Sub
         add(Definitions.StripType.RWY_EDGE_LEFT, "Edge", {Definitions.ColorNdx.WHITE}, 4, 0)
-        add(Definitions.StripType.APP_CTRLINE, "Approach", {Definitions.ColorNdx.WHITE}, 3, 0)
+        add(Definitions.StripType.APP_CTRLINE, "Approach_T", {Definitions.ColorNdx.WHITE}, 3, 0)
         add(Definitions.StripType.PV, "PAPI_VASI", {Definitions.ColorNdx.PAPI_WHITE, Definitions.ColorNdx.PAPI_RED}, 1, 3)
+    End Sub
+
+    ''' <summary>Light bars as Add Dual Light Bars places them (5 lights a bar) across the test airport's runway.</summary>
+    Private Shared Sub PlaceBars()
+        TestEnv.OnUI(Sub()
+                         Assert.True(AirportSurfaces.GetAirportOutlines(Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data", "XTST.xml")), "XTST"))
+                         Dim iRwy As Integer = Common.listSurfaces.FindIndex(Function(s) AirportSurfaces.GetRunway(s.Name) IsNot Nothing)
+                         Dim p As New Definitions.Placement With {.ModelIndex = Lists.GetModelIndex("Edge"), .Flags = 2}
+                         p.ColorIndex.Add(Definitions.ColorNdx.WHITE)
+                         TestEnv.MainPanel().PlaceLightBars(iRwy, AirportSurfaces.GetRunway(Common.listSurfaces(iRwy).Name).Posn_Ctr, p, "5", "5")
+                     End Sub)
     End Sub
 
     ''' <summary>
     ''' Opens Compile for sim fFSVer (its folder under sSim, bglcomp set as that sim's compiler path),
-    ''' lets setup fill the form, presses Save and returns the message boxes shown.
+    ''' lets setup fill the form, presses Save and returns the message boxes shown; bAgain keeps the
+    ''' output of the compile before.
     ''' </summary>
-    Private Shared Function Compile(fFSVer As Integer, fLightSource As Integer, sFolder As String, Optional setup As Action(Of MakeLibrary) = Nothing) As List(Of String)
+    Private Shared Function Compile(fFSVer As Integer, fLightSource As Integer, sFolder As String, Optional setup As Action(Of MakeLibrary) = Nothing, Optional bAgain As Boolean = False) As List(Of String)
         Dim msgs As New List(Of String)
         Dim frm As MakeLibrary = Nothing
         Dim bDone As Boolean = False
@@ -90,7 +102,7 @@ Public Class CompileTests
             File.Copy(Path.Combine(sApp, sFile), Path.Combine(sStart, sFile), True)
         Next
         For Each sDir As String In {Path.Combine(sStart, "Projects", "CMPL"), sPackage, sScenery}
-            If Directory.Exists(sDir) Then Directory.Delete(sDir, True)
+            If Directory.Exists(sDir) And Not bAgain Then Directory.Delete(sDir, True)
         Next
         Directory.CreateDirectory(sScenery)
         OnUI(Sub()
@@ -156,19 +168,20 @@ Public Class CompileTests
     <Fact>
     Public Sub CompileP3D_WritesPackageWithOneSimObjectPerLight()
         OnUI(AddressOf PlaceLights)
+        PlaceBars()
         Dim msgs As List(Of String) = Compile(FSVersion.FSVER_PV4, 2, "")
         Dim doc As XmlDocument = ReadPackageXML()
         Dim titles As New HashSet(Of String)(File.ReadAllLines(Path.Combine(sPackage, "SimObjects", "CMPL", "Sim.cfg")).Where(Function(s) s.Trim.StartsWith("title=")).Select(Function(s) s.Trim.Substring(6)))
         Dim objs As XmlNodeList = doc.GetElementsByTagName("SimObject")
-        Assert.Equal(8, objs.Count)
-        ' Each light's model is a sim.cfg title, of a type EVMEREX groups (EDGE, APPROACH, PAPI_VASI).
+        Assert.Equal(9, objs.Count)    ' the bars' lights are one more
+        ' Each light's model is a sim.cfg title, of a type EVMEREX groups (EDGE, APPROACH_T, PAPI_VASI).
         For Each o As XmlElement In objs
             Dim m As XmlElement = CType(o.SelectSingleNode("Model"), XmlElement)
             Assert.Contains(m.GetAttribute("SimTitle"), titles)
-            Assert.Contains(m.GetAttribute("Type"), {"EDGE", "APPROACH", "PAPI_VASI"})
+            Assert.Contains(m.GetAttribute("Type"), {"EDGE", "APPROACH_T", "PAPI_VASI"})
         Next
         Dim pv As XmlElement = CType(doc.SelectSingleNode("//PAPI_VASI"), XmlElement)
-        Assert.Equal({"3", "PAPI"}, {pv.GetAttribute("Slope"), pv.GetAttribute("Type")})
+        Assert.Equal({"3", "PAPI"}, {pv.GetAttribute("Slope"), pv.GetAttribute("Type")})    ' the unit's own slope, not the strip's
         Assert.True(File.Exists(Path.Combine(sPackage, "add-on.xml")))
         Assert.True(File.Exists(Path.Combine(sPackage, "EVMEREX (SimObjects).exe")))
         Assert.True(File.Exists(Path.Combine(sPackage, "Scenery", "scenery", "EVMEREX_CMPL_Bases_X.bgl")))
@@ -202,12 +215,21 @@ Public Class CompileTests
     <Fact>
     Public Sub CompileFSX_MakesModelsAndBGLsInSceneryFolder()
         OnUI(AddressOf PlaceLights)
+        PlaceBars()
         Dim msgs As List(Of String) = Compile(FSVersion.FSVER_FSX, 1, sScenery)
         Assert.NotEmpty(Directory.GetFiles(Path.Combine(sProject, "Lights", "FSX", "Mdls"), "*.mdl"))
         ' bases in FSX format, BGL_LIGHT lights in FS9 format through BGLC_9
         Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Bases_X.bgl")))
         Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Lights_9.bgl")))
         Assert.Contains(msgs, Function(s) s.StartsWith("FSX light libraries created"))
+        ' a light fixture under each of the bars' 10 lights
+        Assert.Equal(11, File.ReadAllText(Path.Combine(sProject, "Lights", "FSX", "EVMEREX_CMPL_Bases_9.xml")).Split({"<LibraryObject"}, StringSplitOptions.None).Length)
+
+        ' compiled again into the same folder: the old libraries are replaced
+        File.SetLastWriteTime(Path.Combine(sScenery, "EVMEREX_CMPL_Bases_X.bgl"), New Date(2000, 1, 1))
+        msgs = Compile(FSVersion.FSVER_FSX, 1, sScenery, bAgain:=True)
+        Assert.DoesNotContain(msgs, Function(s) s.StartsWith("Unable to delete"))
+        Assert.True(File.GetLastWriteTime(Path.Combine(sScenery, "EVMEREX_CMPL_Bases_X.bgl")).Year > 2000)
     End Sub
 
     <Fact>

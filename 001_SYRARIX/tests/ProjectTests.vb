@@ -232,13 +232,26 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
-    Public Sub Import_OpensImportForm()
+    Public Sub Import_OpensImportForm_AddsTheLightsOfAnEVMEREX23File()
         ' the form asks for the EVMEREX 2/3 library folder first
         ClickAndAnswer(TestEnv.MainPanel().mnuProject_Import, {Nothing, "Cancel"})
+        ' a library folder (INI, Arrays) with one light's INI, and a scenery file placing it
+        Dim sLib As String = Path.Combine(Path.GetTempPath(), "syrarix_evmerex3")
+        Directory.CreateDirectory(Path.Combine(sLib, "Arrays"))
+        Directory.CreateDirectory(Path.Combine(sLib, "INI"))
+        File.WriteAllLines(Path.Combine(sLib, "INI", "Edge.ini"), {"[Light]", "Guid to Call={6f1c2a3b-4d5e-4f60-8172-93a4b5c6d7e8}", "Type=Edge", "Color_Front=Blue"})
+        File.WriteAllText(Path.Combine(sLib, "Lights.xml"), "<FSData><SceneryObject lat=""47.5"" lon=""-122.3"" alt=""0"" heading=""90""><LibraryObject name=""{6f1c2a3b-4d5e-4f60-8172-93a4b5c6d7e8}""/></SceneryObject></FSData>")
         TestEnv.OnUI(Sub()
+                         Common.listStrips_Data.Clear()
                          Dim frm As Import = Application.OpenForms.OfType(Of Import).FirstOrDefault
                          Assert.NotNull(frm)
+                         frm.tbPath_Folder.Text = sLib
+                         TestEnv.Raise(frm.tbPath_Folder, "OnLostFocus", EventArgs.Empty)
+                         GetType(Import).GetMethod("ImportXML", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {Path.Combine(sLib, "Lights.xml")})
                          frm.Close()
+                         ' through the shipped Import.txt and the % section of Colors.txt
+                         Dim p As Definitions.Placement = Assert.Single(Assert.Single(Common.listStrips_Data).Placements)
+                         Assert.Equal({"Edge", "Blue"}, {Common.listLights(p.ModelIndex).Name, Lists.ColorName(p.ColorIndex(0))})
                      End Sub)
     End Sub
 

@@ -16,13 +16,13 @@ Public Module TestEnv
     Private ReadOnly shown As New ManualResetEventSlim(False)
     Private bPrepared As Boolean = False
 
-    ''' <summary>The program's start-up folder: EVMEREX.ini, Colors.txt, Lights.txt, BaseModels.txt.</summary>
+    ''' <summary>The program's start-up folder: EVMEREX.ini, Colors.txt, Lights.txt, BaseModels.txt, Import.txt.</summary>
     Public ReadOnly Property StartupPath As String
         Get
             If Not bPrepared Then
                 bPrepared = True
                 Dim sOut As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-                For Each sFile As String In {"EVMEREX.ini", "Colors.txt", "Lights.txt", "BaseModels.txt"}
+                For Each sFile As String In {"EVMEREX.ini", "Colors.txt", "Lights.txt", "BaseModels.txt", "Import.txt"}
                     If sOut <> Application.StartupPath Then File.Copy(Path.Combine(sOut, sFile), Path.Combine(Application.StartupPath, sFile), True)
                 Next
             End If
