@@ -46,7 +46,7 @@ Public Class CompileTests
         TestEnv.OnUI(act, UI())
     End Sub
 
-    ''' <summary>Strips as the placing forms leave them: 4 left edge lights, 3 approach lights on the approach form's default model, a PAPI unit with its own slope.</summary>
+    ''' <summary>Strips as the placing forms leave them: 4 left edge lights, 3 approach lights and a strobe on the approach form's default models, a PAPI unit with its own slope.</summary>
     Private Shared Sub PlaceLights()
         Common.listStrips_Data.Clear()
         Dim add = Sub(type As Definitions.StripType, sModel As String, aColors As Integer(), n As Integer, fSlope As Double)
@@ -64,6 +64,7 @@ Public Class CompileTests
                   End Sub
         add(Definitions.StripType.RWY_EDGE_LEFT, "Edge", {Definitions.ColorNdx.WHITE}, 4, 0)
         add(Definitions.StripType.APP_CTRLINE, "Approach_T", {Definitions.ColorNdx.WHITE}, 3, 0)
+        add(Definitions.StripType.APP_STROBES, "Strobe_T (Uni)", {Definitions.ColorNdx.WHITE}, 1, 0)
         add(Definitions.StripType.PV, "PAPI_VASI", {Definitions.ColorNdx.PAPI_WHITE, Definitions.ColorNdx.PAPI_RED}, 1, 3)
     End Sub
 
@@ -173,12 +174,12 @@ Public Class CompileTests
         Dim doc As XmlDocument = ReadPackageXML()
         Dim titles As New HashSet(Of String)(File.ReadAllLines(Path.Combine(sPackage, "SimObjects", "CMPL", "Sim.cfg")).Where(Function(s) s.Trim.StartsWith("title=")).Select(Function(s) s.Trim.Substring(6)))
         Dim objs As XmlNodeList = doc.GetElementsByTagName("SimObject")
-        Assert.Equal(9, objs.Count)    ' the bars' lights are one more
-        ' Each light's model is a sim.cfg title, of a type EVMEREX groups (EDGE, APPROACH_T, PAPI_VASI).
+        Assert.Equal(10, objs.Count)    ' the bars' lights are one more
+        ' Each light's model is a sim.cfg title, of a type EVMEREX groups (EDGE, APPROACH_T, STROBE_T, PAPI_VASI).
         For Each o As XmlElement In objs
             Dim m As XmlElement = CType(o.SelectSingleNode("Model"), XmlElement)
             Assert.Contains(m.GetAttribute("SimTitle"), titles)
-            Assert.Contains(m.GetAttribute("Type"), {"EDGE", "APPROACH_T", "PAPI_VASI"})
+            Assert.Contains(m.GetAttribute("Type"), {"EDGE", "APPROACH_T", "STROBE_T", "PAPI_VASI"})
         Next
         Dim pv As XmlElement = CType(doc.SelectSingleNode("//PAPI_VASI"), XmlElement)
         Assert.Equal({"3", "PAPI"}, {pv.GetAttribute("Slope"), pv.GetAttribute("Type")})    ' the unit's own slope, not the strip's
