@@ -425,9 +425,10 @@ Partial Public Class MainPanel
     End Sub
     ''' <summary>
     ''' Two bars across the runway at the point given, one out from each edge (BAR_OTHER, each bar
-    ''' from its offset outward, lights spread at the spacing; offset and spacing in display units).
+    ''' from its offset outward, lights spread at the spacing; offset and spacing in display units),
+    ''' in place of stripOld when given (Edit Light Bars).
     ''' </summary>
-    Friend Sub PlaceLightBars(iSurface As Integer, posn As Geography.LatLon, plc As Placement, sQty As String, sSpacing As String)
+    Friend Sub PlaceLightBars(iSurface As Integer, posn As Geography.LatLon, plc As Placement, sQty As String, sSpacing As String, Optional stripOld As Strip = Nothing)
         Dim snap As New List(Of Strip)(listStrips)
         Dim rwy As Runway = GetRunway(listSurfaces(iSurface).Name)
         Dim strip As New Strip
@@ -458,23 +459,20 @@ Partial Public Class MainPanel
             Next
         Next
         MakePoints_Strip(strip)
+        listStrips.Remove(stripOld)
         listStrips.Add(strip)
         RecordUndo(snap)
     End Sub
     Private Sub cmnuEdit_LightBar_Click(sender As Object, e As EventArgs) Handles cmnuEdit_LightBar.Click
-        Dim strip As Strip = listStrips(iStrip_Context).DeepCopy
-        Dim snap As New List(Of Strip)(listStrips)
+        Dim strip As Strip = listStrips(iStrip_Context)
 
         Dim sQty As String = AskNumber("Lights per bar", strip.Qty_Lights)
         If sQty = "" Then Exit Sub
         Dim sSpacing As String = AskNumber("Spacing of the lights in a bar (" & sUnits_Dist & ")", strip.Spacing_Lights)
         If sSpacing = "" Then Exit Sub
-        strip.Qty_Lights = sQty : strip.Spacing_Lights = sSpacing
-        For Each p As Placement In strip.Placements
-            p.Qty_Lights = GetIntegerString(sQty) : p.Spacing_Lights = GetNumericString_Dist(sSpacing)
-        Next
-        listStrips(iStrip_Context) = strip
-        RecordUndo(snap)
+        ' placed anew (a placement per light) where the bars stand: the middle of their lights
+        Dim posn As New Geography.LatLon(strip.Placements.Average(Function(p) p.Posn.Lat), strip.Placements.Average(Function(p) p.Posn.Lon))
+        PlaceLightBars(listSurfaces.FindIndex(Function(sf) sf.Name = strip.SurfaceRef), posn, strip.Placements(0).DeepCopy, sQty, sSpacing, strip)
     End Sub
     ''' <summary>
     ''' Asks for model and colour, with those of plcFrom (or the last used) offered. Returns a
