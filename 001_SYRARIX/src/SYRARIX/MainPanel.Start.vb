@@ -87,11 +87,8 @@ Partial Public Class MainPanel
         ' the displayed area keeps its right edge (DisplayArea), so it moves with the map's right edge
         Static ctlsRight() As Control = Controls.Cast(Of Control).Where(Function(c) c.Left >= pbData.Right Or c Is lblDisplayedArea).ToArray
         Static ctlsBelow() As Control = Controls.Cast(Of Control).Where(Function(c) c.Bottom > pbData.Bottom).ToArray
-        For Each c As Control In Controls
-            If c Is pbData Or c Is mnu Then Continue For
-            If ctlsRight.Contains(c) Then c.Left += dx
-            If ctlsBelow.Contains(c) Then c.Top += dy
-        Next
+        For Each c As Control In ctlsRight : c.Left += dx : Next
+        For Each c As Control In ctlsBelow : c.Top += dy : Next
         pbData.Size = New Size(pbData.Width + dx, pbData.Height + dy)
         If nInc_Lat <> 0 Then CalcScalingFactors(True) : DisplayArea()
     End Sub
