@@ -31,7 +31,6 @@ Public Class MapTests
         Return New Point(CInt((nLon - DisplayData.nLon_Orig) * DisplayData.nInc_Lon), CInt((DisplayData.nLat_Orig - nLat) * DisplayData.nInc_Lat))
     End Function
 
-    ' Raises a control's event as the control itself does (its protected On... method).
     Private Shared Function Mouse(x As Integer, y As Integer) As MouseEventArgs
         Return New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)
     End Function

@@ -147,7 +147,6 @@ Partial Public Class MainPanel
         nSim_Hdg = nHdg
         nSim_Alt = nAlt
         tbGroundElev.Text = (nElev / k2M_Elev).ToString("0")
-        lblGroundElev_Units.Text = "   " & sUnits_Elev & "."
         ' redrawn when the aircraft moves on the map, also when the view has moved under it
         Dim nX As Integer = CInt((nLon - nLon_Orig) * nInc_Lon)
         Dim nY As Integer = CInt((nLat_Orig - nLat) * nInc_Lat)
