@@ -113,10 +113,16 @@ Public Class LightsTests
     Public Sub RunwayForm_PlacesEdgeAndCentreLine_AgainReplaces_UndoRedo()
         TestEnv.OnUI(Sub()
                          Capture(Runway(), -1, -1)
+                         Dim bGoEmpty As Boolean = True
                          ClickWithDialog(Of PlaceRwyLights)(frm.cmnuEdge_CL, Sub(d)
                                                                                  d.rbIntensity_Hi.Checked = True : d.chkCL.Checked = True
+                                                                                 ' a centre-line spacing left empty (as a refused entry leaves it): Place Lights goes off
+                                                                                 Dim sSpacing As String = d.tbSpacing_CL.Text
+                                                                                 d.tbSpacing_CL.Text = "" : TestEnv.Raise(d.tbSpacing_CL, "OnLostFocus", EventArgs.Empty) : bGoEmpty = d.btnGo.Enabled
+                                                                                 d.tbSpacing_CL.Text = sSpacing : TestEnv.Raise(d.tbSpacing_CL, "OnLostFocus", EventArgs.Empty)
                                                                                  d.btnGo.PerformClick()
                                                                              End Sub)
+                         Assert.False(bGoEmpty)
                          Assert.Equal({StripType.RWY_EDGE_LEFT, StripType.RWY_EDGE_RIGHT, StripType.RWY_CTRLINE}, Types())
                          Assert.All(listStrips, Sub(s) Assert.True(s.Placements.Count > 10 And s.SurfaceRef = listSurfaces(Runway()).Name))
                          ' the centre line runs end to end at one spacing, across the centre too

@@ -346,8 +346,10 @@ Public Class PlaceRwyLights
         If tb.Text <> "" Then
             ' The edge offset may be zero or negative, while every other field must be positive.
             ' An empty field is not checked here.
-            If Single.TryParse(tb.Text, fTest) AndAlso ((sender Is tbOffset_Edge) Or fTest > 0.0) Then EnableControls() Else InputError_TB(sender, "")
+            If Not (Single.TryParse(tb.Text, fTest) AndAlso ((sender Is tbOffset_Edge) Or fTest > 0.0)) Then InputError_TB(sender, "")
         End If
+        ' Also after a refused or emptied field, so Place Lights is not left on for an empty one.
+        EnableControls()
     End Sub
     Private Sub btnGo_Click(sender As Object, e As EventArgs) Handles btnGo.Click
 
