@@ -197,15 +197,18 @@ Public Class LightsTests
                          frm.btnUndo.PerformClick()
                          Assert.Same(strobes, listStrips(0))
 
-                         ' a threshold bar with its centre light: the runway end's edit with no change gives the same bar
-                         placeApproach("ALSF2")
-                         Dim bar As Strip = listStrips.Single(Function(s) s.Type = StripType.APP_THRESHOLD)
-                         Assert.Equal(1, bar.Placements.Count Mod 2)
-                         Capture(-1, listStrips.IndexOf(bar), 0)
-                         ClickWithDialog(Of PlaceAppLights)(frm.cmnuEdit_RunwayEnd, Sub(d) d.btnGo.PerformClick())
-                         Dim bar2 As Strip = listStrips.Single(Function(s) s.Type = StripType.APP_THRESHOLD)
-                         Assert.NotSame(bar, bar2)
-                         Assert.Equal({bar.Length, bar.Placements.Count.ToString}, {bar2.Length, bar2.Placements.Count.ToString})
+                         ' a threshold bar (ALSF2's with its centre light): the runway end's edit with no change gives the same
+                         ' bar; so too for the metric CALVERT2 placed over ALSF2's feet
+                         For Each sConfig As String In {"ALSF2", "CALVERT2"}
+                             placeApproach(sConfig)
+                             Dim bar As Strip = listStrips.Single(Function(s) s.Type = StripType.APP_THRESHOLD)
+                             If sConfig = "ALSF2" Then Assert.Equal(1, bar.Placements.Count Mod 2)
+                             Capture(-1, listStrips.IndexOf(bar), 0)
+                             ClickWithDialog(Of PlaceAppLights)(frm.cmnuEdit_RunwayEnd, Sub(d) d.btnGo.PerformClick())
+                             Dim bar2 As Strip = listStrips.Single(Function(s) s.Type = StripType.APP_THRESHOLD)
+                             Assert.NotSame(bar, bar2)
+                             Assert.Equal({bar.Length, bar.Placements.Count.ToString}, {bar2.Length, bar2.Placements.Count.ToString})
+                         Next
                      End Sub)
     End Sub
 

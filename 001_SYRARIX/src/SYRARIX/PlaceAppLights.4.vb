@@ -447,6 +447,8 @@ Partial Public Class PlaceAppLights
         If bImperial Xor k2M_Dist <> 1 Then      'the configuration's units differ from the current units
             Preferences.SetUnits(False, bImperial, Not bGetStock)
         End If
+        ' The values are written in these units, so the strips' feet bit (16) follows them.
+        fFlags = (fFlags And Not 16) Or ((k2M_Dist <> 1) And 16)
         ' A touchdown-zone length is derived only when none was given but a model was chosen,
         ' which here means ALSF2 and CALVERT2.
         If tbTDZone_Length.Text = "" And cbTDZone_ModelName.Text <> "" Then
