@@ -152,6 +152,7 @@ Public Class LightsTests
     <Fact>
     Public Sub TaxiwayForm_LightsTheRowsChosen()
         TestEnv.OnUI(Sub()
+                         Dim link As TwyLink = listTwyLinks(listSurfaces(Taxiway()).Segments(0).Index), nFlags As Integer = link.Flags
                          Capture(Taxiway(), -1, -1)
                          ClickWithDialog(Of PlaceTwyLights)(frm.cmnuEdge_CL, Sub(d)
                                                                                  d.chkEdge_Left.Checked = True : d.chkCL.Checked = True
@@ -159,6 +160,10 @@ Public Class LightsTests
                                                                              End Sub)
                          Assert.Equal({StripType.TWY_EDGE_LEFT, StripType.TWY_CTRLINE}, Types())
                          Assert.All(listStrips, Sub(s) Assert.True(s.Placements.Count > 0 And s.SurfaceRef = listSurfaces(Taxiway()).Name))
+                         ' Undo takes back the links' rows with the lights
+                         frm.btnUndo.PerformClick()
+                         Assert.Empty(listStrips)
+                         Assert.Equal(nFlags, link.Flags)
                      End Sub)
     End Sub
 

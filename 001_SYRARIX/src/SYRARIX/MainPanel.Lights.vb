@@ -172,15 +172,24 @@ Partial Public Class MainPanel
         If iSegment_Context >= 0 AndAlso Not listSurfaces(iSurface_Selected).Segments.Exists(Function(sg) (sg.Flags And SegmentFlag.Selected) <> 0) Then
             listSurfaces(iSurface_Selected).Segments(iSegment_Context).Flags = listSurfaces(iSurface_Selected).Segments(iSegment_Context).Flags Or SegmentFlag.Selected
         End If
-        Dim links As List(Of UndoRedo) = listSurfaces(iSurface_Selected).Segments.ConvertAll(Function(sg) New UndoRedo(0, Nothing, Nothing) With {.Link = listTwyLinks(sg.Index), .LinkFlags = listTwyLinks(sg.Index).Flags})
+        Dim links As List(Of UndoRedo) = SurfaceLinks(iSurface_Selected)
         Dim frm As New EditLinkLights
         If frm.Open() Then
             Dim snap As New List(Of Strip)(listStrips)
             GetTwyLights(listStrips, iSurface_Selected)
-            RecordUndo(snap, links.FindAll(Function(u) ((u.Link.Flags Xor u.LinkFlags) And LinkFlag.Lights_Mask) <> 0))
+            RecordUndo(snap, links.FindAll(AddressOf LightsChanged))
         End If
         frm.Dispose()
     End Sub
+    ''' <summary>
+    ''' The surface's links with their light flags as they are now, kept for an undo step.
+    ''' </summary>
+    Private Function SurfaceLinks(iSurface As Integer) As List(Of UndoRedo)
+        Return listSurfaces(iSurface).Segments.ConvertAll(Function(sg) New UndoRedo(0, Nothing, Nothing) With {.Link = listTwyLinks(sg.Index), .LinkFlags = listTwyLinks(sg.Index).Flags})
+    End Function
+    Private Function LightsChanged(u As UndoRedo) As Boolean
+        Return ((u.Link.Flags Xor u.LinkFlags) And LinkFlag.Lights_Mask) <> 0
+    End Function
     ''' <summary>
     ''' The Place forms find their surface from iSurface_Selected, else from the selected strip.
     ''' </summary>
@@ -215,6 +224,7 @@ Partial Public Class MainPanel
     ''' </summary>
     Friend Sub PlaceTwyStrips(iSurface As Integer, listNew As List(Of Strip))
         Dim snap As New List(Of Strip)(listStrips)
+        Dim links As List(Of UndoRedo) = SurfaceLinks(iSurface)
         Dim fRows As Integer = 0
 
         For Each strip As Strip In listNew
@@ -239,7 +249,7 @@ Partial Public Class MainPanel
             listTwyLinks(segment.Index).Flags = (listTwyLinks(segment.Index).Flags And Not LinkFlag.Lights_Mask) Or fRows
         Next
         GetTwyLights(listStrips, iSurface)
-        RecordUndo(snap)
+        RecordUndo(snap, links.FindAll(AddressOf LightsChanged))
     End Sub
 
     '==========================================================================================================
