@@ -224,17 +224,24 @@ Public Class LightsTests
                          Dim link As TwyLink = listTwyLinks(listSurfaces(iTwy).Segments(0).Index)
                          Dim nFlags As Integer = link.Flags
                          listSurfaces(iTwy).Segments(0).Flags = listSurfaces(iTwy).Segments(0).Flags Or SegmentFlag.Selected    ' clicked on the map
-                         Capture(iTwy, -1, -1)
-                         ClickWithDialog(Of EditLinkLights)(frm.cmnuEditLinkLighting, Sub(d)
-                                                                                         d.chkLights_C.Checked = Not d.chkLights_C.Checked
-                                                                                         d.btnGo.PerformClick()
-                                                                                     End Sub)
+                         Dim edit As Action(Of Boolean) = Sub(bToggle)
+                                                              Capture(iTwy, -1, -1)
+                                                              ClickWithDialog(Of EditLinkLights)(frm.cmnuEditLinkLighting, Sub(d)
+                                                                                                                              If bToggle Then d.chkLights_C.Checked = Not d.chkLights_C.Checked
+                                                                                                                              d.btnGo.PerformClick()
+                                                                                                                          End Sub)
+                                                          End Sub
+                         edit(True)
                          Assert.NotEqual(nFlags, link.Flags)
                          frm.btnUndo.PerformClick()
                          Assert.Equal(nFlags, link.Flags)
                          Assert.Empty(listStrips)
                          frm.btnRedo.PerformClick()
                          Assert.NotEqual(nFlags, link.Flags)
+                         ' an edit back, undone, then the form opened and closed with no change: Redo still redoes the edit
+                         edit(True) : frm.btnUndo.PerformClick() : edit(False)
+                         frm.btnRedo.PerformClick()
+                         Assert.Equal(nFlags And LinkFlag.Lights_Mask, link.Flags And LinkFlag.Lights_Mask)
                      End Sub)
     End Sub
 
