@@ -80,6 +80,20 @@ Public Class CompileTests
     End Sub
 
     ''' <summary>
+    ''' The build puts the compile's data files and tools beside the program; the test host runs from
+    ''' its own folder, which keeps them from run to run: there they are put anew, this build's alone.
+    ''' </summary>
+    Private Shared Sub CopyData()
+        Dim dirOut As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Dim sApp As String = Path.GetFullPath(Path.Combine(dirOut.FullName, "..", "..", "..", "..", "src", "bin", dirOut.Parent.Name, dirOut.Name))
+        For Each sDir As String In {"Effects", "P3D Files", "BaseModels", "Textures", "FS9 Compilers"}
+            If Directory.Exists(Path.Combine(TestEnv.StartupPath, sDir)) Then Directory.Delete(Path.Combine(TestEnv.StartupPath, sDir), True)
+            FileIO.FileSystem.CopyDirectory(Path.Combine(sApp, sDir), Path.Combine(TestEnv.StartupPath, sDir))
+        Next
+        File.Copy(Path.Combine(sApp, "LockheedMartin.Prepar3D.SimConnect.dll"), Path.Combine(TestEnv.StartupPath, "LockheedMartin.Prepar3D.SimConnect.dll"), True)
+    End Sub
+
+    ''' <summary>
     ''' Opens Compile for sim fFSVer (its folder under sSim, bglcomp set as that sim's compiler path),
     ''' lets setup fill the form, presses Save and returns the message boxes shown; bAgain keeps the
     ''' output of the compile before.
@@ -89,19 +103,7 @@ Public Class CompileTests
         Dim frm As MakeLibrary = Nothing
         Dim bDone As Boolean = False
         Dim sStart As String = TestEnv.StartupPath
-        ' The build puts the compile's data files and tools beside the program; the test host runs from its own folder.
-        Dim dirOut As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Dim sApp As String = Path.GetFullPath(Path.Combine(dirOut.FullName, "..", "..", "..", "..", "src", "bin", dirOut.Parent.Name, dirOut.Name))
-        For Each sDir As String In {"Effects", "P3D Files", "BaseModels", "Textures", "FS9 Compilers"}
-            For Each sFile As String In Directory.GetFiles(Path.Combine(sApp, sDir), "*", SearchOption.AllDirectories)
-                Dim sTo As String = sStart & sFile.Substring(sApp.Length)
-                Directory.CreateDirectory(Path.GetDirectoryName(sTo))
-                File.Copy(sFile, sTo, True)
-            Next
-        Next
-        For Each sFile As String In {"LockheedMartin.Prepar3D.SimConnect.dll"}
-            File.Copy(Path.Combine(sApp, sFile), Path.Combine(sStart, sFile), True)
-        Next
+        CopyData()
         For Each sDir As String In {Path.Combine(sStart, "Projects", "CMPL"), sPackage, sScenery}
             If Directory.Exists(sDir) And Not bAgain Then Directory.Delete(sDir, True)
         Next
