@@ -68,14 +68,33 @@ Public Class CompileTests
         add(Definitions.StripType.PV, "PAPI_VASI", {Definitions.ColorNdx.PAPI_WHITE, Definitions.ColorNdx.PAPI_RED}, 1, 3)
     End Sub
 
-    ''' <summary>Light bars as Add Dual Light Bars places them (5 lights a bar) across the test airport's runway.</summary>
-    Private Shared Sub PlaceBars()
+    ''' <summary>
+    ''' On the test airport's runway: light bars as Add Dual Light Bars places them (5 lights a bar)
+    ''' and a MALSR as the approach form's Go places it for the primary end.
+    ''' </summary>
+    Private Shared Sub PlaceOnRunway()
         TestEnv.OnUI(Sub()
                          Assert.True(AirportSurfaces.GetAirportOutlines(Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data", "XTST.xml")), "XTST"))
                          Dim iRwy As Integer = Common.listSurfaces.FindIndex(Function(s) AirportSurfaces.GetRunway(s.Name) IsNot Nothing)
                          Dim p As New Definitions.Placement With {.ModelIndex = Lists.GetModelIndex("Edge"), .Flags = 2}
                          p.ColorIndex.Add(Definitions.ColorNdx.WHITE)
                          TestEnv.MainPanel().PlaceLightBars(iRwy, AirportSurfaces.GetRunway(Common.listSurfaces(iRwy).Name).Posn_Ctr, p, "5", "5")
+                         CopyData()    ' the approach form lists the models of the base model folders
+                         Dim listOld As New List(Of Definitions.Strip), listNew As New List(Of Definitions.Strip)
+                         Dim tmr As New Timer With {.Interval = 100}
+                         AddHandler tmr.Tick, Sub()
+                                                  Dim d As PlaceAppLights = Application.OpenForms.OfType(Of PlaceAppLights).FirstOrDefault
+                                                  If d Is Nothing OrElse Not d.Visible Then Return
+                                                  tmr.Stop()
+                                                  d.rbEnd_Pri.Checked = True
+                                                  d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("MALSR")
+                                                  d.btnGo.PerformClick()
+                                              End Sub
+                         tmr.Start()
+                         Common.iSurface_Selected = iRwy
+                         Call New PlaceAppLights().Open(listOld, listNew, False, -1)
+                         tmr.Dispose()
+                         TestEnv.MainPanel().ReplaceStrips(listOld, listNew)
                      End Sub)
     End Sub
 
@@ -171,12 +190,14 @@ Public Class CompileTests
     <Fact>
     Public Sub CompileP3D_WritesPackageWithOneSimObjectPerLight()
         OnUI(AddressOf PlaceLights)
-        PlaceBars()
+        PlaceOnRunway()
         Dim msgs As List(Of String) = Compile(FSVersion.FSVER_PV4, 2, "")
         Dim doc As XmlDocument = ReadPackageXML()
         Dim titles As New HashSet(Of String)(File.ReadAllLines(Path.Combine(sPackage, "SimObjects", "CMPL", "Sim.cfg")).Where(Function(s) s.Trim.StartsWith("title=")).Select(Function(s) s.Trim.Substring(6)))
         Dim objs As XmlNodeList = doc.GetElementsByTagName("SimObject")
-        Assert.Equal(10, objs.Count)    ' the bars' lights are one more
+        Assert.Equal(22, objs.Count)    ' the MALSR's 12 and the bars' light are more
+        ' the MALSR's 7 towers and 5 strobes stand on the ground
+        Assert.Equal(12, objs.Cast(Of XmlElement).Count(Function(o) o.SelectSingleNode("Placement/@AGL").Value = "True"))
         ' Each light's model is a sim.cfg title, of a type EVMEREX groups (EDGE, APPROACH_T, STROBE_T, PAPI_VASI).
         For Each o As XmlElement In objs
             Dim m As XmlElement = CType(o.SelectSingleNode("Model"), XmlElement)
@@ -218,7 +239,7 @@ Public Class CompileTests
     <Fact>
     Public Sub CompileFSX_MakesModelsAndBGLsInSceneryFolder()
         OnUI(AddressOf PlaceLights)
-        PlaceBars()
+        PlaceOnRunway()
         Dim msgs As List(Of String) = Compile(FSVersion.FSVER_FSX, 1, sScenery)
         Assert.NotEmpty(Directory.GetFiles(Path.Combine(sProject, "Lights", "FSX", "Mdls"), "*.mdl"))
         ' bases in FSX format, BGL_LIGHT lights in FS9 format through BGLC_9
@@ -227,6 +248,9 @@ Public Class CompileTests
         Assert.Contains(msgs, Function(s) s.StartsWith("FSX light libraries created"))
         ' a light fixture under each of the bars' 10 lights
         Assert.Equal(11, File.ReadAllText(Path.Combine(sProject, "Lights", "FSX", "EVMEREX_CMPL_Bases_9.xml")).Split({"<LibraryObject"}, StringSplitOptions.None).Length)
+        ' the MALSR's 12 lights stand on the ground
+        Dim sLights As String = File.ReadAllText(Path.Combine(sProject, "Lights", "FSX", "EVMEREX_CMPL_Lights_9.xml"))
+        Assert.Equal(13, sLights.Split({"altitudeIsAgl=""TRUE"""}, StringSplitOptions.None).Length)
 
         ' compiled again into the same folder: the old libraries are replaced
         File.SetLastWriteTime(Path.Combine(sScenery, "EVMEREX_CMPL_Bases_X.bgl"), New Date(2000, 1, 1))

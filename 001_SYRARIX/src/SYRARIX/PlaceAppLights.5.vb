@@ -522,6 +522,7 @@ Partial Public Class PlaceAppLights
     ''' </summary>
     Private Sub SaveStrip(ByRef strip As Definitions.Strip, ByVal bChkOnRunway As Boolean)
         If (strip.Placements.Count > 0) Then
+            strip.Placements.ForEach(Sub(p) p.Flags = p.Flags Or PlacementFlag.AGL) ' their heights are above the ground
             MakePoints_Strip(strip)
             If (bChkOnRunway) Then
                 CheckOnRunway(strip, True)

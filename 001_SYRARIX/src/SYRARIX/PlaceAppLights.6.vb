@@ -488,7 +488,7 @@ Partial Public Class PlaceAppLights
         place.ColorIndex.Add(6)
         place.ColorIndex.Add(0)
         place.Hdg = rwyHeading
-        place.Elev = 2 ' meters; not that this const matters 
+        place.Elev = 2 ' meters
         place.Qty_Lights = newStrip.Qty_Lights
         If newStrip.Spacing_Lights <> "" Then
             place.Spacing_Lights = Double.Parse(newStrip.Spacing_Lights) * k2M_Dist
