@@ -69,16 +69,22 @@ Public Class CompileTests
     End Sub
 
     ''' <summary>
-    ''' On the test airport's runway: light bars as Add Dual Light Bars places them (5 lights a bar)
-    ''' and a MALSR as the approach form's Go places it for the primary end.
+    ''' On the test airport's runway: light bars as Add Dual Light Bars places them (white, 5 lights a
+    ''' bar, at the middle and alike 300 m on; red, 3 a bar, 300 m back) and a MALSR as the approach
+    ''' form's Go places it for the primary end.
     ''' </summary>
     Private Shared Sub PlaceOnRunway()
         TestEnv.OnUI(Sub()
                          Assert.True(AirportSurfaces.GetAirportOutlines(Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data", "XTST.xml")), "XTST"))
                          Dim iRwy As Integer = Common.listSurfaces.FindIndex(Function(s) AirportSurfaces.GetRunway(s.Name) IsNot Nothing)
-                         Dim p As New Definitions.Placement With {.ModelIndex = Lists.GetModelIndex("Edge"), .Flags = 2}
-                         p.ColorIndex.Add(Definitions.ColorNdx.WHITE)
-                         TestEnv.MainPanel().PlaceLightBars(iRwy, AirportSurfaces.GetRunway(Common.listSurfaces(iRwy).Name).Posn_Ctr, p, "5", "5")
+                         Dim rwy As Definitions.Runway = AirportSurfaces.GetRunway(Common.listSurfaces(iRwy).Name)
+                         For Each bar As Integer() In {({Definitions.ColorNdx.WHITE, 0, 5}), ({Definitions.ColorNdx.RED, -300, 3}), ({Definitions.ColorNdx.WHITE, 300, 5})}
+                             Dim p As New Definitions.Placement With {.ModelIndex = Lists.GetModelIndex("Edge"), .Flags = 2}
+                             p.ColorIndex.Add(bar(0))
+                             Dim posn As New Geography.LatLon
+                             Geography.PositionFromDistAndHeading(rwy.Posn_Ctr, bar(1), rwy.Heading, posn)
+                             TestEnv.MainPanel().PlaceLightBars(iRwy, posn, p, CStr(bar(2)), CStr(bar(2)))
+                         Next
                          CopyData()    ' the approach form lists the models of the base model folders
                          Dim listOld As New List(Of Definitions.Strip), listNew As New List(Of Definitions.Strip)
                          Dim tmr As New Timer With {.Interval = 100}
@@ -195,9 +201,13 @@ Public Class CompileTests
         Dim doc As XmlDocument = ReadPackageXML()
         Dim titles As New HashSet(Of String)(File.ReadAllLines(Path.Combine(sPackage, "SimObjects", "CMPL", "Sim.cfg")).Where(Function(s) s.Trim.StartsWith("title=")).Select(Function(s) s.Trim.Substring(6)))
         Dim objs As XmlNodeList = doc.GetElementsByTagName("SimObject")
-        Assert.Equal(22, objs.Count)    ' the MALSR's 12 and the bars' light are more
+        Assert.Equal(24, objs.Count)    ' the MALSR's 12 and a light for each of the 3 pairs of bars are more
         ' the MALSR's 7 towers and 5 strobes stand on the ground
         Assert.Equal(12, objs.Cast(Of XmlElement).Count(Function(o) o.SelectSingleNode("Placement/@AGL").Value = "True"))
+        ' each pair of bars: its light model of its own, at its own place (the middle of its lights)
+        Dim bars As List(Of XmlElement) = objs.Cast(Of XmlElement).Where(Function(o) o.SelectSingleNode("Runway/@Use").Value = "").ToList
+        Assert.Equal(Common.listStrips_Data.Where(Function(s) s.Type = Definitions.StripType.BAR_OTHER).Select(Function(s) s.RefPosn.Lat.ToString("G", Globalization.CultureInfo.InvariantCulture)), bars.Select(Function(o) o.SelectSingleNode("Placement/@Lat").Value))
+        Assert.Equal(3, bars.Select(Function(o) o.SelectSingleNode("Model/@SimTitle").Value).Distinct.Count)
         ' Each light's model is a sim.cfg title, of a type EVMEREX groups (EDGE, APPROACH_T, STROBE_T, PAPI_VASI).
         For Each o As XmlElement In objs
             Dim m As XmlElement = CType(o.SelectSingleNode("Model"), XmlElement)
@@ -246,11 +256,14 @@ Public Class CompileTests
         Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Bases_X.bgl")))
         Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Lights_9.bgl")))
         Assert.Contains(msgs, Function(s) s.StartsWith("FSX light libraries created"))
-        ' a light fixture under each of the bars' 10 lights
-        Assert.Equal(11, File.ReadAllText(Path.Combine(sProject, "Lights", "FSX", "EVMEREX_CMPL_Bases_9.xml")).Split({"<LibraryObject"}, StringSplitOptions.None).Length)
-        ' the MALSR's 12 lights stand on the ground
+        ' a light fixture under each of the white bars' 20 lights (the red bars' 6 go with the X bases, their fixture model being made for them)
+        Assert.Equal(21, File.ReadAllText(Path.Combine(sProject, "Lights", "FSX", "EVMEREX_CMPL_Bases_9.xml")).Split({"<LibraryObject"}, StringSplitOptions.None).Length)
+        ' the MALSR's 12 lights stand on the ground; each pair of bars has its light at its own place
         Dim sLights As String = File.ReadAllText(Path.Combine(sProject, "Lights", "FSX", "EVMEREX_CMPL_Lights_9.xml"))
         Assert.Equal(13, sLights.Split({"altitudeIsAgl=""TRUE"""}, StringSplitOptions.None).Length)
+        For Each s As Definitions.Strip In Common.listStrips_Data.Where(Function(st) st.Type = Definitions.StripType.BAR_OTHER)
+            Assert.Contains("lat=""" & s.RefPosn.Lat.ToString("G", Globalization.CultureInfo.InvariantCulture) & """", sLights)
+        Next
 
         ' compiled again into the same folder: the old libraries are replaced
         File.SetLastWriteTime(Path.Combine(sScenery, "EVMEREX_CMPL_Bases_X.bgl"), New Date(2000, 1, 1))

@@ -437,7 +437,7 @@ Partial Public Class MainPanel
 
         strip.Type = StripType.BAR_OTHER
         strip.SurfaceRef = listSurfaces(iSurface).Name
-        strip.Config = listLights(plc.ModelIndex).BaseModel
+        strip.Config = listLights(plc.ModelIndex).BaseModel & "_" & Guid.NewGuid.ToString("N") ' Compile names the bars' models by it, so each pair has its own (lights, offsets, place)
         strip.ModelName = listLights(plc.ModelIndex).Name
         strip.Flags = strip.Flags Or (plc.Flags And StripFlag.INTENSITY_MASK) Or StripFlag.BAR_OFFSET_TO_OUTER Or StripFlag.BAR_SPREAD_SPACING
         strip.Offset_FromCL = ((rwy.Width / 2 + nRwy_This_Offset_Edge) / k2M_Dist).ToString(sFormat_Dist)
