@@ -219,6 +219,7 @@ Public Class CompileTests
         Assert.True(File.Exists(Path.Combine(sPackage, "add-on.xml")))
         Assert.True(File.Exists(Path.Combine(sPackage, "EVMEREX (SimObjects).exe")))
         Assert.True(File.Exists(Path.Combine(sPackage, "Scenery", "scenery", "EVMEREX_CMPL_Bases_X.bgl")))
+        Assert.False(File.Exists(Path.Combine(sPackage, "Scenery", "scenery", "EVMEREX_CMPL_Bases_9.bgl")))    ' no FS9 bases, which would need the FS9 compiler
         Assert.Contains(msgs, Function(s) s.StartsWith("P3Dv4 light libraries created"))
     End Sub
 
@@ -256,8 +257,8 @@ Public Class CompileTests
         Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Bases_X.bgl")))
         Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Lights_9.bgl")))
         Assert.Contains(msgs, Function(s) s.StartsWith("FSX light libraries created"))
-        ' a light fixture under each of the white bars' 20 lights (the red bars' 6 go with the X bases, their fixture model being made for them)
-        Assert.Equal(21, File.ReadAllText(Path.Combine(sProject, "Lights", "FSX", "EVMEREX_CMPL_Bases_9.xml")).Split({"<LibraryObject"}, StringSplitOptions.None).Length)
+        ' a light fixture under each of the bars' 26 lights, with the 21 other lights' bases all in FSX format (a fixture model made before is reused in its own format)
+        Assert.Equal(48, File.ReadAllText(Path.Combine(sProject, "Lights", "FSX", "EVMEREX_CMPL_Bases_X.xml")).Split({"<LibraryObject"}, StringSplitOptions.None).Length)
         ' the MALSR's 12 lights stand on the ground; each pair of bars has its light at its own place
         Dim sLights As String = File.ReadAllText(Path.Combine(sProject, "Lights", "FSX", "EVMEREX_CMPL_Lights_9.xml"))
         Assert.Equal(13, sLights.Split({"altitudeIsAgl=""TRUE"""}, StringSplitOptions.None).Length)

@@ -829,6 +829,7 @@ Partial Public Class MakeLibrary
                                 sError = MakeBaseModel(mrDouble, listModelRef, -nIndex - 1, False, False)
                             Else
                                 mrDouble.guid = listModelRef(nIndex).guid
+                                mrDouble.fFSVer_Mdl = listModelRef(nIndex).fFSVer_Mdl
                             End If
 
                             ' The bar's own model is attached to the plain base model through
