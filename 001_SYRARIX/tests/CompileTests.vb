@@ -71,7 +71,7 @@ Public Class CompileTests
     ''' <summary>
     ''' On the test airport's runway: light bars as Add Dual Light Bars places them (white, 5 lights a
     ''' bar, at the middle and alike 300 m on; red, 3 a bar, 300 m back) and a MALSR as the approach
-    ''' form's Go places it for the primary end.
+    ''' form opened from the map's menu places it for the primary end.
     ''' </summary>
     Private Shared Sub PlaceOnRunway()
         TestEnv.OnUI(Sub()
@@ -86,21 +86,12 @@ Public Class CompileTests
                              TestEnv.MainPanel().PlaceLightBars(iRwy, posn, p, CStr(bar(2)), CStr(bar(2)))
                          Next
                          CopyData()    ' the approach form lists the models of the base model folders
-                         Dim listOld As New List(Of Definitions.Strip), listNew As New List(Of Definitions.Strip)
-                         Dim tmr As New Timer With {.Interval = 100}
-                         AddHandler tmr.Tick, Sub()
-                                                  Dim d As PlaceAppLights = Application.OpenForms.OfType(Of PlaceAppLights).FirstOrDefault
-                                                  If d Is Nothing OrElse Not d.Visible Then Return
-                                                  tmr.Stop()
-                                                  d.rbEnd_Pri.Checked = True
-                                                  d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("MALSR")
-                                                  d.btnGo.PerformClick()
-                                              End Sub
-                         tmr.Start()
-                         Common.iSurface_Selected = iRwy
-                         Call New PlaceAppLights().Open(listOld, listNew, False, -1)
-                         tmr.Dispose()
-                         TestEnv.MainPanel().ReplaceStrips(listOld, listNew)
+                         TestEnv.Capture(iRwy, -1, -1)
+                         TestEnv.ClickWithDialog(Of PlaceAppLights)(TestEnv.MainPanel().cmnuApproach, Sub(d)
+                                                                                                     d.rbEnd_Pri.Checked = True
+                                                                                                     d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("MALSR")
+                                                                                                     d.btnGo.PerformClick()
+                                                                                                 End Sub)
                      End Sub)
     End Sub
 

@@ -1,6 +1,4 @@
-Imports System.ComponentModel
 Imports System.Linq
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports SYRARIX
 
@@ -36,33 +34,6 @@ Public Class LightsTests
                      End Sub)
     End Sub
 
-    ' What the mouse hovers over when the context menu opens.
-    Private Sub Capture(iSurface As Integer, iStrip As Integer, iPlacement As Integer)
-        iSurface_Captured = iSurface : iStrip_Captured = iStrip : iPlacement_Captured = iPlacement : iSegment_Captured = -1
-        Dim e As New CancelEventArgs
-        GetType(MainPanel).GetMethod("cmnu_Opening", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {frm.cmnu, e})
-        Assert.False(e.Cancel)
-    End Sub
-    ''' <summary>Clicks item (which opens a T dialog); fill sets the dialog up and presses its Go.</summary>
-    Private Sub ClickWithDialog(Of T As Form)(item As ToolStripMenuItem, fill As Action(Of T))
-        Dim nTicks As Integer = 0
-        Dim tmr As New Timer With {.Interval = 100}
-        AddHandler tmr.Tick, Sub()
-                                 Dim dlg As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                 nTicks += 1
-                                 If dlg IsNot Nothing AndAlso dlg.Visible Then
-                                     tmr.Stop() : fill(dlg)
-                                 ElseIf nTicks > 50 Then
-                                     tmr.Stop()
-                                     For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot frm).ToList
-                                         f.Close()
-                                     Next
-                                 End If
-                             End Sub
-        tmr.Start()
-        item.PerformClick()
-        tmr.Dispose()
-    End Sub
     Private Function Surface(isWanted As Func(Of Integer, Boolean)) As Integer
         Return Enumerable.Range(0, listSurfaces.Count).First(isWanted)
     End Function

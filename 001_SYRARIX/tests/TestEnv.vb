@@ -97,6 +97,35 @@ Public Module TestEnv
         target.GetType().GetMethod(sOn, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(target, {e})
     End Sub
 
+    ''' <summary>What the mouse hovers over when the map's context menu opens (on the UI thread).</summary>
+    Public Sub Capture(iSurface As Integer, iStrip As Integer, iPlacement As Integer)
+        SYRARIX.Common.iSurface_Captured = iSurface : SYRARIX.Common.iStrip_Captured = iStrip : SYRARIX.Common.iPlacement_Captured = iPlacement : SYRARIX.Common.iSegment_Captured = -1
+        Dim e As New System.ComponentModel.CancelEventArgs
+        GetType(SYRARIX.MainPanel).GetMethod("cmnu_Opening", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frmMain, {frmMain.cmnu, e})
+        Assert.False(e.Cancel)
+    End Sub
+
+    ''' <summary>Clicks item (which opens a T dialog); fill sets the dialog up and presses its Go.</summary>
+    Public Sub ClickWithDialog(Of T As Form)(item As ToolStripMenuItem, fill As Action(Of T))
+        Dim nTicks As Integer = 0
+        Dim tmr As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler tmr.Tick, Sub()
+                                 Dim dlg As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                 nTicks += 1
+                                 If dlg IsNot Nothing AndAlso dlg.Visible Then
+                                     tmr.Stop() : fill(dlg)
+                                 ElseIf nTicks > 50 Then
+                                     tmr.Stop()
+                                     For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot frmMain).ToList
+                                         f.Close()
+                                     Next
+                                 End If
+                             End Sub
+        tmr.Start()
+        item.PerformClick()
+        tmr.Dispose()
+    End Sub
+
     ''' <summary>Closes the main window as the user does (FormClosing runs) and waits for the end.</summary>
     Public Sub CloseMainPanel()
         If uiThread Is Nothing OrElse Not uiThread.IsAlive Then Return
