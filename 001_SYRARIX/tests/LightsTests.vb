@@ -141,11 +141,16 @@ Public Class LightsTests
     <Fact>
     Public Sub ApproachAndPapiForms_PlaceForTheEnd_DeleteTakesThem_UndoBringsBack()
         TestEnv.OnUI(Sub()
+                         Dim bGoEmpty As Boolean = False
                          Dim placeApproach As Action(Of String) = Sub(sConfig)
                                                                       Capture(Runway(), -1, -1)
                                                                       ClickWithDialog(Of PlaceAppLights)(frm.cmnuApproach, Sub(d)
                                                                                                                                d.rbEnd_Pri.Checked = True
                                                                                                                                d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf(sConfig)
+                                                                                                                               ' a threshold spacing left empty (as a refused entry leaves it): Place Lights goes off
+                                                                                                                               Dim sSpacing As String = d.tbThreshold_Spacing_Lights.Text
+                                                                                                                               d.tbThreshold_Spacing_Lights.Text = "" : TestEnv.Raise(d.tbThreshold_Spacing_Lights, "OnLostFocus", EventArgs.Empty) : bGoEmpty = bGoEmpty Or (d.chkThreshold.Checked And d.btnGo.Enabled)
+                                                                                                                               d.tbThreshold_Spacing_Lights.Text = sSpacing : TestEnv.Raise(d.tbThreshold_Spacing_Lights, "OnLostFocus", EventArgs.Empty)
                                                                                                                                d.btnGo.PerformClick()
                                                                                                                            End Sub)
                                                                   End Sub
@@ -159,6 +164,10 @@ Public Class LightsTests
                                                                                    d.rbEnd_Pri.Checked = True
                                                                                    d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("PAPI-4")
                                                                                    d.chkLeft.Checked = True
+                                                                                   ' so too for an end distance left empty
+                                                                                   Dim sEnd As String = d.tbOffset_FromEnd.Text
+                                                                                   d.tbOffset_FromEnd.Text = "" : TestEnv.Raise(d.tbOffset_FromEnd, "OnLostFocus", EventArgs.Empty) : bGoEmpty = bGoEmpty Or d.btnGo.Enabled
+                                                                                   d.tbOffset_FromEnd.Text = sEnd : TestEnv.Raise(d.tbOffset_FromEnd, "OnLostFocus", EventArgs.Empty)
                                                                                    d.btnGo.PerformClick()
                                                                                End Sub)
                          Assert.Equal({StripType.APP_STROBES, StripType.PV}, Types())
@@ -185,6 +194,7 @@ Public Class LightsTests
                              Assert.NotSame(bar, bar2)
                              Assert.Equal({bar.Length, bar.Placements.Count.ToString}, {bar2.Length, bar2.Placements.Count.ToString})
                          Next
+                         Assert.False(bGoEmpty)
                      End Sub)
     End Sub
 

@@ -338,14 +338,13 @@ Partial Public Class PlaceAppLights
         End If
 
         ' Empty text is accepted; any other text must parse as a Single greater than zero.
-        ' EnableControls is skipped when the value is rejected.
         If Not (tb.Text = "") Then
             If Not (Single.TryParse(tb.Text, fValue) AndAlso fValue > 0) Then
                 InputError_TB(sender, "")
-            Else
-                EnableControls()
             End If
         End If
+        ' Also after a refused or emptied box, so Place Lights is not left on for an empty one.
+        EnableControls()
     End Sub
 
     ''' <summary>

@@ -528,12 +528,10 @@ Public Class PlacePAPI_VASI
             Dim nValue As Single
             ' Empty boxes are left to EnableControls. Zero, negatives and unparsable text are
             ' rejected.
-            If Single.TryParse(tb.Text, nValue) AndAlso nValue > 0 Then
-                EnableControls()
-            Else
-                InputError_TB(sender, "")
-            End If
+            If Not (Single.TryParse(tb.Text, nValue) AndAlso nValue > 0) Then InputError_TB(sender, "")
         End If
+        ' Also after a refused or emptied box, so Place Lights is not left on for an empty one.
+        EnableControls()
     End Sub
 
     Private Sub btnCursor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCursor.Click, btnAC.Click
