@@ -195,6 +195,9 @@ Public Class LightsTests
                              Assert.Equal({bar.Length, bar.Placements.Count.ToString}, {bar2.Length, bar2.Placements.Count.ToString})
                          Next
                          Assert.False(bGoEmpty)
+                         ' a configuration keeps its own intensity (MALSR Medium), not REIL's High
+                         placeApproach("MALSR")
+                         Assert.All(listStrips.Where(Function(s) s.Type <> StripType.PV), Sub(s) Assert.Equal(StripFlag.INTENSITY_MED, s.Flags And StripFlag.INTENSITY_MASK))
                      End Sub)
     End Sub
 

@@ -364,16 +364,16 @@ Partial Public Class PlaceAppLights
                     cbStrobes_ModelName.Text = "Strobe_T (Uni)"
 
                 ' This case runs on the second pass for every configuration. Apart from the two
-                ' checkboxes, its assignments replace whatever the first pass left in those
-                ' fields, including a new seed.
+                ' checkboxes and the intensity, its assignments replace whatever the first pass left
+                ' in those fields, including a new seed.
                 Case "REIL"
-                    ' The two checkboxes are set only when REIL itself was chosen. The forced
-                    ' second pass leaves them as the first pass set them.
+                    ' The two checkboxes and the intensity are set only when REIL itself was chosen.
+                    ' The forced second pass leaves them as the first pass set them.
                     If iPhase = 1 Then
                         chkStrobes_REIL.Checked = True               'strobes are attached to the REIL backbone
                         chkStrobes.Checked = True
+                        rbIntensity_Hi.Checked = True
                     End If
-                    rbIntensity_Hi.Checked = True
                     udStrobes_Seed.Value = oRandom.Next(1, 8)                    'make up a random seed for this instance
                     tbStrobes_Offset_FromEnd_REIL.Text = "0"
                     tbStrobes_Offset_FromEdge_REIL.Text = "40"
