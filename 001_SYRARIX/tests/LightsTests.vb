@@ -96,6 +96,10 @@ Public Class LightsTests
                          Assert.False(bGoEmpty)
                          Assert.Equal({StripType.RWY_EDGE_LEFT, StripType.RWY_EDGE_RIGHT, StripType.RWY_CTRLINE}, Types())
                          Assert.All(listStrips, Sub(s) Assert.True(s.Placements.Count > 10 And s.SurfaceRef = listSurfaces(Runway()).Name))
+                         ' no edge light where either connector (XTST's taxiway points 0 and 4) meets the runway, as Fill Gaps is off
+                         For Each fLat As Double In {47.494, 47.506}
+                             Assert.DoesNotContain(listStrips.Where(Function(s) s.Type <> StripType.RWY_CTRLINE).SelectMany(Function(s) s.Placements), Function(p) Math.Abs(p.Posn.Lat - fLat) < 0.0001 And p.Posn.Lon > -122.3)
+                         Next
                          ' the centre line runs end to end at one spacing, across the centre too
                          Dim cl As List(Of Placement) = listStrips.Single(Function(s) s.Type = StripType.RWY_CTRLINE).Placements, dist, hdg, dist0 As Double
                          Geography.CalcDistAndHeading(cl(0).Posn, cl(1).Posn, dist0, hdg, True)

@@ -651,14 +651,9 @@ Module Common
 
         For i = 0 To listSurfaces.Count - 1
             If i <> iSurface Then
-                ' Only surfaces typed Runway, Helipad, Combo, Strip or UNKNOWN are tested here;
-                ' their segment indexes point into listTwyLinks.
+                ' Only taxiway surfaces are tested here; their segment indexes point into listTwyLinks.
                 If listTwyLinks.Count > 0 AndAlso                                       'check if Links have been loaded
-                  (Not (listSurfaces(i).Type <> Definitions.SurfaceType.Runway AndAlso
-                        listSurfaces(i).Type <> Definitions.SurfaceType.Helipad AndAlso
-                        listSurfaces(i).Type <> Definitions.SurfaceType.Combo AndAlso
-                        listSurfaces(i).Type <> Definitions.SurfaceType.Strip) OrElse
-                   listSurfaces(i).Type = Definitions.SurfaceType.UNKNOWN) Then
+                   IsTwySurface(i) Then
                     For k = listSurfaces(i).Segments.Count - 1 To 0 Step -1
                         corners = listTwyLinks(listSurfaces(i).Segments(k).Index).Corners
 
