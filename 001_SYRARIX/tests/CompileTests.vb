@@ -188,11 +188,18 @@ Public Class CompileTests
     Public Sub CompileP3D_WritesPackageWithOneSimObjectPerLight()
         OnUI(AddressOf PlaceLights)
         PlaceOnRunway()
+        ' the edge lights again on runway 9, the last two at another intensity (their light model new, on a base model made before)
+        OnUI(Sub()
+                 Dim st As Definitions.Strip = CType(Utilities.DeepCopy(Common.listStrips_Data(0)), Definitions.Strip)
+                 st.SurfaceRef = "9" : st.Placements(2).Flags = 2 : st.Placements(3).Flags = 2
+                 Common.listStrips_Data.Add(st)
+             End Sub)
         Dim msgs As List(Of String) = Compile(FSVersion.FSVER_PV4, 2, "")
         Dim doc As XmlDocument = ReadPackageXML()
         Dim titles As New HashSet(Of String)(File.ReadAllLines(Path.Combine(sPackage, "SimObjects", "CMPL", "Sim.cfg")).Where(Function(s) s.Trim.StartsWith("title=")).Select(Function(s) s.Trim.Substring(6)))
         Dim objs As XmlNodeList = doc.GetElementsByTagName("SimObject")
-        Assert.Equal(24, objs.Count)    ' the MALSR's 12 and a light for each of the 3 pairs of bars are more
+        Assert.Equal(28, objs.Count)    ' the MALSR's 12, a light for each of the 3 pairs of bars and runway 9's 4 are more
+        Assert.Equal({"18", "18", "18", "18", "9", "9", "9", "9"}, objs.Cast(Of XmlElement).Where(Function(o) o.SelectSingleNode("Runway/@Use").Value = "edge").Select(Function(o) o.SelectSingleNode("Runway/@ID").Value))
         ' the MALSR's 7 towers and 5 strobes stand on the ground
         Assert.Equal(12, objs.Cast(Of XmlElement).Count(Function(o) o.SelectSingleNode("Placement/@AGL").Value = "True"))
         ' each pair of bars: its light model of its own, at its own place (the middle of its lights)

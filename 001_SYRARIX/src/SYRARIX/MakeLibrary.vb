@@ -861,9 +861,10 @@ Partial Public Class MakeLibrary
                             MakeXML_Scenery(mr, False, False, False, fFSVer)
                         End If
                     Else
-                        ' An existing model is reused. It is given this placement's position and
-                        ' light before its scenery object is written.
+                        ' An existing model is reused. It is given this strip, this placement's
+                        ' position and light before its scenery object is written.
                         mr = listModelRef(iModelFound)
+                        mr.strip = mp1
                         mr.p = mp1.Placements(nPlacement)
                         mr.light = listLights(mr.p.ModelIndex).DeepCopy
                         MakeXML_Scenery(mr, False, False, False, fFSVer)
@@ -930,6 +931,7 @@ Partial Public Class MakeLibrary
                     Else
                         mrDouble.guid = listModelRef(iModelFound).guid
                         mrDouble = listModelRef(iModelFound)
+                        mrDouble.strip = mp1
                         mrDouble.p = mp1.Placements(nPlacement)
                         mrDouble.light = listLights(mrDouble.p.ModelIndex).DeepCopy
                         MakeXML_Scenery(mrDouble, False, True, bConsolidate, fFSVer)
