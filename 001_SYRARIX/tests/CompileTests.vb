@@ -138,7 +138,7 @@ Public Class CompileTests
                          MakeLibrary.sPath_SceneryFolder = sFolder
                          MakeLibrary.Open()
                          frm = Application.OpenForms.OfType(Of MakeLibrary).First
-                         ' Activated fills the form from the shared settings (no window manager activates it here).
+                         ' Activated fills the form from the shared settings (raised here, as no window manager may run).
                          TestEnv.Raise(frm, "OnActivated", EventArgs.Empty)
                          If setup IsNot Nothing Then setup(frm)
                      End Sub)
@@ -231,6 +231,10 @@ Public Class CompileTests
                                                 frm.tbOpHours_From.Text = "07:00"
                                                 frm.tbOpHours_To.Text = "22:30"
                                                 frm.chkOpHours_24.Checked = False
+                                                ' each box left as the user leaves it, which keeps its value for the form's next activation (a window manager's)
+                                                For Each tb As TextBox In {frm.tbPCL_Value, frm.tbPCL_AutoOff, frm.tbOpHours_From, frm.tbOpHours_To}
+                                                    TestEnv.Raise(tb, "OnLostFocus", EventArgs.Empty)
+                                                Next
                                             End Sub)
         Dim doc As XmlDocument = ReadPackageXML()
         Dim pcl As XmlElement = CType(doc.SelectSingleNode("/EVMEREX/Airport/PCL"), XmlElement)
