@@ -34,6 +34,13 @@ Public Class LightsTests
                      End Sub)
     End Sub
 
+    ''' <summary>Empties tb and leaves it (as a refused entry leaves it), tells whether go is still on, and puts the text back.</summary>
+    Private Shared Function GoWhenEmptied(tb As TextBox, go As Button) As Boolean
+        Dim sText As String = tb.Text
+        tb.Text = "" : TestEnv.Raise(tb, "OnLostFocus", EventArgs.Empty)
+        GoWhenEmptied = go.Enabled
+        tb.Text = sText : TestEnv.Raise(tb, "OnLostFocus", EventArgs.Empty)
+    End Function
     Private Function Surface(isWanted As Func(Of Integer, Boolean)) As Integer
         Return Enumerable.Range(0, listSurfaces.Count).First(isWanted)
     End Function
@@ -88,9 +95,7 @@ Public Class LightsTests
                          ClickWithDialog(Of PlaceRwyLights)(frm.cmnuEdge_CL, Sub(d)
                                                                                  d.rbIntensity_Hi.Checked = True : d.chkCL.Checked = True
                                                                                  ' a centre-line spacing left empty (as a refused entry leaves it): Place Lights goes off
-                                                                                 Dim sSpacing As String = d.tbSpacing_CL.Text
-                                                                                 d.tbSpacing_CL.Text = "" : TestEnv.Raise(d.tbSpacing_CL, "OnLostFocus", EventArgs.Empty) : bGoEmpty = d.btnGo.Enabled
-                                                                                 d.tbSpacing_CL.Text = sSpacing : TestEnv.Raise(d.tbSpacing_CL, "OnLostFocus", EventArgs.Empty)
+                                                                                 bGoEmpty = GoWhenEmptied(d.tbSpacing_CL, d.btnGo)
                                                                                  d.btnGo.PerformClick()
                                                                              End Sub)
                          Assert.False(bGoEmpty)
@@ -152,9 +157,7 @@ Public Class LightsTests
                                                                                                                                d.rbEnd_Pri.Checked = True
                                                                                                                                d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf(sConfig)
                                                                                                                                ' a threshold spacing left empty (as a refused entry leaves it): Place Lights goes off
-                                                                                                                               Dim sSpacing As String = d.tbThreshold_Spacing_Lights.Text
-                                                                                                                               d.tbThreshold_Spacing_Lights.Text = "" : TestEnv.Raise(d.tbThreshold_Spacing_Lights, "OnLostFocus", EventArgs.Empty) : bGoEmpty = bGoEmpty Or (d.chkThreshold.Checked And d.btnGo.Enabled)
-                                                                                                                               d.tbThreshold_Spacing_Lights.Text = sSpacing : TestEnv.Raise(d.tbThreshold_Spacing_Lights, "OnLostFocus", EventArgs.Empty)
+                                                                                                                               bGoEmpty = bGoEmpty Or (d.chkThreshold.Checked And GoWhenEmptied(d.tbThreshold_Spacing_Lights, d.btnGo))
                                                                                                                                d.btnGo.PerformClick()
                                                                                                                            End Sub)
                                                                   End Sub
@@ -169,9 +172,7 @@ Public Class LightsTests
                                                                                    d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("PAPI-4")
                                                                                    d.chkLeft.Checked = True
                                                                                    ' so too for an end distance left empty
-                                                                                   Dim sEnd As String = d.tbOffset_FromEnd.Text
-                                                                                   d.tbOffset_FromEnd.Text = "" : TestEnv.Raise(d.tbOffset_FromEnd, "OnLostFocus", EventArgs.Empty) : bGoEmpty = bGoEmpty Or d.btnGo.Enabled
-                                                                                   d.tbOffset_FromEnd.Text = sEnd : TestEnv.Raise(d.tbOffset_FromEnd, "OnLostFocus", EventArgs.Empty)
+                                                                                   bGoEmpty = bGoEmpty Or GoWhenEmptied(d.tbOffset_FromEnd, d.btnGo)
                                                                                    d.btnGo.PerformClick()
                                                                                End Sub)
                          Assert.Equal({StripType.APP_STROBES, StripType.PV}, Types())
