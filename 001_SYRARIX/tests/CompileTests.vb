@@ -278,7 +278,17 @@ Public Class CompileTests
     <Fact>
     Public Sub CompileFS9_MakesModelsAndBGLsThroughTheFS9Compilers()
         OnUI(AddressOf PlaceLights)
-        Dim msgs As List(Of String) = Compile(FSVersion.FSVER_FS9, 1, sScenery)
+        ' a control of the user's own typed into the Control box, with its value
+        Dim msgs As List(Of String) = Compile(FSVersion.FSVER_FS9, 1, sScenery, Sub(frm)
+                                                                                    frm.cbPCL_Trigger.Text = "0350h" : frm.tbPCL_Value.Text = "1a"
+                                                                                    TestEnv.Raise(frm.cbPCL_Trigger, "OnLostFocus", EventArgs.Empty)
+                                                                                    TestEnv.Raise(frm.tbPCL_Value, "OnLostFocus", EventArgs.Empty)
+                                                                                End Sub)
+        OnUI(Sub()
+                 Call New MakeLibrary().InitPCL()
+                 MakeLibrary.bPCL = False
+             End Sub)
+        Assert.Contains("IFIN1 pclOff, 0350h, 0001ah, 0001ah", File.ReadAllText(Path.Combine(TestEnv.StartupPath, "Work", "temp.asm")))
         Dim sMdls As String = Path.Combine(sProject, "Lights", "FS9", "Mdls")
         Assert.True(File.Exists(Path.Combine(sMdls, "Edge_White_Lo_Light.mdl")))
         Assert.True(File.Exists(Path.Combine(sScenery, "EVMEREX_CMPL_Bases_9.bgl")))

@@ -450,6 +450,7 @@ Partial Public Class MakeLibrary
         Dim bError As Boolean = False
         Dim nValue As Integer
 
+        sPCL_Trigger = cbPCL_Trigger.Text.Trim
 
         ' The five list entries need no value check. Any other control text needs a hexadecimal
         ' code.
