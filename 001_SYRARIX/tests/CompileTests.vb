@@ -19,33 +19,6 @@ Public Class CompileTests
         End Get
     End Property
 
-    Private Shared frmUI As Form
-
-    ''' <summary>
-    ''' The thread the compile runs on: a window of these tests on a UI thread of their own (another
-    ''' test may have closed the program's window), after the program has started once (its lists).
-    ''' </summary>
-    Private Shared Function UI() As Form
-        If Common.listLights.Count = 0 Then TestEnv.MainPanel()
-        If frmUI Is Nothing Then
-            Dim shown As New Threading.ManualResetEventSlim(False)
-            Dim t As New Threading.Thread(Sub()
-                                              frmUI = New Form
-                                              AddHandler frmUI.Load, Sub() shown.Set()
-                                              Application.Run(frmUI)
-                                          End Sub)
-            t.SetApartmentState(Threading.ApartmentState.STA)
-            t.IsBackground = True
-            t.Start()
-            shown.Wait(30000)
-        End If
-        Return frmUI
-    End Function
-
-    Private Shared Sub OnUI(act As Action)
-        TestEnv.OnUI(act, UI())
-    End Sub
-
     ''' <summary>Strips as the placing forms leave them: 4 left edge lights, 3 approach lights and a strobe on the approach form's default models, a PAPI unit with its own slope.</summary>
     Private Shared Sub PlaceLights()
         Common.listStrips_Data.Clear()
@@ -142,7 +115,7 @@ Public Class CompileTests
                          TestEnv.Raise(frm, "OnActivated", EventArgs.Empty)
                          If setup IsNot Nothing Then setup(frm)
                      End Sub)
-        Dim frmRun As Form = UI()
+        Dim frmRun As Form = TestEnv.MainPanel()
         frmRun.BeginInvoke(Sub()
                            Try
                                frm.btnGo.PerformClick()
@@ -158,7 +131,7 @@ Public Class CompileTests
                           For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
                               If TypeOf f Is MessageBox_NonModal Then
                                   msgs.Add(CType(f, MessageBox_NonModal).lblMsg.Text) : f.Close()
-                              ElseIf f.GetType.Name = "MessageBoxForm" OrElse (f.Controls.OfType(Of Button).Any AndAlso Not (TypeOf f Is MainPanel Or TypeOf f Is MakeLibrary Or f Is frmUI)) Then
+                              ElseIf f.GetType.Name = "MessageBoxForm" OrElse (f.Controls.OfType(Of Button).Any AndAlso Not (TypeOf f Is MainPanel Or TypeOf f Is MakeLibrary)) Then
                                   Dim fi As Reflection.FieldInfo = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                   msgs.Add(If(fi IsNot Nothing, CStr(fi.GetValue(f)), f.Text))
                                   Dim btn As Button = f.Controls.OfType(Of Button).OrderBy(Function(b) If(b.Text = "Cancel" And fi Is Nothing, -1, b.Left)).FirstOrDefault

@@ -197,10 +197,11 @@ Public Class OptionsTests
         Return sText
     End Function
 
+    ' Waits until no download runs and the check before has deleted its control file (after its message box), as before a user's next click
     Private Shared Sub WaitDownloadReady(frm As MainPanel)
         Dim bReady As Boolean = False
         For i As Integer = 1 To 100
-            frm.Invoke(Sub() bReady = Download.IsDownloadReady())
+            frm.Invoke(Sub() bReady = Download.IsDownloadReady() AndAlso Not File.Exists(Path.Combine(TestEnv.StartupPath, "UpdateControl.txt")))
             If bReady Then Exit Sub
             Thread.Sleep(100)
         Next

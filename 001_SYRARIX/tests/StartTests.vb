@@ -4,6 +4,15 @@ Imports SYRARIX
 
 <CollectionDefinition("SYRARIX", DisableParallelization:=True)>
 Public Class SyrarixCollection
+    Implements ICollectionFixture(Of EndOfRun)
+
+    ''' <summary>After the collection's last test the program's window is closed as the user closes it, so its forms are disposed on their own thread, not finalized on the finalizer thread.</summary>
+    Public Class EndOfRun
+        Implements IDisposable
+        Public Sub Dispose() Implements IDisposable.Dispose
+            TestEnv.CloseMainPanel()
+        End Sub
+    End Class
 End Class
 
 <Collection("SYRARIX")>

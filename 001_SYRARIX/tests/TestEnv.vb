@@ -50,10 +50,9 @@ Public Module TestEnv
         If uiThread Is Nothing OrElse Not uiThread.IsAlive Then
             If StartupPath = "" Then Throw New InvalidOperationException("no start-up folder")
             shown.Reset()
-            ' a later start is as in a new process: no view, airport or placed lights yet, and the comms timer made anew on the new UI thread
+            ' a later start is as in a new process: no view, airport or placed lights yet (the comms timer went with the window's close)
             SYRARIX.DisplayData.nInc_Lat = 0
             SYRARIX.AirportSurfaces.ClearAllAirportData() : SYRARIX.Common.listStrips_Data.Clear()
-            GetType(SYRARIX.Communications).GetField("tmrComms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
             uiThread = New Thread(
                 Sub()
                     ' Mono posts async completions (WebClient) through one hidden control made on the
@@ -73,8 +72,10 @@ Public Module TestEnv
             uiThread.SetApartmentState(ApartmentState.STA)
             uiThread.IsBackground = True
             uiThread.Start()
-            If Not shown.Wait(60000) Then Throw New TimeoutException("MainPanel did not start")
+            shown.Wait(60000)
         End If
+        ' a window that did not start fails each later test at once, which would otherwise wait on its thread for ever
+        If Not shown.IsSet Then Throw New TimeoutException("MainPanel did not start")
         Return frmMain
     End Function
 

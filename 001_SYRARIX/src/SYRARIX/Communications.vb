@@ -171,6 +171,14 @@ Module Communications
 
     End Sub
 
+    ''' <summary>
+    ''' Stops the link's timer when the main window closes: a tick after that would make the window
+    ''' anew through its default instance.
+    ''' </summary>
+    Friend Sub StopTimer()
+        Utilities.ClearTimer(tmrComms)
+    End Sub
+
     Friend Sub SetUserACPosn(nLat As Double, nLon As Double, nHdg As Double, nAlt As Double, bElev As Boolean, bPause As Boolean)
 
         If bConnected Then

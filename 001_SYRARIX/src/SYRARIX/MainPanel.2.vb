@@ -45,6 +45,13 @@ Partial Public Class MainPanel
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            ' The menus' text boxes go with the form, on its thread: Mono leaves a menu item's drop-down
+            ' undisposed, and their finalizers would lay out and measure them on the finalizer thread.
+            If disposing Then
+                For Each tb As ToolStripTextBox In {tbFileAP, tbSelectBdr, tbBreakout, tbSetNarrow, tbPathWidth}
+                    tb.Dispose()
+                Next
+            End If
         Finally
             MyBase.Dispose(disposing)
         End Try

@@ -72,6 +72,7 @@ Partial Public Class MainPanel
         SaveSystemINI()
         If sProject_ID <> "" Then SaveProjectINI(False)
         If bConnected Then CloseConnection("")
+        StopTimer()
         MakeLibrary.CloseDialog()
     End Sub
 
