@@ -40,21 +40,24 @@ Partial Public Class MainPanel
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         ' Finally makes the base form's cleanup run even when disposing the components throws.
         Try
+            ' The menus' drop-downs go with the form, on its thread: Mono disposes neither a menu item's
+            ' drop-down nor its items with the form, and their finalizers would lay them out and measure
+            ' them on the finalizer thread.
+            If disposing Then DisposeDropDowns(mnu.Items) : DisposeDropDowns(cmnu.Items)
             ' Components are released only on an explicit Dispose; on the finalizer path they may
             ' already be collected and must not be touched.
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
-            ' The menus' text boxes go with the form, on its thread: Mono leaves a menu item's drop-down
-            ' undisposed, and their finalizers would lay out and measure them on the finalizer thread.
-            If disposing Then
-                For Each tb As ToolStripTextBox In {tbFileAP, tbSelectBdr, tbBreakout, tbSetNarrow, tbPathWidth}
-                    tb.Dispose()
-                Next
-            End If
         Finally
             MyBase.Dispose(disposing)
         End Try
+    End Sub
+
+    Private Shared Sub DisposeDropDowns(items As ToolStripItemCollection)
+        For Each item As ToolStripDropDownItem In items.OfType(Of ToolStripDropDownItem).ToList
+            If item.HasDropDownItems Then DisposeDropDowns(item.DropDownItems) : item.DropDown.Dispose()
+        Next
     End Sub
 
 End Class
