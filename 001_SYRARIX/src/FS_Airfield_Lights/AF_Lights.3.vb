@@ -287,8 +287,8 @@ Partial Public Class AF_Lights
         xRight = ClientSize.Width - nMargin
         Dim nWidth_Controls As Integer = xRight - nLeft_Controls
         Dim y As Integer = FontHeight * 3
-        btnSelect_Library.Location = New Point(xRight - btnSelect_Library.Width, y - 5)
         btnSelect_Library.Width = nWidth_Left
+        btnSelect_Library.Location = New Point(xRight - btnSelect_Library.Width, y - 5)
         tbPath_Library.Location = New Point(nLeft_Controls, y)
         tbPath_Library.Width = nWidth_Controls - btnSelect_Library.Width - nMargin
         lblFolder_Library.Location = New Point(nLeft_Controls + (tbPath_Library.Width - lblFolder_Library.Width) \ 2, y - FontHeight - FontHeight \ 2)
@@ -400,6 +400,7 @@ Partial Public Class AF_Lights
         ' Size.Height minus ClientSize.Height is the border and title bar, so the client area ends
         ' one FontHeight below btnGo.
         Size = New Size(Size.Width, btnGo.Location.Y + btnGo.Height + FontHeight + Size.Height - ClientSize.Height)
+        g.Dispose()
     End Sub
 
     ''' <summary>
