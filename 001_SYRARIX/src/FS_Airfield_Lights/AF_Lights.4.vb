@@ -106,9 +106,14 @@ Partial Public Class AF_Lights
     cbElement.KeyDown,
     tbBeacon_On_Sec.KeyDown
 
-    ' Moving focus to btnGo also raises LostFocus on the text box, so tbPath_Library reloads the
-    ' library on Return.
-    If e.KeyCode = Keys.Return Then btnGo.Focus()
+    ' Return in tbPath_Library loads the library directly; in the other boxes it moves focus to btnGo.
+    If e.KeyCode = Keys.Return Then
+      If sender Is tbPath_Library Then
+        GetFolder_Library(sender, Nothing)
+      Else
+        btnGo.Focus()
+      End If
+    End If
     EnableControls()
 
   End Sub
@@ -311,9 +316,9 @@ Partial Public Class AF_Lights
       ' Duplicates are detected by an existing .mdl in the Lights folder, not by the list
       ' contents.
       If FileExists(sPath_Lights & "\" & sName & ".mdl", False) = False Then
-        bNewElement = True
         cbElement.Items.Add(sName)
         cbElement.Text = sName
+        bNewElement = True
       Else
         MsgBox("Element " & sName & """ already exists in this library.")
       End If
@@ -423,8 +428,8 @@ Partial Public Class AF_Lights
         bExists = (sExtension <> "")
       End If
       If bExists = False Then
-        ' Requires a selected item, and the old name is replaced at the end of the list.
-        cbElement.Items.RemoveAt(cbElement.SelectedIndex)
+        ' The old name, if listed, is removed and the new name is added at the end of the list.
+        cbElement.Items.Remove(sName0)
         cbElement.Items.Add(sName1)
         cbElement.Text = sName1
 
@@ -649,9 +654,9 @@ Partial Public Class AF_Lights
   Private Sub tbBeacon_Period_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles tbBeacon_Period.LostFocus,
                                                                                          tbBeacon_Period.TextChanged
     Integer.TryParse(tbBeacon_Period.Text, nBeacon_Period)
-    ' Accepts 1 to 30. Text that does not parse gives 0 and is rejected. The check runs on every
-    ' keystroke as well as on leaving the box.
-    If (nBeacon_Period > 30) Or (nBeacon_Period <= 0) Then
+    ' Accepts 1 to 30. Non-empty text that does not parse gives 0 and is rejected; empty text gives
+    ' 0 without a message. The check runs on every keystroke as well as on leaving the box.
+    If ((nBeacon_Period > 30) Or (nBeacon_Period <= 0)) And (tbBeacon_Period.Text <> "") Then
       MsgBox("Beacon period must be a positive number < 30", MsgBoxStyle.SystemModal)
       If tbBeacon_Period.Focused = False Then tbBeacon_Period.Focus()
       nBeacon_Period = 0
@@ -667,7 +672,7 @@ Partial Public Class AF_Lights
     ' period 8 gives 60 / 8 * 0.75 = 5.625.
     dMax = 60.0 / Math.Max(nBeacon_Period, 4) * 3.0 / 4.0
     Single.TryParse(tbBeacon_On_Sec.Text, nBeacon_On_Sec)
-    If (nBeacon_On_Sec > dMax) Or (nBeacon_On_Sec <= 0) Then
+    If ((nBeacon_On_Sec > dMax) Or (nBeacon_On_Sec <= 0)) And (tbBeacon_On_Sec.Text <> "") Then
       MsgBox("Beacon on-time must be a positive number < " & dMax.ToString("0.##"), MsgBoxStyle.SystemModal)
       If tbBeacon_On_Sec.Focused = False Then tbBeacon_On_Sec.Focus()
       nBeacon_On_Sec = 0
@@ -684,7 +689,7 @@ Partial Public Class AF_Lights
     If nBeacon_Strobes < 0 Then
       MsgBox("Beacon strobes must be 0 or a positive number", MsgBoxStyle.SystemModal)
       If tbBeacon_Strobes.Focused = False Then tbBeacon_Strobes.Focus()
-      nBeacon_Period = 0
+      nBeacon_Strobes = 0
     End If
     EnableControls()
   End Sub
