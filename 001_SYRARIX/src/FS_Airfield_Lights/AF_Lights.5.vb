@@ -9,7 +9,7 @@ Partial Public Class AF_Lights
 
     Private Sub tbQtyBulbs_textChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbQtyBulbs.LostFocus
         Integer.TryParse(tbQtyBulbs.Text, nQtyBulbs)
-        If nQtyBulbs < 1 Or nQtyBulbs >= 10 Then
+        If nQtyBulbs < 1 Or nQtyBulbs > 10 Then
             MsgBox("Must be a positive number <= 10.", MsgBoxStyle.SystemModal)
             DirectCast(sender, TextBox).Focus()
         End If
@@ -69,7 +69,7 @@ Partial Public Class AF_Lights
             Try
                 nValue = Single.Parse(tb.Text, Globalization.NumberStyles.Float)
                 If sender Is tbHeading Then
-                    If nValue < 360 Then
+                    If nValue >= 0 And nValue < 360 Then
                         nHeading = nValue
                         Exit Do
                     Else
@@ -78,7 +78,7 @@ Partial Public Class AF_Lights
                     Exit Do
                 End If
                 If sender Is tbSlope Then
-                    If nValue <= 90 Then
+                    If nValue >= 0 And nValue <= 90 Then
                         nSlope = nValue
                     Else
                         sError = "in range 0-90"
@@ -189,9 +189,10 @@ Partial Public Class AF_Lights
                         s = s.Substring(0, s.Length - 1)
                     End If
                     i = Integer.Parse(s, Globalization.NumberStyles.HexNumber)
+                    If i < Short.MinValue Or i > UShort.MaxValue Then Throw New OverflowException
                     tb.Text = i.ToString("x4") & "h"
                 Else
-                    i = Integer.Parse(s)
+                    i = Short.Parse(s)
                 End If
                 If sender Is tbPCL_Limit_Lower Then
                     nPCL_Limit_Lower = i
