@@ -54,8 +54,8 @@ Partial Public Class CheckForUpdate
             MakeTimer(tmrUpdate, 3000, AddressOf Timeout)
         Catch ex As System.Net.WebException
             If ex.Status = Net.WebExceptionStatus.ConnectFailure Then
-                NoConnection(Nothing, Nothing)
                 bNoConnect = True
+                NoConnection(Nothing, Nothing)
             Else
                 If bConfirmNoUpdate Then
                     MsgBox(sMsg_NoConnection & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical)
@@ -103,7 +103,7 @@ Partial Public Class CheckForUpdate
                             x = sURL.LastIndexOf("/")
                             sZipName = "evmerex_v" & data(0) & ".zip"
                             sZipSave = Application.StartupPath & "\" & sZipName
-                            If Not sURL.StartsWith("http://", StringComparison.OrdinalIgnoreCase) Then
+                            If Not sURL.StartsWith("http://", StringComparison.OrdinalIgnoreCase) AndAlso Not sURL.StartsWith("https://", StringComparison.OrdinalIgnoreCase) Then
                                 sURL = sRemotePath & "/" & sURL
                             End If
                             urlUpdate = New Uri(sURL)
@@ -143,6 +143,8 @@ Partial Public Class CheckForUpdate
                 Else
                     sMsg = sCorrupt
                 End If
+            ElseIf Not e.Cancelled AndAlso bConfirmNoUpdate Then
+                sMsg = sMsg_NoConnection & vbCrLf & vbCrLf & e.Error.Message
             End If
         Catch ex As System.Net.WebException
             sMsg = "Unable to access update control file on the Airfield Lights Toolkit server." & vbCrLf & vbCrLf & ex.Message
@@ -182,6 +184,7 @@ Partial Public Class CheckForUpdate
         End If
 
         If nReTrys >= 0 Then
+            If wc IsNot Nothing Then wc.Dispose()
             wc = New System.Net.WebClient
             AddHandler wc.DownloadFileCompleted, AddressOf DownloadComplete
             wc.CachePolicy = New Cache.RequestCachePolicy(Cache.RequestCacheLevel.NoCacheNoStore)
@@ -192,8 +195,8 @@ Partial Public Class CheckForUpdate
     End Sub
 
     Private Sub Form_Closing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        If wc IsNot Nothing Then wc.Dispose()
         If Not frmAutoUpdate Is Nothing Then
-            If wc IsNot Nothing Then wc.Dispose()
             frmAutoUpdate.Dispose()
             frmAutoUpdate = Nothing
         End If
