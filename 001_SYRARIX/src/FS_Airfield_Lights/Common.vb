@@ -855,6 +855,11 @@ Module Common
                     'Find
                     nOp = CType(BitConverter.ToUInt16(data, itoLook), UInt16)
 
+                    ' The visited test runs before the occurrence test. Marking each offset stops
+                    ' loops made by jumps and calls that lead back to code already walked.
+                    If aPositionVisited(itoLook) Then Exit While
+                    aPositionVisited(itoLook) = True
+
                     If nOp = opcode Then
                         nOccurrenceCount += 1
                         If nOccurrenceCount = nOccurrence Then
@@ -862,11 +867,6 @@ Module Common
                             Exit While
                         End If
                     End If
-
-                    ' The occurrence test runs before the visited test. Marking each offset stops
-                    ' loops made by jumps and calls that lead back to code already walked.
-                    If aPositionVisited(itoLook) Then Exit While
-                    aPositionVisited(itoLook) = True
 
                     ' A size of zero or less means the opcode is unknown or its length could not
                     ' be worked out, so the walk cannot step past it and takes the unknown-opcode
@@ -1233,9 +1233,9 @@ Module Common
 
                     End If
                     ofd.Dispose()
-                    ' The path picked in the dialog is stored for later calls only when the stored
-                    ' FSX path already ends in bglcomp.exe.
-                    If sPath_BGLComp_FSX.EndsWith("bglcomp.exe", StringComparison.OrdinalIgnoreCase) Then
+                    ' The path picked in the dialog is stored for later calls only when it ends in
+                    ' bglcomp.exe.
+                    If pCompile.StartInfo.FileName.EndsWith("bglcomp.exe", StringComparison.OrdinalIgnoreCase) Then
                         If fFSVer = Common.FSVER_FSX Then
                             sPath_BGLComp_FSX = pCompile.StartInfo.FileName
                         Else
@@ -1419,7 +1419,7 @@ Module Common
         For Each ll As Library In listLibrary
             ' The name attribute is left out when a library has no Guid, and only sourceFile is
             ' written.
-            listXML.Add("<ModelData " & IIf(ll.Guid <> "", "name=""" & ll.Guid & """ ", "").ToString & "sourceFile=""" & ll.Path & """ />")
+            listXML.Add("<ModelData " & IIf(ll.Guid <> "", "name=""" & System.Security.SecurityElement.Escape(ll.Guid) & """ ", "").ToString & "sourceFile=""" & System.Security.SecurityElement.Escape(ll.Path) & """ />")
         Next
 
         listXML.Add("</FSData>")
