@@ -775,7 +775,7 @@ Public Class MakeArray
                     sColor_Front = sParam1 : sColor_Back = sParam2
                     If sParam3 <> "" Then Integer.TryParse(sParam3, nQty_Bulbs)
 
-                    If Not (sColor_Front = "" Or listColor.BinarySearch(New Common.Color(sColor_Front, ""), New Common.Compare_Color) < 0 And sColor_Back = "" And listColor.BinarySearch(New Common.Color(sColor_Back, ""), New Common.Compare_Color) < 0) Then Exit Try
+                    If Not (sColor_Front = "" Or listColor.BinarySearch(New Common.Color(sColor_Front, ""), New Common.Compare_Color) < 0 Or sColor_Back = "" Or listColor.BinarySearch(New Common.Color(sColor_Back, ""), New Common.Compare_Color) < 0) Then Exit Try
                     sError = "color"
 
                 ElseIf sModelName.StartsWith("Approach", StringComparison.OrdinalIgnoreCase) Then
@@ -838,11 +838,11 @@ Public Class MakeArray
                     If sModelName.Equals("Beacon_S", StringComparison.OrdinalIgnoreCase) Then Me.nBeacon_Strobes = 30
 
                     If sParam4 = "" Then Exit Try
-                    nQty_Bulbs = CInt(Integer.TryParse(sParam1, nQty_Bulbs))
+                    Integer.TryParse(sParam4, nQty_Bulbs)
 
                 Else
                     If sParam1 <> "*" Then
-                        nQty_Bulbs = CInt(Integer.TryParse(sParam1, nQty_Bulbs))
+                        Integer.TryParse(sParam1, nQty_Bulbs)
                     End If
 
                 End If
@@ -927,7 +927,7 @@ Public Class MakeArray
             model.Strobe_Flashes = nFlashes
             model.Strobe_Seed = nSeed
             model.Color_Front = "STROBE"
-        ElseIf sLightType.Equals("BEACON", StringComparison.OrdinalIgnoreCase) Then
+        ElseIf sLightType.StartsWith("BEACON", StringComparison.OrdinalIgnoreCase) Then
             model.Color_Front = "BEACON"
             model.Beacon_Period = nBeacon_Period
             model.Beacon_On_Sec = nBeacon_On_Sec
