@@ -111,6 +111,7 @@ Public Class MakeLibrary
 
     Private Sub Form_Closing(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.FormClosing
 
+        RemoveHandler tmrSynchronize.Tick, AddressOf SynchronizeLBs
         tmrSynchronize.Stop()
         tmrSynchronize.Dispose()
 
@@ -154,9 +155,9 @@ Public Class MakeLibrary
         lbModels_FSX.Width = lbModels_FS9.Width
         lbModels_PV2.Width = lbModels_FS9.Width
         nMaxLBWidth = lbMinWidth + 25
-        ' The form must fit three margins and two lists of lbMinWidth + 25; with lbMinWidth 100
-        ' that is 78 + 250 = 328 pixels.
-        nMinFormWidth = nMargin + nMargin + nMargin + nMaxLBWidth + nMaxLBWidth
+        ' The form must fit four margins and three lists of lbMinWidth + 25; with lbMinWidth 100
+        ' that is 104 + 375 = 479 pixels.
+        nMinFormWidth = nMargin + nMargin + nMargin + nMargin + nMaxLBWidth + nMaxLBWidth + nMaxLBWidth
 
         If Me.ClientSize.Width < nMinFormWidth Then
             ' Setting ClientSize raises Resize and runs this again; the second pass finds the
@@ -376,7 +377,7 @@ Public Class MakeLibrary
 
     Private Sub EnableControls()
 
-        lblFS9.Enabled = Not bNoItems_FS9
+        lblFS9.Enabled = Not (bNoItems_FS9 Or rbSave_P3D.Checked Or rbSave_PV2.Checked)
         lbModels_FS9.Enabled = lblFS9.Enabled
 
         lblFSX.Enabled = Not (bNoItems_FSX Or rbSave_FS9.Checked)
@@ -399,7 +400,7 @@ Public Class MakeLibrary
 
         fTargetFSVer = Common.MakeFSVerFlag(rbSave_FS9, rbSave_FSX, rbSave_P3D, rbSave_PV2)
         If rbSave_FS9.Checked Then
-            ' sPath_Scenery_Save keeps the path as it was when the version was chosen, and
+            ' sPath_Scenery_Save holds the path for the chosen version, and
             ' SaveLibrary uses this value.
             sPath_Scenery_Save = Common.sPath_Scenery_Save_FS9
             lbModels_FS9.Enabled = True
@@ -531,6 +532,7 @@ Public Class MakeLibrary
             ' Leaving the text box stores the typed path as it stands.
             Common.sPath_Scenery_Save_FS9 = tbPath_Folder_Save_FS9.Text
         End If
+        If rbSave_FS9.Checked Then sPath_Scenery_Save = Common.sPath_Scenery_Save_FS9
 
         Call EnableControls()
 
@@ -553,6 +555,7 @@ Public Class MakeLibrary
         Else
             Common.sPath_Scenery_Save_FSX = tbPath_Folder_Save_FSX.Text
         End If
+        If rbSave_FSX.Checked Then sPath_Scenery_Save = Common.sPath_Scenery_Save_FSX
 
         Call EnableControls()
 
@@ -575,6 +578,7 @@ Public Class MakeLibrary
         Else
             Common.sPath_Scenery_Save_P3D = tbPath_Folder_Save_P3D.Text
         End If
+        If rbSave_P3D.Checked Then sPath_Scenery_Save = Common.sPath_Scenery_Save_P3D
 
         Call EnableControls()
 
@@ -597,6 +601,7 @@ Public Class MakeLibrary
         Else
             Common.sPath_Scenery_Save_PV2 = tbPath_Folder_Save_PV2.Text
         End If
+        If rbSave_PV2.Checked Then sPath_Scenery_Save = Common.sPath_Scenery_Save_PV2
 
         Call EnableControls()
 
@@ -716,10 +721,10 @@ Public Class MakeLibrary
                                 ' Textures go to the folder beside "scenery", e.g.
                                 ' "C:\Addon\scenery" gives "C:\Addon\texture"; any other path gets
                                 ' "\texture" added under it.
-                                If sPath_Scenery_Save.EndsWith("\scenery") Then
-                                    sPath_Save_Texture = sPath_Scenery_Save.Substring(0, sPath_Scenery_Save.Length - 8)
+                                If sPath_Add_Scenery.EndsWith("\scenery") Then
+                                    sPath_Save_Texture = sPath_Add_Scenery.Substring(0, sPath_Add_Scenery.Length - 8)
                                 Else
-                                    sPath_Save_Texture = sPath_Scenery_Save
+                                    sPath_Save_Texture = sPath_Add_Scenery
                                 End If
                                 sPath_Save_Texture = sPath_Save_Texture & "\texture"
 
@@ -770,14 +775,14 @@ Public Class MakeLibrary
                                     End If
                                 Next
 
-                                If Not bAbort Then
+                                If sTextures_Missed.Count = 0 And sMsg = "" Then
                                     sMsg = Common.MakeFSVerString(fTargetFSVer) & " light libraries created."
                                     If sTextures_Missed.Count > 0 Then
                                         sMsg = sMsg & " Remember to copy the textures later."
                                     End If
                                     MessageBox_NonModal.MsgBox_NonModal(sMsg, 0, 3000, False)
-                                ElseIf sTextures_Missed.Count > 0 Then
-                                    sMsg = sMsg & "The following textures were not found in the designated folder:" & vbCrLf
+                                Else
+                                    If sTextures_Missed.Count > 0 Then sMsg = sMsg & "The following textures were not found in the designated folder:" & vbCrLf
                                     For Each sName In sTextures_Missed
                                         sMsg = sMsg & vbCrLf & sName
                                     Next
@@ -844,18 +849,26 @@ Public Class MakeLibrary
         Dim sValue As String
         Dim sName_Base_Light As String
         Dim sPath_Save_Texture As String
+        Dim sPath_Ini As String
 
         ' Starting True means a missing or empty .ini returns False and aborts the save without a
         ' message.
         bError = True
         sPath_Save_Texture = ""
 
-        ' List items carry no extension; this also accepts a name that has one.
-        sName = Path.GetFileNameWithoutExtension(sName)
+        ' List items carry no extension; this also accepts a name ending in ".ini".
+        If sName.EndsWith(".ini", StringComparison.OrdinalIgnoreCase) Then sName = Path.GetFileNameWithoutExtension(sName)
 
         sName_Base_Light = sName & ".mdl"
 
-        If Utilities.ReadTextFile_List(Common.sPath_Lights_INI & "\" & sName & ".ini", listInstructions) > 0 Then
+        sPath_Ini = Common.sPath_Lights_INI & "\" & sName & ".ini"
+        If Not File.Exists(sPath_Ini) Then
+            For Each sPath_Found As String In My.Computer.FileSystem.GetFiles(Common.sPath_Lights_INI, FileIO.SearchOption.SearchAllSubDirectories, sName & ".ini")
+                sPath_Ini = sPath_Found
+                Exit For
+            Next
+        End If
+        If Utilities.ReadTextFile_List(sPath_Ini, listInstructions) > 0 Then
 
             model.ElementName = sName
 
