@@ -244,7 +244,7 @@ Module MakeModels
             processCompiler.WaitForExit()
 
             ' Failure is judged from the output text alone, by the word "error".
-            If sOutput.IndexOf("error", StringComparison.OrdinalIgnoreCase) > 0 Then sMsg = sOutput
+            If sOutput.IndexOf("error", StringComparison.OrdinalIgnoreCase) >= 0 Then sMsg = sOutput
 
         Catch ex As Exception
             ' Covers a compiler that is missing or fails to start; the path shows which file was
@@ -480,6 +480,7 @@ Module MakeModels
             'if the light is not a system color check for hex value 
             Try
                 iRGB = Int32.Parse(sColor, System.Globalization.NumberStyles.HexNumber)
+                sRGB = iRGB.ToString("X6")
             Catch ex As Exception
                 'not a hex value, so the default stays 
             End Try
@@ -718,7 +719,7 @@ Module MakeModels
         'strobe white 
         code.Add("    JUMP doBeacon" & vbCrLf & _
                 "localVars label word" & vbCrLf & _
-                "    dw " & random.Next(period).ToString() & " ; counter" & vbCrLf & _
+                "    dw 0 ; counter" & vbCrLf & _
                 "    dw 0 ; countdown flag" & vbCrLf & _
                 "countDown label word" & vbCrLf & _
                 "    dw 2" & vbCrLf & _
@@ -788,6 +789,7 @@ Module MakeModels
         ' is reloaded with 13 and the draw test starts at 7.
         period = period \ (flashes * 2)
         timeOn = timeOn \ (flashes * 2)
+        code(0) = code(0).Replace(" 0 ; counter", " " & random.Next(period).ToString() & " ; counter")
 
         code.Add("showBeacon label BGLCODE" & vbCrLf & _
                  "    IFMSK beaconFlagReset, BGL_TICK18, " & sColor_Mask & "   ; if clock bit set" & vbCrLf & _
@@ -1031,9 +1033,9 @@ Module MakeModels
             iTime_Off = iTime_Off \ 60
 
             'is this opens in the morning?
-            bMorning = Not ((iHour_Open > iTime_On _
+            bMorning = Not ((iTime_Off > iTime_On _
                     And Common.nPCL_Airport_Closes > Common.nPCL_Airport_Opens) _
-                Or (iHour_Open < iTime_On _
+                Or (iTime_Off < iTime_On _
                     And Common.nPCL_Airport_Closes < Common.nPCL_Airport_Opens))
 
             'if closing at the top of the hour, then include the closing hour 
@@ -1087,7 +1089,7 @@ Module MakeModels
 
             'add the code to check if the operating hours include minutes 
             If iMinute_Open > 0 Or iMinute_Close > 0 Then
-                sLabel = "chkCloseMin_std"
+                sLabel = "chkOpenMin_dst"
             Else
                 sLabel = "insideOperatingHours"
             End If
@@ -1229,7 +1231,8 @@ Module MakeModels
             'day-glo code is only added for colored lights with a pcl address 
             ReDim byPCL(-1)
             ' AndAlso keeps AddDayGlo from running unless the light has a front colour and a PCL
-            ' address is set. A False from it (the user declined to continue) sets bAbort and
+            ' address is set. A False from it (the user declined to continue, or the day-glo code
+            ' did not compile) sets bAbort and
             ' skips all writing for this model.
             Common.bAbort = model.Color_Front <> "" AndAlso Common.nPCL_Address <> 0 AndAlso Not AddDayGlo()
 
@@ -1470,7 +1473,7 @@ Module MakeModels
                     ' TEXT entries are 80 bytes long, starting 16 bytes into the section.
                     For j = iOffsetShadPath + 16 To iOffsetShadPath_End Step 80
                         If BitConverter.ToInt32(bySHAD, j + 0) = 768 Then
-                            Utilities.CopyBytes(bySHAD, BitConverter.GetBytes(6), (j + 0), 0, 4)
+                            Utilities.CopyBytes(BitConverter.GetBytes(6), bySHAD, 0, (j + 0), 4)
                         End If
                     Next
 
@@ -1485,8 +1488,8 @@ Module MakeModels
     ''' <summary>
     ''' EXTE models with textures only. When the first texture is followed by its _LM texture and
     ''' _DAYGLO files exist, the first two entries are pointed at them and the original is appended.
-    ''' PCL and material-switch code is then compiled into byPCL. Returns False only when the user
-    ''' declines to continue.
+    ''' PCL and material-switch code is then compiled into byPCL. Returns False when the user
+    ''' declines to continue or that code fails to compile.
     ''' </summary>
     Private Function AddDayGlo() As Boolean
 
@@ -1563,7 +1566,7 @@ Module MakeModels
                     Utilities.CopyBytes(Utilities.GetBytesFromString_ASCII(textureName_DayGlo & "_LM.bmp"), byTEXT, 0, (i + 80 + 16), 64)
                     Utilities.CopyBytes(BitConverter.GetBytes(CShort(2 + 32)), byTEXT, 0, (nTextureOldIndex + 80), 2)
 
-                    nTextureNewIndex = BitConverter.ToInt32(byTEXT, 10)
+                    nTextureNewIndex = BitConverter.ToInt16(byTEXT, 10)
                     Utilities.CopyBytes(BitConverter.GetBytes(nTextureNewIndex + 1), byTEXT, 0, 10, 2)
                     ' The TEXT size grows by one 80-byte entry.
                     Utilities.CopyBytes(BitConverter.GetBytes(BitConverter.ToInt32(byTEXT, 4) + 80), byTEXT, 0, 4, 4)
@@ -1646,6 +1649,7 @@ Module MakeModels
                 If sMsg_Compiler <> "" Then
                     MsgBox(sMsg_Compiler)
                     sMsg_Compiler = "*"
+                    Return False
                 End If
 
                 ' Read the MDL files
@@ -1744,7 +1748,7 @@ Module MakeModels
 
         End If
 
-        ' Missing day-glo textures alone do not fail this; only the user's No does.
+        ' Missing day-glo textures alone do not fail this; only the user's No or a failed compile does.
         Return Not bCancel
 
     End Function
