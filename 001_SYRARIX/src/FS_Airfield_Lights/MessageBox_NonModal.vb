@@ -15,6 +15,7 @@ Public Class MessageBox_NonModal
     Private Shared nMBCloseAfter As Integer = -1
     Private Shared bAbortButton As Boolean = False
     Private Shared tmrMB As Timer
+    Private Shared bCloseHandlerAdded As Boolean = False
 
     Public Sub MsgBox_NonModal(sMsg As String, nDelay As Integer, nClose As Integer, bAbortBtn As Boolean)
         If Not frmMessageBox Is Nothing Then CloseMsgBox()
@@ -81,7 +82,10 @@ Public Class MessageBox_NonModal
 
         If nCloseAfter > 0 Then
             ' close msg
-            AddHandler tmrMessageBox.Tick, AddressOf CloseMessageBox
+            If Not bCloseHandlerAdded Then
+                AddHandler tmrMessageBox.Tick, AddressOf CloseMessageBox
+                bCloseHandlerAdded = True
+            End If
             tmrMessageBox.Interval = nCloseAfter
             tmrMessageBox.Start()
         End If
@@ -144,6 +148,7 @@ Public Class MessageBox_NonModal
         tmrMessageBox.Stop()
         bAbort = True
         Me.Close()
+        If frmMessageBox Is Me Then frmMessageBox = Nothing
     End Sub
 End Class
 End Namespace
