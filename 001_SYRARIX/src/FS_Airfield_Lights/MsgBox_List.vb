@@ -30,16 +30,16 @@ Public Class MsgBox_List
         For i As Integer = 0 To list_.Count - 1
             list.Add(list_(i).ToString)
         Next
-        Open(list, titlebar, title, "", 0, True)
+        Return Open(list, titlebar, title, "", 0, True)
     End Function
     Friend Function Open(ByRef list_ As List(Of String), ByVal titlebar As String, ByVal title As String, ByVal bModal As Boolean) As MsgBoxResult
-        Open(list_, titlebar, title, "", 0, bModal)
+        Return Open(list_, titlebar, title, "", 0, bModal)
     End Function
     Friend Function Open(ByRef list_ As List(Of String), ByVal titlebar As String, ByVal title As String) As MsgBoxResult
-        Open(list_, titlebar, title, "", 0, True)
+        Return Open(list_, titlebar, title, "", 0, True)
     End Function
     Friend Function Open(ByRef list_ As List(Of String), ByVal titlebar As String, ByVal title As String, ByVal mbs As MsgBoxStyle) As MsgBoxResult
-        Open(list_, titlebar, title, "", mbs, True)
+        Return Open(list_, titlebar, title, "", mbs, True)
     End Function
     ''' <summary>
     ''' Shows the list modally and returns the indices of the rows selected when it closes in
@@ -60,7 +60,7 @@ Public Class MsgBox_List
         Next
     End Sub
     Friend Function Open_NonModal(ByRef list_ As List(Of String), ByVal titlebar As String, ByVal title As String) As MsgBoxResult
-        Open(list_, titlebar, title, "", 0, False)
+        Return Open(list_, titlebar, title, "", 0, False)
     End Function
     Friend Function Open(ByRef list_ As List(Of String), ByVal titlebar As String, ByVal title As String, ByVal question As String, ByVal mbs As Integer, ByVal bModal As Boolean) As MsgBoxResult
         Call MessageBox_NonModal.CloseMsgBox()
@@ -74,7 +74,9 @@ Public Class MsgBox_List
             sTitleBar = titlebar : sTitle = title : list = list_ : mbStyle = mbs : sQuestion = question
             frmMsgBox_List = New MsgBox_List
             If bModal Then
+                If mbs <> 0 Then mbResult = MsgBoxResult.Cancel
                 frmMsgBox_List.ShowDialog()
+                frmMsgBox_List.Dispose()
             Else
                 frmMsgBox_List.Show()
             End If
@@ -97,7 +99,7 @@ Public Class MsgBox_List
             If list(0) = "" Then
                 list.RemoveAt(0)
             Else
-                list(0) = list(0).Substring(1)
+                list(0) = list(0).Substring(2)
             End If
         End While
 
@@ -113,7 +115,7 @@ Public Class MsgBox_List
                     End If
                     lbList.Items.Add(item.Substring(0, n))
                     If item.Length > n Then
-                        item = item.Substring(n + 1)
+                        item = item.Substring(n + 2)
                     Else
                         item = ""
                     End If
@@ -344,6 +346,7 @@ Public Class MsgBox_List
                 ExMessage("Unable to dump list to Notepad", "", ex.Message, True)
             End Try
         End If
+        Process_info.Dispose()
 
     End Sub
 
