@@ -37,8 +37,8 @@ Module Utilities
   Friend Const FT2DEG As Double = 2.7427282960643416E-06              ' angle (deg) = angle (ft) x FT2DEG (M2DEG x FT2M)
   Friend Const RAD2FT As Double = 20890067.59995093                   ' angle (ft) = angle (rad) x RAD2FT (DEG2M x RAD2DEG x M2FT)
   Friend Const FT2RAD As Double = 4.78696392539366E-08                ' angle (rad) = angle (ft) x FT2RAD (DEG2RAD x M2DEG x FT2M)
-  Friend Const DEG2NM As Double = 6667833.333333334
-  Friend Const NM2DEG As Double = 1.4997375459294622E-07
+  Friend Const DEG2NM As Double = 60.0
+  Friend Const NM2DEG As Double = 0.016666666666666666
   ''' <summary>
   ''' NM2M is DEG2M / 60 (111130.56 / 60 = 1852.18), so one minute of latitude is one nm here,
   ''' slightly more than 1852 m.
@@ -241,21 +241,22 @@ Module Utilities
         fs = New FileStream(sPath, FileMode.Open, FileAccess.Read, FileShare.Read)
         If fs.CanSeek AndAlso fs.Read(buf, 0, 4) = 4 Then                     ' read first 4 bytes of file
           ' The marks tested are UTF-8 (239 187 191), UTF-16 little-endian (255 254), UTF-16
-          ' big-endian (254 255) and UTF-32 big-endian (0 0 254 255). AndAlso binds tighter than
-          ' OrElse, so each mark is tested as one group. Every match, UTF-8 included, selects
-          ' Encoding.Unicode, i.e. UTF-16 little-endian.
+          ' big-endian (254 255) and UTF-32 big-endian (0 0 254 255); each selects its own encoding.
           If buf(0) = 239 AndAlso _                                           ' there's probably a more programmatic way of doing this but it does the trick
              buf(1) = 187 AndAlso _
-             buf(2) = 191 OrElse _
-             buf(0) = 255 AndAlso _
-             buf(1) = 254 OrElse _
-             buf(0) = 254 AndAlso _
-             buf(1) = 255 OrElse _
-             buf(0) = 0 AndAlso _
+             buf(2) = 191 Then
+            enc = Encoding.UTF8
+          ElseIf buf(0) = 255 AndAlso _
+             buf(1) = 254 Then
+            enc = Encoding.Unicode
+          ElseIf buf(0) = 254 AndAlso _
+             buf(1) = 255 Then
+            enc = Encoding.BigEndianUnicode
+          ElseIf buf(0) = 0 AndAlso _
              buf(1) = 0 AndAlso _
              buf(2) = 254 AndAlso _
              buf(3) = 255 Then
-            enc = Encoding.Unicode
+            enc = New UTF32Encoding(True, True)
           End If
         End If
       Catch
@@ -589,7 +590,7 @@ Module Utilities
         If nBytesToRead > UBound(buffer) Then ReDim buffer(nBytesInFile - 1)  ' make the buffer big enough
 
         If nOffset = 0 OrElse Reader.Seek(nOffset, SeekOrigin.Begin) = nOffset Then
-          If Reader.Read(buffer, 0, nBytesToRead) > 0 Then nBytesRead = nBytesToRead  ' read OK: return the buffer
+          nBytesRead = Reader.Read(buffer, 0, nBytesToRead)                   ' read: return the number of bytes actually read
         End If
       Else
         MsgBox("File """ & sPath & """ does not exist.")                      ' file not found- trying to wrote to file that doesn't exist?
@@ -626,13 +627,13 @@ Module Utilities
     ' Returns       true if OK, false if error or no file defined
 
     Dim Writer As FileStream = Nothing                                        ' bytes input stream -> data file
-    ' File.Create truncates any existing file, so with nOffset > 0 the bytes before the offset are
-    ' not kept from the old content. True means at least one byte was written past nOffset.
+    ' With nOffset = 0, File.Create replaces any existing file. With nOffset > 0 the existing file
+    ' is opened and its other bytes are kept. True means at least one byte was written past nOffset.
     Dim bOK As Boolean = False                                                ' true if write OK
 
     If sPath <> "" AndAlso BackupFile(sPath) >= 0 Then
       Try
-        Writer = File.Create(sPath)                                           ' create the file (overwrite if already exists)
+        Writer = If(nOffset = 0, File.Create(sPath), File.Open(sPath, FileMode.OpenOrCreate, FileAccess.Write)) ' create the file (overwrite if already exists), or open it to write at an offset
         If Not Writer Is Nothing Then
           If nOffset = 0 OrElse _
              Writer.Seek(nOffset, SeekOrigin.Begin) = nOffset Then            ' if offset, check that we can seek to starting point (may be in tex file writing to offset 0)
@@ -1145,17 +1146,16 @@ Module Utilities
     Try
       If FileExists(sFile, False) Then
         If bCheckContents Then
-          ' A full content scan reads the whole archive, so each path string gets at most one
-          ' while it stays in Common.listZipsChecked. Later calls for that path, even with
-          ' bCheckContents True, only check the zip directory signature. Paths written differently
-          ' for the same file are scanned again.
+          ' A full content scan reads the whole archive, so each path string that passes one
+          ' goes into Common.listZipsChecked. Later calls for that path, even with
+          ' bCheckContents True, only check the zip directory signature. A path that fails is
+          ' scanned again, as are paths written differently for the same file.
           If Common.listZipsChecked.IndexOf(sFile) >= 0 Then                          ' only check each file once
             bCheckContents = False
-          Else
-            Common.listZipsChecked.Add(sFile)
           End If
         End If
         bOK = ZipFile.IsZipFile(sFile, bCheckContents)
+        If bOK AndAlso bCheckContents Then Common.listZipsChecked.Add(sFile)
       End If
       ' A missing file and a non-zip file give the same message. With bMsg False, both cases just
       ' return False.
@@ -1253,17 +1253,15 @@ Module Utilities
       Try
         Using zip As ZipFile = ZipFile.Read(sFile_Compressed)
           For Each ze As ZipEntry In zip
-            ' Entries that would land outside sFolder are skipped without a message. nStat becomes
-            ' 1 only after at least one extraction, so an archive with no accepted entries returns
-            ' 0, the same as a missing archive.
+            ' Entries that would land outside sFolder are skipped without a message.
             If EntryInFolder(sFolder, ze.FileName) Then
               ' No overwrite action is passed here, unlike UnzipFile_Selected and
               ' UnzipFile_Folder, so the library's default for existing files applies. An
               ' exception ends the loop with -1 and leaves earlier entries extracted.
               ze.Extract(sFolder)
-              nStat = 1
             End If
           Next
+          nStat = 1
         End Using
       Catch ex As Exception
         If bMsg Then ExMessage("Unable to unzip file", sFile_Compressed, ex.Message, True)
@@ -1583,9 +1581,9 @@ Module Utilities
 
       ' Entries hold "name,count", so an exact match for the bare name is not expected. The
       ' complement of the miss result is the insertion point, which is where "name,count" sorts,
-      ' right after "name". Example: for list {"ALPHA,2", "TEST,3"}, sItem "TEST" and nInc 1,
+      ' right after "name,". Example: for list {"ALPHA,2", "TEST,3"}, sItem "TEST" and nInc 1,
       ' BinarySearch returns -2, iIns = 1, and list(1) starts with "TEST," so it becomes "TEST,4".
-      Dim iIns As Integer = -list.BinarySearch(sItem, New AsciiCompare) - 1
+      Dim iIns As Integer = -list.BinarySearch(sItem & ",", New AsciiCompare) - 1
       ' The comma in the test stops "TEST" from matching "TESTS,2". sItem itself must not contain
       ' a comma, because the count is read after the first comma.
       If iIns >= list.Count OrElse Not list(iIns).StartsWith(sItem & ",") Then        ' add the item if it's not in the list
@@ -2654,13 +2652,13 @@ Module Utilities
     Dim nDest(nBytes - 1) As Byte                                                                   ' place to build new data array
     Dim iDest As Integer                                                                            ' index into new data array
 
-    For iDest = 0 To Math.Min(nBytes, bSource.Length) - 1                                           ' add each byte to the new array
+    For iDest = 0 To Math.Min(nBytes, bSource.Length - iOffset) - 1                                 ' add each byte to the new array
       nDest(iDest) = bSource(iOffset)                                                               '   isolate the value
       iOffset += 1                                                                                  '   Note start of next value
     Next
 
     For iDest = iDest To nBytes - iDest - 1                                                         ' pad data to nBytes
-      nDest(iOffset) = 0
+      nDest(iDest) = 0
     Next
 
     Return nDest                                                                                    ' done: return data arra
