@@ -123,6 +123,19 @@ Public Class ProjectTests
                              Assert.NotNull(TestEnv.MainPanel().pbData.BackgroundImage)
                          End Sub)
             Assert.Contains("Airport ICAO=XTST", File.ReadAllLines(Path.Combine(ProjectFolder("PT_APT1"), "Project.ini")))
+            ' a file of two airports (as a project's start reads it, by ICAO): the second is found; its runway 27 is 27/09
+            Dim sXml As String = File.ReadAllText(AirportFile())
+            Dim sAirport As String = sXml.Substring(sXml.IndexOf("<Airport "), sXml.IndexOf("</Airport>") + 10 - sXml.IndexOf("<Airport "))
+            File.WriteAllText(Path.Combine(ProjectFolder("PT_APT1"), "Two.xml"), sXml.Replace(sAirport, sAirport.Replace("XTST", "XONE") & sAirport.Replace("number=""18""", "number=""27""")))
+            TestEnv.OnUI(Sub()
+                             ' a "not found" message is closed, so that case fails rather than waits
+                             Dim tmr As New System.Windows.Forms.Timer With {.Interval = 5000, .Enabled = True}
+                             AddHandler tmr.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) f IsNot TestEnv.MainPanel()).ToList.ForEach(Sub(f) f.Close())
+                             Dim bFound As Boolean = GetAirportOutlines(Path.Combine(ProjectFolder("PT_APT1"), "Two.xml"), "XTST")
+                             tmr.Dispose()
+                             Assert.True(bFound)
+                             Assert.Equal({"27", "09"}, {Common.listRunways(0).Name_Pri, Common.listRunways(0).Name_Sec})
+                         End Sub)
         Finally
             Directory.Delete(ProjectFolder("PT_APT1"), True)
         End Try

@@ -180,26 +180,26 @@ Module AirportSurfaces
     End If
 
     'left
-    PositionFromDistAndHeading(rwy.CtrLine(ndx), Width / 2, hdg + 90, lp1)
+    PositionFromDistAndHeading(rwy.CtrLine(ndx), Width / 2, rwy.Heading - 90, lp1)
     PositionFromDistAndHeading(lp1, Length, hdg, lp2)
     If bPri Then
       rwy.Edge_L.Add(lp1.DeepCopy)
       rwy.Edge_L.Add(lp2.DeepCopy)
     Else
-      ' Inserting lp2 and then lp1 at index 0 leaves lp1, lp2 at the front, the same order the Pri
-      ' branch appends.
-      rwy.Edge_L.Insert(0, lp2.DeepCopy)
+      ' Inserting lp1 and then lp2 at index 0 leaves lp2, lp1 at the front, so the edge runs from
+      ' the far end towards the runway.
       rwy.Edge_L.Insert(0, lp1.DeepCopy)
+      rwy.Edge_L.Insert(0, lp2.DeepCopy)
     End If
     'right
-    PositionFromDistAndHeading(rwy.CtrLine(ndx), Width / 2, hdg - 90, lp1)
+    PositionFromDistAndHeading(rwy.CtrLine(ndx), Width / 2, rwy.Heading + 90, lp1)
     PositionFromDistAndHeading(lp1, Length, hdg, lp2)
     If bPri Then
       rwy.Edge_R.Add(lp1.DeepCopy)
       rwy.Edge_R.Add(lp2.DeepCopy)
     Else
-      rwy.Edge_R.Insert(0, lp2.DeepCopy)
       rwy.Edge_R.Insert(0, lp1.DeepCopy)
+      rwy.Edge_R.Insert(0, lp2.DeepCopy)
     End If
 
   End Sub
@@ -691,7 +691,7 @@ Module AirportSurfaces
 
           'lights
           rwy.Lights_Edge = data(iRec + 50) And 3
-          rwy.Lights_CL = data(iRec + 50) And 12
+          rwy.Lights_CL = (data(iRec + 50) And 12) >> 2
           rwy.Lights_CL_Red = ((data(iRec + 50) And 16) <> 0)
 
           'add subrecords
@@ -1025,7 +1025,7 @@ Loop_End:
                   End Select
                 Next
 
-                If Not bEOK Then Exit For 'airport specified and not found
+                If Not bEOK Then Continue For 'airport specified and not found
 
                 'get all of the runways, taxiways, aprons, etc for this airport
                 For Each stuff As XmlNode In node.ChildNodes
@@ -1061,7 +1061,7 @@ Loop_End:
                         If dets.Name.Equals("OffsetThreshold") Then
                           For Each par In dets.Attributes
                             Select Case par.Name
-                              Case "end" : isPri = par.Value.Equals("Primary")
+                              Case "end" : isPri = par.Value.Equals("PRIMARY")
                               Case "length" : If isPri Then runway.Displaced_Length_Pri = MFtoM(par.Value) _
                                                     Else runway.Displaced_Length_Sec = MFtoM(par.Value)
                               Case "width" : If isPri Then runway.Displaced_Width_Pri = MFtoM(par.Value) _
@@ -1271,6 +1271,7 @@ Loop_End:
                     Next
                   End If
                 Next ' each runway, taxiway, aproon, level, etc
+                Exit For 'selected airport processed
 
               End If
             Next ' each airport
@@ -1342,8 +1343,8 @@ Loop_End:
       End If
     End If
 
-    ' The reciprocal number is number + 18, so runway 9 gives 27.
-    rwy.Name_Sec = MakeRunwayName(number + 18, secDesignator)
+    ' The reciprocal number is 18 away, so runway 9 gives 27 and runway 27 gives 9.
+    rwy.Name_Sec = MakeRunwayName(If(number > 18 And number <= 36, number - 18, number + 18), secDesignator)
 
   End Sub
   ''' <summary>
@@ -1401,7 +1402,7 @@ Loop_End:
         Dim P(6) As Point
 
         ' Nothing is drawn while the panel is minimized.
-        If MainPanel.Minimized Then Exit Sub
+        If MainPanel.Minimized Then brush.Dispose() : Exit Sub
 
         Using g As Graphics = Graphics.FromImage(bmpAPImage)
             Try
@@ -1512,6 +1513,7 @@ Loop_End:
                 ExMessage("Unable to create airport image.", "", ex.Message, True)
             End Try
         End Using
+        brush.Dispose()
 
     End Sub
   Private Function GetBGColor(ByVal color As Color) As Color
