@@ -138,6 +138,7 @@ Partial Module Communications_SimConnect
         ' The events are mapped once here, so TransmitClientEvent can send them later by ID.
         fsx_simconnect.MapClientEventToSimEvent(Event_ID.PAUSE_OFF, "pause_off")
         fsx_simconnect.MapClientEventToSimEvent(Event_ID.PAUSE_ON, "pause_on")
+        fsx_simconnect.MapClientEventToSimEvent(Event_ID.REFRESH_SCENERY, "refresh_scenery")
 
     End Sub
 
@@ -216,7 +217,7 @@ Partial Module Communications_SimConnect
     End Sub
 
     Friend Sub RefreshScenery()
-        If bConnected Then fsx_simconnect.MapClientEventToSimEvent(Event_ID.REFRESH_SCENERY, "refresh_scenery")
+        If bConnected Then fsx_simconnect.TransmitClientEvent(SimConnect.SIMCONNECT_OBJECT_ID_USER, Event_ID.REFRESH_SCENERY, 0, Group_ID.GROUP_1, SIMCONNECT_EVENT_FLAG.GROUPID_IS_PRIORITY)
     End Sub
 
     Friend Sub CloseConnection_SimConnect()
