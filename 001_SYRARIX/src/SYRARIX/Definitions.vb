@@ -104,7 +104,7 @@ Namespace SYRARIX
       ''' </summary>
       MAX = TVASI
     End Enum
-    Friend aVASIType() As String = {"None", "VASI21", "VASI31", "VASI22", "VASI32", "VASI23", "VASI33", "PAPI2", "PAPI4", "TRICOLOR", "PVASI", "TVASI", "BALL", "", "APAP", "PANELS"}
+    Friend aVASIType() As String = {"None", "VASI21", "VASI31", "VASI22", "VASI32", "VASI23", "VASI33", "PAPI2", "PAPI4", "TRICOLOR", "PVASI", "TVASI", "BALL", "APAP", "PANELS"}
 
     Friend Enum RwyLightsIntensity
       None = 0
@@ -466,8 +466,8 @@ Namespace SYRARIX
       Friend l As New List(Of Geography.LatLon)
       Friend Ctrline As New List(Of Geography.LatLon)
       Friend Lat_Max As Double = Double.MinValue
-      Friend Lat_Min As Double = Double.MinValue
-      Friend Lon_Max As Double = Double.MaxValue
+      Friend Lat_Min As Double = Double.MaxValue
+      Friend Lon_Max As Double = Double.MinValue
       Friend Lon_Min As Double = Double.MaxValue
 
     End Class
