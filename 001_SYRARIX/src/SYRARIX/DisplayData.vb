@@ -390,6 +390,7 @@ Module DisplayData
                 Dim gfx As Graphics = Graphics.FromImage(bmpBaseImage)
 
                 gfx.FillRectangle(brushBG, MainPanel.pbData.DisplayRectangle)
+                gfx.Dispose()
 
                 ' The airport and lights are drawn only when at least one surface exists; strips
                 ' alone leave a plain background. Lights are drawn last, so they sit on top of the
@@ -402,11 +403,11 @@ Module DisplayData
 
                 ' Replace background image with new Data base image
                 MainPanel.pbData.BackgroundImage = bmpBaseImage
-                brushBG.Dispose()
 
             End If
 
         End Using
+        brushBG.Dispose()
 
         ' Every base rebuild also rebuilds the overlay.
         DrawData()
@@ -540,6 +541,7 @@ Module DisplayData
                                     gfx.DrawLines(dottedline, ptsLine)
                                 End If
                             End If
+                            dottedline.Dispose()
                         End If
                         ' NEXT j (SEGMENTS)
                     Next
@@ -549,6 +551,7 @@ Module DisplayData
 
                 If bView_TaxiPaths Then
                     'Parking centerlines and edges
+                    outline.Dispose()
                     outline = New Pen(colorLine)
                     outline.DashStyle = LINE_SOLID
                     ' Width grows with zoom and is clamped to 1 to LINE_WIDTH_MAX. Example: nZoom
@@ -571,6 +574,9 @@ Module DisplayData
 
                     Next
                 End If
+                outline.Dispose()
+                fillColor.Dispose()
+                fillColor2.Dispose()
 
             End Using
 
@@ -584,8 +590,8 @@ Module DisplayData
 
         ' Paint the light strips to 'bmpImage'
 
-        Dim markerpen As New Pen(Color.Black), greenpen As New Pen(Color.Black)
-        Dim redPen As New Pen(Color.Black), yellowpen As New Pen(Color.Black)
+        Dim markerpen As Pen, greenpen As Pen
+        Dim redPen As Pen, yellowpen As Pen
         Dim colorPL As Color, colorSL As Color = Nothing
         Dim i As Integer, j As Integer, pt As Point, nMin As Integer
         Dim lightStrip As Strip, lightPlacement As Placement
@@ -750,6 +756,10 @@ Module DisplayData
 
         Next
         ' NEXT STRIPS
+        yellowpen.Dispose()
+        redPen.Dispose()
+        greenpen.Dispose()
+        g.Dispose()
 
     End Sub
 
@@ -919,9 +929,11 @@ Module DisplayData
     Friend Sub LimitZoom()
 
         ' ROLLBACK
-        nZoom = nZoom_Old
         ' When already at maximum, only nZoom is rolled back.
-        If bMaximumZoom Then Exit Sub
+        If bMaximumZoom Then
+            nZoom = nZoom_Old
+            Exit Sub
+        End If
 
         ' This must run before bMaximumZoom is set, because Zoom returns at once while the flag is
         ' set and nChange is not negative. It zooms out by 1/1.5 about the mouse position.
