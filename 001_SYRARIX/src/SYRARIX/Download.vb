@@ -43,6 +43,7 @@ Module Download
                 sServer_ As String) As Boolean
     sURL = sURL_
     sPath_Save = sPath_Save_
+    bIsZip = sPath_Save.EndsWith(".zip", StringComparison.OrdinalIgnoreCase)
     pFinish = pFinish_
     sMsg_Link = sMsg_Link
     sPB = sPB_
@@ -159,10 +160,12 @@ Module Download
   Private wc As WebClient = Nothing
   Private Sub DownloadFileAsync()
     ServicePointManager.Expect100Continue = True
-    ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls
+    ServicePointManager.SecurityProtocol = (ServicePointManager.SecurityProtocol Or SecurityProtocolType.Tls12) And _
+      Not (SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls)
     If tmrDownload Is Nothing Then Utilities.MakeTimer(tmrDownload, TIMEOUT, AddressOf TimedOut)
     tmrDownload.Start()
 
+    If wc IsNot Nothing Then wc.Dispose()
     wc = New WebClient
     AddHandler wc.DownloadFileCompleted, AddressOf DownloadComplete
     wc.CachePolicy = New RequestCachePolicy(RequestCacheLevel.NoCacheNoStore)
