@@ -58,6 +58,7 @@ Public Class DumpToFile
             ' The form is released after the dialog closes, so each Open builds a fresh one.
             If frmDump_ListView Is Nothing Then frmDump_ListView = New DumpToFile
             frmDump_ListView.ShowDialog() 'ShowDialog is Modal
+            frmDump_ListView.Dispose()
         End If
         ' If lv_ is Nothing no dialog is shown and the previous bReturn is returned.
         frmDump_ListView = Nothing
@@ -80,6 +81,7 @@ Public Class DumpToFile
 
             If frmDump_ListView Is Nothing Then frmDump_ListView = New DumpToFile
             frmDump_ListView.ShowDialog() 'ShowDialog is Modal
+            frmDump_ListView.Dispose()
         End If
         frmDump_ListView = Nothing
         Return bReturn
@@ -198,7 +200,7 @@ Public Class DumpToFile
 
         ' Widths are measured on the printer's graphics so they match what PrintPage draws.
         Dim g As Graphics = PrinterSettings.CreateMeasurementGraphics()
-        If Not lv Is Nothing Then
+        If list Is Nothing AndAlso Not lv Is Nothing Then
 
             ReDim nWidth(lv.Columns.Count - 1)
             For i = 0 To lv.Columns.Count - 1
@@ -277,6 +279,8 @@ Public Class DumpToFile
             ' centred form.
             sTitle = sPrint + sTitle
         End If
+
+        g.Dispose()
 
         'Set print to landscape mode if we won't fit
         Printer.DefaultPageSettings.Landscape = yh > (Printer.DefaultPageSettings.PaperSize.Width - 100)
@@ -374,6 +378,16 @@ Public Class DumpToFile
                     Next
                     listDump.Add("")
                 Next
+                For i = 0 To lv.Items.Count - 1
+                    item = lv.Items(i)
+                    If item.Group Is Nothing Then
+                        sFileOut = ""
+                        For i_Printed_Columns = 0 To item.SubItems.Count - 1
+                            sFileOut &= PadToColumnWidth_Dump(item.SubItems(i_Printed_Columns).Text, font, nCols(i_Printed_Columns) + 10)
+                        Next
+                        listDump.Add(sFileOut)
+                    End If
+                Next
             Else
                 For i = 0 To lv.Items.Count - 1
                     'Don't print the Checkbox items, Just the Text of the parent item, i_Printed_Columns = 0
@@ -393,7 +407,7 @@ Public Class DumpToFile
                 'Save File and start in Notepad
                 sPrint = System.Windows.Forms.Application.StartupPath & "\Work\" & sFileName
                 ' The extension check ignores case.
-                If Not sPrint.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then sPrint &= ".txt "
+                If Not sPrint.EndsWith(".txt", StringComparison.OrdinalIgnoreCase) Then sPrint &= ".txt"
 
                 ' A caller's list is written as given; listDump is used only for ListView dumps.
                 If list Is Nothing Then
@@ -433,6 +447,7 @@ Public Class DumpToFile
             bReturn = False
 
         End If
+        p.Dispose()
         Return bReturn
 
     End Function
@@ -505,7 +520,7 @@ Public Class DumpToFile
             y += (iLineHeight * 3) \ 2
         End If
 
-        If Not lv Is Nothing Then
+        If list Is Nothing Then
 
             x = nLeftTop
             For i = 0 To (lv.Columns.Count - 1)
@@ -519,12 +534,12 @@ Public Class DumpToFile
             If lv.Groups.Count > 0 Then
 
                 If iGroup < 0 Then iGroup = 0
-                For i = iGroup To lv.Groups.Count - 1
+                For i = iGroup To lv.Groups.Count
                     'Check for end-of-Page or leftover group line
-                    If iStart = 0 Then
+                    If iStart = 0 AndAlso i < lv.Groups.Count Then
                         If y + (iLineHeight * 3) + nHdrOffset > e.PageBounds.Height - 25 Then
                             'There is not room for the Group
-                            Exit Sub
+                            Exit For
                         End If
                         'Draw the GroupName
                         e.Graphics.DrawString(lv.Groups(i).ToString, font_PrintPage_Item, Brushes.Black, x, y)
@@ -533,11 +548,11 @@ Public Class DumpToFile
                     'Go through the Listview for the Items in this group
                     For yh = iStart To lv.Items.Count - 1
                         'Add all items that are in the group
-                        If lv.Items(yh).Group Is lv.Groups(iGroup) Then
+                        If lv.Items(yh).Group Is If(iGroup < lv.Groups.Count, lv.Groups(iGroup), Nothing) Then
                             For i_Printed_Columns = 0 To lv.Columns.Count - 1
                                 If i_Printed_Columns < lv.Items(yh).SubItems.Count Then
                                     e.Graphics.DrawString(lv.Items(yh).SubItems(i_Printed_Columns).Text, font_PrintPage_Item, Brushes.Black, x, y)
-                                    x += nWidth(i_Printed_Columns) + 20
+                                    x += nWidth(i_Printed_Columns) + 15
                                 End If
                             Next
                             i_PrintPage += 1
@@ -556,10 +571,12 @@ Public Class DumpToFile
                         iGroup += 1
                         iStart = 0
                         y += iLineHeight
+                    Else
+                        Exit For
                     End If
                 Next
 
-                bDone = True
+                bDone = iGroup > lv.Groups.Count
 
             Else
                 'No Groups, so just print the items sequentially
@@ -568,7 +585,7 @@ Public Class DumpToFile
                     For i = 0 To lv.Columns.Count - 1
                         If i < lv.Items(yh).SubItems.Count Then
                             e.Graphics.DrawString(lv.Items(yh).SubItems(i).Text, font_PrintPage_Item, Brushes.Black, x, y)
-                            x += nWidth(i) + 20
+                            x += nWidth(i) + 15
                         End If
                     Next
                     i_PrintPage += 1
