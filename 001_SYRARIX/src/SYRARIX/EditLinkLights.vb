@@ -2,11 +2,12 @@ Namespace SYRARIX
 Public Class EditLinkLights
 
     ''' <summary>
-    ''' Shared and only ever Or'ed, so once an edit is saved, later calls of Open also return True.
+    ''' Shared, cleared at the start of each call of Open and Or'ed when an edit is saved.
     ''' </summary>
     Shared bReturn As Boolean = False
 
     Friend Function Open() As Boolean
+        bReturn = False
         Dim frmLights As New EditLinkLights
         ' A form shown with ShowDialog is not disposed on close, hence the explicit Dispose.
         frmLights.ShowDialog()

@@ -174,7 +174,7 @@ Partial Public Class MainPanel
         End If
         Dim links As List(Of UndoRedo) = SurfaceLinks(iSurface_Selected)
         Dim frm As New EditLinkLights
-        ' Open is True once any edit was saved, so the step is made only when these links' lights changed.
+        ' Open is True when this dialog saved an edit, so the step is made only when these links' lights changed.
         If frm.Open() AndAlso links.Exists(AddressOf LightsChanged) Then
             Dim snap As New List(Of Strip)(listStrips)
             GetTwyLights(listStrips, iSurface_Selected)
