@@ -176,6 +176,7 @@ Friend Module FSVersion
     ''' The result is fFSVer, which is also what the callback compares against FSVER_NONE.
     ''' </summary>
     Friend Function GetRunningVersion() As Integer
+        fFSVer = FSVER_NONE
         NativeMethods.EnumWindows(AddressOf EnumWindowProc, 0)
         Return fFSVer
     End Function
@@ -253,12 +254,12 @@ Friend Module FSVersion
         Dim sVer As String = FSControls_MakeFSVerString(fFSVer)
 
         ' Only the file name is checked, so any file named bglcomp.exe is accepted for the
-        ' version. Cancelling with nothing chosen leaves the loop with "".
+        ' version. Cancelling leaves the loop with "".
         MsgBox("Please locate BGLComp.exe for " & sVer & " with the next dialog. (It is usually found in the BGL_Compiler section of the Environment SDK")
         Do
             dlg.CheckFileExists = False
             dlg.Filter = "EXE Files (*.exe)|*.exe|All files (*.*)|*.*"
-            If dlg.ShowDialog = DialogResult.OK Then sPath = dlg.FileName
+            If dlg.ShowDialog = DialogResult.OK Then sPath = dlg.FileName Else sPath = ""
             If sPath = "" OrElse sPath.EndsWith("\bglcomp.exe", StringComparison.OrdinalIgnoreCase) Then Exit Do
             MsgBox("That is not the " & sVer & " compiler.", MsgBoxStyle.Exclamation)
         Loop
@@ -922,6 +923,7 @@ Friend Module FSVersion
 
                                     'qualify it if pQualify_File is specified
                                     If pQualify_File IsNot Nothing Then
+                                        a = 0
                                         For Each sFile As String In My.Computer.FileSystem.GetFiles(s, FileIO.SearchOption.SearchAllSubDirectories)
                                             ' Hidden and system files are not offered to the
                                             ' qualifier. The scan stops at the first file the
@@ -1262,12 +1264,12 @@ Friend Module FSVersion
                 If controls(n).btn IsNot Nothing Then sTxt = controls(n).btn.Text : Exit For
             Next n
             xBtn = 0
+            xChk = 0
+            For n As Integer = 0 To controls.Count - 1
+                If controls(n).chk IsNot Nothing Then xChk = Math.Max(xChk, controls(n).chk.Width)
+            Next n
             If sTxt <> "" Then
                 Using g As Graphics = frm.CreateGraphics
-                    xChk = 0
-                    For n As Integer = 0 To controls.Count - 1
-                        If controls(n).chk IsNot Nothing Then xChk = Math.Max(xChk, controls(n).chk.Width)
-                    Next n
                     xBtn = CInt(g.MeasureString(sTxt, frm.Font).Width) + frm.Font.Height * 2
                 End Using
             End If
@@ -1367,7 +1369,9 @@ Friend Module FSVersion
                     fc.rb = New RadioButton
                     If handler IsNot Nothing Then AddHandler fc.rb.CheckedChanged, handler
                     fc.rb.Text = FSVER_STR(n)
-                    fc.rb.Width = CInt(frm.CreateGraphics.MeasureString(fc.rb.Text, frm.Font).Width + (frm.Font.Height * 1.75))
+                    Using g As Graphics = frm.CreateGraphics
+                        fc.rb.Width = CInt(g.MeasureString(fc.rb.Text, frm.Font).Width + (frm.Font.Height * 1.75))
+                    End Using
                     ' Height is 4/3 of the font height in integer maths, e.g. 15 + 5 = 20.
                     fc.rb.Height = frm.Font.Height + frm.Font.Height \ 3
                     fc.rb.Font = New Font(frm.Font.Name, frm.Font.SizeInPoints, FontStyle.Regular)
@@ -1574,7 +1578,7 @@ Friend Module FSVersion
         '  otherwise,
         '    NOT item.fsver = -1 AndAlso item.value(item.fsver) <> ""
         '  applies to SINGLE value in item.value provided by fFSVer
-        If fFSver > FSVER_NONE And fFSver <= controls.Count - 1 Then EnableControls(controls, fFSver, bAnd)
+        If fFSver > FSVER_NONE AndAlso controls.Exists(Function(c) c.fsver = fFSver) Then EnableControls(controls, fFSver, bAnd)
     End Sub
     Private Sub EnableControls(ByRef controls As List(Of FSControl), ByVal fFSver As Integer, ByVal bAnd As Boolean)
         ' each control in controls gets enabled based on item.fsver is FS version that is present on the drive
@@ -1927,7 +1931,7 @@ Friend Module FSVersion
                         If controls(n).value(controls(n).fsver) = "" Then
                             ' With no stored path yet, the dialog starts at the version's Addon
                             ' Scenery folder.
-                            dlg.SelectedPath = sPathFS(n) & "\Addon Scenery"
+                            dlg.SelectedPath = FSControls_GetFSPath(controls(n).fsver) & "\Addon Scenery"
                         Else
                             dlg.SelectedPath = controls(n).value(controls(n).fsver)
                         End If
@@ -1945,7 +1949,7 @@ Friend Module FSVersion
                             Else
                                 controls(n).value(0) = dlg.SelectedPath
                             End If
-                            controls(n).tb.Text = controls(n).value(controls(n).fsver)
+                            controls(n).tb.Text = dlg.SelectedPath
                         End If
                         dlg.Dispose()
                     End If
@@ -1968,11 +1972,11 @@ Friend Module FSVersion
                     Exit For
                 ElseIf sender Is controls(n).rb Then
                     controls(n).rb.Checked = CType(sender, RadioButton).Checked
-                    s = controls(n).value(n)
+                    s = controls(n).value(If(controls(n).fsver = FSVER_NONE, 0, controls(n).fsver))
                     Exit For
                 ElseIf sender Is controls(n).chk Then
                     controls(n).chk.Checked = CType(sender, CheckBox).Checked
-                    s = controls(n).value(n)
+                    s = controls(n).value(If(controls(n).fsver = FSVER_NONE, 0, controls(n).fsver))
                     Exit For
                 End If
             End If
@@ -2005,7 +2009,7 @@ Friend Module FSVersion
 
         ' sender is expected to be the rb or chk of one of the controls. Extras beyond FSVER_TOP
         ' return "".
-        If n >= 0 And controls(n).fsver > FSVER_NONE And controls(n).fsver <= FSVER_TOP Then
+        If n >= 0 AndAlso controls(n).fsver > FSVER_NONE AndAlso controls(n).fsver <= FSVER_TOP Then
             Return sPathFS(controls(n).fsver)
         Else
             Return ""
