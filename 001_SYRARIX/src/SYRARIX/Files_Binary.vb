@@ -1012,8 +1012,14 @@ Module Files_Binary
             ' Names subsection layout: the airport count is an Int16 at +16, and the Int32 at +38
             ' is the offset of the code list from iNameData. Each list entry is 20 bytes with its
             ' code at +8.
-            iOffset = iNameData + BitConverter.ToInt32(data, iNameData + 38)
-            nAirports = BitConverter.ToInt16(data, iNameData + 16)
+            If iNameData < 0 Then
+                ' Without a names section, the single code is read from the airport record itself.
+                iOffset = iRec + AIRPORT_ICAO - 8
+                nAirports = 1
+            Else
+                iOffset = iNameData + BitConverter.ToInt32(data, iNameData + 38)
+                nAirports = BitConverter.ToInt16(data, iNameData + 16)
+            End If
             iTemp = iOffset + nAirports * 20 - 1
             For iOffset = iOffset To iTemp Step 20
 
@@ -1211,11 +1217,11 @@ Module Files_Binary
 
                                         End If
 
-                                        If sICAO = "" Then Exit For
+                                        If sICAO = "" AndAlso BitConverter.ToInt32(data, iRec + SECTPTR_ID) = SECTPTR_ID_AIRPORT Then Exit For
 
                                     Next
 
-                                    If sICAO = "" Then Exit For
+                                    If sICAO = "" AndAlso BitConverter.ToInt32(data, iRec + SECTPTR_ID) = SECTPTR_ID_AIRPORT Then Exit For
 
                                 Next
                             End If
@@ -1267,9 +1273,9 @@ Module Files_Binary
             ' while the parent waited, both would block.
             data_Temp = oProcess.StandardOutput.ReadToEnd
             oProcess.WaitForExit()
-            ' Success is judged from the text only: any "error" after the first character makes
-            ' the whole output the message.
-            If data_Temp.IndexOf("error", StringComparison.OrdinalIgnoreCase) > 0 Then
+            ' Success is judged from the text only: any "error" makes the whole output the
+            ' message.
+            If data_Temp.IndexOf("error", StringComparison.OrdinalIgnoreCase) >= 0 Then
                 sMsg = data_Temp
             End If
         Catch ex As Exception
@@ -1315,10 +1321,10 @@ Module Files_Binary
                     If nBytesToRead <= 0 And oFile.Length < Integer.MaxValue Then nBytesToRead = oFile.Length
                     ' The buffer is reallocated without Preserve, and only when too small.
                     If buffer.GetUpperBound(0) < nBytesToRead - 1 Then ReDim buffer(nBytesToRead - 1)
-                    If (nOffset = 0 OrElse oFile.Seek(nOffset, SeekOrigin.Begin) = nOffset) AndAlso oFile.Read(buffer, 0, nBytesToRead) > 0 Then
-                        ' Returns the requested count, not the number of bytes actually read. The
-                        ' result is 0 for a missing path or file and -1 for an exception.
-                        iResult = nBytesToRead
+                    If nOffset = 0 OrElse oFile.Seek(nOffset, SeekOrigin.Begin) = nOffset Then
+                        ' Returns the number of bytes actually read. The result is 0 for a
+                        ' missing path or file and -1 for an exception.
+                        iResult = oFile.Read(buffer, 0, nBytesToRead)
                     End If
                 ElseIf bMsg Then
                     MsgBox("File """ & sPath & """ does not exist.")
@@ -1543,12 +1549,12 @@ Module Files_Binary
         If nBytes < 0 Then nBytes = bSource.Length
         ReDim bRes(nBytes - 1)
 
-        For i = 0 To Math.Min(nBytes, bSource.Length) - 1
+        For i = 0 To Math.Min(nBytes, bSource.Length - iOffset) - 1
             bRes(i) = bSource(iOffset)
             iOffset += 1
         Next
         For i = i To nBytes - i - 1
-            bRes(iOffset) = 0
+            bRes(i) = 0
         Next
 
         Return bRes
