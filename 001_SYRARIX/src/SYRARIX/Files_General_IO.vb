@@ -82,13 +82,13 @@ Module Files_General_IO
             Else
                 sPath = ""
             End If
-            fd.Dispose()
         Else
             ' On cancel, the text box's current value is returned, so the caller keeps its
             ' previous path.
             If Not (tbPath Is Nothing) Then sPath = tbPath.Text _
             Else sPath = ""
         End If
+        fd.Dispose()
         Return sPath
     End Function
 
@@ -148,9 +148,9 @@ Module Files_General_IO
             ' (Aircraft*.txt)|Aircraft*.txt".
             sFilter = sTemplate & "*." & sType
             sFilter = sTemplate & " files (" & sFilter & ")|" & sFilter
-            ' The backup-file filter is offered only while fBackupFiles is 0 or negative, and
+            ' The backup-file filter is offered only while fBackupFiles is positive, and
             ' never for Traffic or UTLive.
-            If fBackupFiles <= 0 And Not (sTemplate = TEMPLATE_TRAFFIC Or sTemplate = TEMPLATE_UTLIVE) Then
+            If fBackupFiles > 0 And Not (sTemplate = TEMPLATE_TRAFFIC Or sTemplate = TEMPLATE_UTLIVE) Then
                 sFilter &= "|Backup files (" & sTemplate & "*.bak)|" & sTemplate & "*.bak"
             End If
             'Add all file types filter
@@ -192,7 +192,7 @@ Module Files_General_IO
             Else
                 If sTemplate = TEMPLATE_TRAFFIC Then
                     sDescription = "compiled traffic"
-                Else : sDescription = (sTemplate & "  ").Substring(1).Trim.ToLower & " text"
+                Else : sDescription = sTemplate.Trim.ToLower & " text"
                 End If
                 nResponse = MsgBox("By convention, " & sDescription & " files have names begining with """ & sTemplate & """.  Do you wish this name to be prepended?", MsgBoxStyle.YesNoCancel)
             End If
@@ -245,6 +245,8 @@ Module Files_General_IO
         End If
         If fd.ShowDialog = DialogResult.OK Then sReply = fd.FileName
         fd.Dispose()
+        If sReply <> "" AndAlso callForCheck IsNot Nothing Then sReply = callForCheck.Invoke(sReply)
+        If bUpdate AndAlso sReply <> "" Then ParseFilePath(sReply, sInitialDirectory)
         Return sReply
     End Function
 
@@ -708,7 +710,7 @@ Module Files_General_IO
 
         If FolderExists(sPath_Old) Then
             Try
-                If (Not FolderExists(sDir, False) OrElse (bDeleteNew And DeleteFolder(sDir, True, True))) Then
+                If (Not FolderExists(sDir, False) OrElse (bDeleteNew AndAlso DeleteFolder(sDir, True, True))) Then
                     Try
                         My.Computer.FileSystem.RenameDirectory(sPath_Old, sName_New)
                         nReply = 1
