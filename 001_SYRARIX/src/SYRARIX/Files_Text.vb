@@ -24,7 +24,7 @@ Module Files_Text
 
         If FileExists(sPath) Then
             Try
-                t = My.Computer.FileSystem.OpenTextFileReader(sPath, GetFileEncoding(sPath))
+                t = My.Computer.FileSystem.OpenTextFileReader(sPath, GetEncoding(sPath))
                 sFile = t.ReadToEnd()
                 nStatus = 1
             Catch ex As Exception
@@ -64,7 +64,7 @@ Module Files_Text
 
         If FileExists(sPath) Then
             Try
-                t = My.Computer.FileSystem.OpenTextFileReader(sPath, GetFileEncoding(sPath))
+                t = My.Computer.FileSystem.OpenTextFileReader(sPath, GetEncoding(sPath))
                 sContents = t.ReadToEnd()
                 'Split file into lines
                 sFile = Split(sContents, vbCrLf)
@@ -105,8 +105,8 @@ Module Files_Text
             Try
 
                 ' This reader chooses the encoding by BOM through GetEncoding, so a file without a
-                ' BOM is decoded with Encoding.Default. ReadTextFile uses GetFileEncoding and
-                ' reads the same file as UTF-8.
+                ' BOM is decoded with Encoding.Default. ReadTextFile and ReadTextFile_Line choose
+                ' the encoding the same way.
                 t = My.Computer.FileSystem.OpenTextFileReader(sPath, GetEncoding(sPath))
 
                 'Read the file into a list
@@ -152,7 +152,7 @@ Module Files_Text
             ' An exception while opening is not caught here; every caller in this module calls
             ' this inside a Try. When no recognised BOM is found, or the file does not exist,
             ' Encoding.Default is returned.
-            fs = New FileStream(sPath, FileMode.Open)
+            fs = New FileStream(sPath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             fs.Read(buffer, 0, 5)
             fs.Close()
 
@@ -162,10 +162,10 @@ Module Files_Text
                 enc = Encoding.UTF8
                 'Unicode (big endian) starts with 0xFE 0xFF (254 255)
             ElseIf buffer(0) = &HFE AndAlso buffer(1) = &HFF Then
-                enc = Encoding.Unicode
+                enc = Encoding.BigEndianUnicode
                 'UTF-32, big-endian (0x00 0x00 0xFE 0xFF = 0 0 254 255)
             ElseIf buffer(0) = 0 AndAlso buffer(1) = 0 AndAlso buffer(2) = &HFE AndAlso buffer(3) = &HFF Then
-                enc = Encoding.UTF32
+                enc = New UTF32Encoding(True, True)
                 'UTF-7 escape sequence
             ElseIf buffer(0) = &H2B AndAlso buffer(1) = &H2F AndAlso buffer(2) = &H76 Then
                 enc = Encoding.UTF7
@@ -366,7 +366,7 @@ ExitSub:
         For idx = listini.Count - 1 To 0 Step -1
             ' Lines are searched from the end, so when the name occurs more than once the last
             ' line is replaced. When the loop ends without a match, idx is -1.
-            If listini(idx).StartsWith(sName) Then
+            If listini(idx).StartsWith(sName, StringComparison.InvariantCultureIgnoreCase) AndAlso listini(idx).Substring(sName.Length).Trim.StartsWith("=") Then
                 'Replace this setting
                 listini(idx) = sName + "=" + sValue
                 Exit For
