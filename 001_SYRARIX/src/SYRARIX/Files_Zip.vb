@@ -38,17 +38,17 @@ Module Files_Zip
                     If idx >= 0 Then
                         bCheckContents = False
                     Else
-                        ' The path is recorded before the test runs, so later calls skip the
-                        ' content test for it even if this one fails or throws. The list lasts for
+                        ' The path is recorded only after the content test passes, so a file that
+                        ' fails or throws is tested again on later calls. The list lasts for
                         ' the whole process and compares paths by exact text. A file changed on
                         ' disk is not tested again.
-                        listZipsChecked.Add(sFile)
                     End If
                 End If
 
                 'Does the file have a valid zip extension and (if bCheckContents is true)
                 'is it a valid zip file?
                 bSuccess = Ionic.Zip.ZipFile.IsZipFile(sFile, bCheckContents)
+                If bSuccess AndAlso bCheckContents Then listZipsChecked.Add(sFile)
                 If Not bSuccess And bMsg Then MsgBox("The file """ & sFile & """ is not a .zip file type that can be extracted by this application.")
             ElseIf bMsg Then
                 MsgBox("The file """ & sFile & """ does not exist")
@@ -109,11 +109,9 @@ Module Files_Zip
                         ' Unlike the other extract methods, no ExtractExistingFileAction is given
                         ' here.
                         e.Extract(sFolder)
-                        ' nStatus is only set inside the loop, so an archive with no entries
-                        ' returns 0, the same as a missing file. Entries extracted before an
-                        ' exception stay on disk.
-                        nStatus = 1
+                        ' Entries extracted before an exception stay on disk.
                     Next
+                    nStatus = 1
                 End Using
             Catch ex As Exception
                 If bMsg Then ExMessage("Unable to unzip file", sFile_Compressed, ex.Message, True)
@@ -233,10 +231,10 @@ Module Files_Zip
 
                 Using zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(sFile_Compressed)
                     For Each s As String In zip.EntryFileNames
-                        ' The length test only skips the folder's own entry, such as Data/.
-                        ' Entries in subfolders, such as Data/Sub/x.txt, still pass. Each entry
+                        ' With bFilesOnly, the folder's own entry, such as Data/, and entries in
+                        ' subfolders, such as Data/Sub/x.txt, are skipped. Each entry
                         ' keeps its full archive path below sFolder_ExtractTo.
-                        If s.StartsWith(sFolder_toUnzip, StringComparison.OrdinalIgnoreCase) AndAlso (Not bFilesOnly OrElse s.Length > sFolder_toUnzip.Length) Then
+                        If s.StartsWith(sFolder_toUnzip, StringComparison.OrdinalIgnoreCase) AndAlso (Not bFilesOnly OrElse (s.Length > sFolder_toUnzip.Length AndAlso s.IndexOf("/", sFolder_toUnzip.Length) < 0)) Then
                             zip.Item(s).Extract(sFolder_ExtractTo, Ionic.Zip.ExtractExistingFileAction.OverwriteSilently)
                         End If
                     Next
