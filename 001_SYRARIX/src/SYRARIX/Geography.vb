@@ -142,13 +142,19 @@ Module Geography
     Friend Function SubtractHdg(ByVal nHdg1 As Double, ByVal nHdg2 As Double) As Double
         Const C180 As Double = 180.0
         ' Mod keeps the dividend's sign, so each heading lands in (−360, 180], and the difference
-        ' is not wrapped again. 10 and 350 give 10 − (−10) = 20, while 170 and −170 give 340. The
-        ' sign is the reverse of HdgDiff.
+        ' is wrapped once into −180..180. 10 and 350 give 10 − (−10) = 20, while 170 and −170 give
+        ' 340 → −20. The sign is the reverse of HdgDiff.
         nHdg1 = nHdg1 Mod 360.0
         nHdg2 = nHdg2 Mod 360.0
         If nHdg1 > C180 Then nHdg1 -= 360.0
         If nHdg2 > C180 Then nHdg2 -= 360.0
-        Return nHdg1 - nHdg2
+        Dim nDif As Double = nHdg1 - nHdg2
+        If nDif > C180 Then
+            nDif -= 360.0
+        ElseIf nDif < -C180 Then
+            nDif += 360.0
+        End If
+        Return nDif
     End Function
 
     ''' <summary>
@@ -312,11 +318,10 @@ Module Geography
     ''' </summary>
     Friend Sub CalcDistAndHeading(ByVal nLat_Orig As Double, ByVal nLon_Orig As Double, ByVal nLat_Dest As Double, ByVal nLon_Dest As Double, _
                             ByRef nDist As Double, ByRef nHdg As Double, ByVal bMakePos As Boolean)
-        ' Both thresholds are compared with differences in radians. 1/60 rad is about 0.955°, or
-        ' about 106 km with RAD2M_Lat, and pairs closer than that in both directions use the flat
-        ' approximation below.
-        Const LAT_JUMP As Double = 1.0# / 60.0#
-        Const DLAT_JUMP As Double = 1.0# / 60.0#
+        ' Both thresholds are compared with differences in radians. 1/60° is about 1 nm, and
+        ' pairs closer than that in both directions use the flat approximation below.
+        Const LAT_JUMP As Double = DEG2RAD / 60.0#
+        Const DLAT_JUMP As Double = DEG2RAD / 60.0#
         Dim nHdgR As Double, nArcLen As Double ' Arc length in radian
 
         ' Convert to radians
@@ -616,14 +621,14 @@ Module Geography
     '-----------------------------------------------------------------------------------
     Friend Function GetNumericPos(ByVal sPos As String, ByVal bRadians As Boolean) As Double
         ' Returns degrees either way; bRadians only says the text holds radians. A leading -, S or
-        ' W (any case) negates, a leading non-numeric character is dropped, and empty text gives
+        ' W (any case) negates, a leading letter is dropped, and empty text gives
         ' 0. sPos must not be Nothing.
         Dim nPnt As Integer
         Dim slen As Integer
         Dim nRes As Double = 0.0
         Dim bNeg As Boolean = (sPos.StartsWith("-") = True Or sPos.StartsWith("S", StringComparison.OrdinalIgnoreCase) Or sPos.StartsWith("W", StringComparison.OrdinalIgnoreCase))
 
-        If bNeg Or Not IsNumeric(sPos) Then
+        If bNeg Or Char.IsLetter((sPos & " ").Chars(0)) Then
             sPos = (sPos & " ").Substring(1)
         End If
 
@@ -691,7 +696,7 @@ Module Geography
         ' Only the first character is checked: a sign or digit, or with bPos a hemisphere letter
         ' in any case. A rejected entry shows a message box before returning False.
         If sInput = "" OrElse "+-0123456789".IndexOf(sInput(0)) >= 0 _
-                Or (bPos And "NSEW".IndexOf(UCase(sInput(0))) >= 0) Then
+                OrElse (bPos AndAlso "NSEW".IndexOf(UCase(sInput(0))) >= 0) Then
             Return True
         Else
             MsgBox("Invalid input", MsgBoxStyle.Critical)
@@ -720,6 +725,8 @@ Module Geography
         If sPos = "" Then
             bError = True
         ElseIf bRadians Then
+            bError = Not Double.TryParse(sPos, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, nPosCalc)
+            nPosCalc *= RAD2DEG
         Else
             'sPos may be Dec.Degrees, Deg-Min, Deg-Min-Sec decimal point or 
             ' comma separators, and is space or *, ',",', separator
@@ -930,9 +937,9 @@ Module Geography
         ' Here 90° gives 2^62.
         Dim dw As Int64 = nRadians * RAD2DEG / 180.0 * 2 ^ 63
 
-        ' The upper 32 bits come from the division and the next 16 from the shifts, 48 bits in
+        ' The upper 32 bits come from the first shift and the next 16 from the others, 48 bits in
         ' all. ToUpper also makes the suffix H, so 90° → "040000000H, 00000H".
-        Return ("0" & CInt(dw / 2 ^ 32).ToString("x8") & "h, 0" & CShort((dw << 32) >> 48).ToString("x4") & "h").ToUpper
+        Return ("0" & CInt(dw >> 32).ToString("x8") & "h, 0" & CShort((dw << 32) >> 48).ToString("x4") & "h").ToUpper
     End Function
 
     ''' <summary>
@@ -1290,9 +1297,9 @@ Module Geography
         Dim y As Double = Northing
         Dim ZoneNumberStart As Integer
 
-        ' Only the exact string "N" keeps Northing as is. Every other value, including an empty
-        ' one, is taken as southern and has the 10,000,000 m offset removed.
-        If "N" = ZoneLetter Then
+        ' Only the band letters "N" to "X" keep Northing as is. Every other value, including an
+        ' empty one, is taken as southern and has the 10,000,000 m offset removed.
+        If ZoneLetter >= "N" AndAlso ZoneLetter <= "X" Then
             ZoneNumberStart = 1
         Else
             ZoneNumberStart = 0
