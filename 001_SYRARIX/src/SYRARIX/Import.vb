@@ -189,8 +189,7 @@ Public Class Import
     Private Sub Form_Closing(ByVal sender As Object, _
                          ByVal e As System.EventArgs) Handles Me.FormClosing
 
-        frmMe.Dispose()
-        frmMe = Nothing
+        If frmMe Is Me Then frmMe = Nothing
 
     End Sub
 
@@ -274,6 +273,7 @@ Public Class Import
 
         filePath = GetFileToOpen(tb, "", "Files for Import (*.bgl, *.xml, *.def) | *.bgl; *.xml; *.def", True, "Please navigate to file to import")
         If filePath <> "" Then
+            listNoImport.Clear()
             ext = Path.GetExtension(filePath).ToLower
             If ext.Equals(".bgl") Then
                 ImportBGL(filePath)
@@ -286,8 +286,7 @@ Public Class Import
             End If
             DisplayData.CreateBaseImage()
 
-            ' listNoImport is cleared only by MakeXrefs, so entries from earlier imports from the
-            ' same folder are listed again.
+            ' listNoImport is cleared before each import, so only this file's entries are listed.
             If listNoImport.Count > 0 Then
                 For Each no As NoImport In listNoImport
                     listStr.Add(no.type & " at " & FormatPos(no.posn.Lat, sUnits_Posn, True) & ", " & FormatPos(no.posn.Lon, sUnits_Posn, False))
@@ -426,10 +425,10 @@ Public Class Import
                         ElseIf baseModel.StartsWith("STROBE") Then
                             p.ColorIndex(0) = 14
                             If name.Equals(Import.INI_STROBE_SEQUENCE) Then
-                                p.Flags = p.Flags Or (CInt(value) And &H7C) << 2
+                                p.Flags = p.Flags Or ((CInt(value) << 2) And &H7C)
                             ElseIf name.Equals(Import.INI_STROBE_SEED) Or name.Equals(Import.INI_START_SEED) Then
-                                ' The seed goes to bits 24-26; 5 gives &H5000000.
-                                strip.Flags = strip.Flags Or ((CInt(value) << 24) And &H7000000)
+                                ' The seed goes to bits 21-23; 5 gives &HA00000.
+                                strip.Flags = strip.Flags Or ((CInt(value) << 21) And &HE00000)
                             End If
                         ElseIf nModelType_Ndx = 8 Then
                             p.ColorIndex(0) = 15
@@ -562,7 +561,7 @@ Public Class Import
             ' nSite, 1 for PAPI and 2 otherwise, goes to bits 16-18.
             strip.Flags = strip.Flags Or ((nSite << 16) And &H70000)
             Dim nHdg_Array As Double
-            If type.IndexOf("Right") < 0 Then
+            If type.IndexOf("Right") < 0 And nName <> (2 << 20) Then
                 nHdg_Array = -90
             Else
                 nHdg_Array = 90
@@ -687,18 +686,18 @@ Public Class Import
                                 For Each attribute As XmlAttribute In Child.Attributes
                                     Try
                                         If attribute.Name.Equals("lat", StringComparison.OrdinalIgnoreCase) Then
-                                            ' Double.Parse uses the current culture's decimal
-                                            ' separator.
-                                            p.Posn.Lat = Double.Parse(attribute.Value)
+                                            ' Parsed with the invariant culture, so a dot is the
+                                            ' decimal separator.
+                                            p.Posn.Lat = Double.Parse(attribute.Value, System.Globalization.CultureInfo.InvariantCulture)
                                         End If
                                         If attribute.Name.Equals("lon", StringComparison.OrdinalIgnoreCase) Then
-                                            p.Posn.Lon = Double.Parse(attribute.Value)
+                                            p.Posn.Lon = Double.Parse(attribute.Value, System.Globalization.CultureInfo.InvariantCulture)
                                         End If
                                         If attribute.Name.Equals("heading", StringComparison.OrdinalIgnoreCase) Then
-                                            p.Hdg = Single.Parse(attribute.Value)
+                                            p.Hdg = Single.Parse(attribute.Value, System.Globalization.CultureInfo.InvariantCulture)
                                         End If
                                         If attribute.Name.Equals("alt", StringComparison.OrdinalIgnoreCase) Then
-                                            p.Elev = MFtoM(attribute.Value)
+                                            p.Elev = MFtoM(attribute.Value.Replace(".", sDecSep))
                                         End If
                                         If attribute.Name.Equals("altitudeIsAgl", StringComparison.OrdinalIgnoreCase) And attribute.Value.Equals(Boolean.TrueString, StringComparison.OrdinalIgnoreCase) Then p.Flags = p.Flags Or 8192
                                         If attribute.Name.Equals("imageComplexity", StringComparison.OrdinalIgnoreCase) Then
@@ -847,6 +846,7 @@ Public Class Import
                             If bEOA Then
                                 FinalizeImport(strip, nModelType_Ndx)
                                 strip = New Strip
+                                nLightType_Ndx = -1
                             End If
                         Else
                             ' A bad light is listed under its error text and stops the rest of the
@@ -965,7 +965,7 @@ Public Class Import
                                 ElseIf Not value.EndsWith("M", StringComparison.Ordinal) Then
                                     value = value & " "
                                 End If
-                                y = Double.Parse(value.Substring(0, value.Length - 1).Trim()) * nMult
+                                y = Double.Parse(value.Substring(0, value.Length - 1).Trim().Replace(".", sDecSep)) * nMult
                                 If n = 1 Then
                                     nX = y
                                 ElseIf n = 2 Then
@@ -1060,7 +1060,7 @@ Public Class Import
                     Else
                         nTilt = 3
                     End If
-                ElseIf nModelType_Ndx = 6 Or p.ModelIndex = 7 Then
+                ElseIf nModelType_Ndx = 6 Or nModelType_Ndx = 7 Then
                     ' The firing sequence goes to bits 2-6: 3 becomes 12, and anything above 31
                     ' loses its high bits. Int32.Parse throws on a non-number and the message
                     ' becomes the error text.
