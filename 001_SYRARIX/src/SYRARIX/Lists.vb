@@ -51,8 +51,9 @@ Module Lists
 				Next
 
 			Catch ex As Exception
-				' After a parse failure only the end dummy below remains.
+				' After a parse failure the list is left empty and the load reports failure.
 				listColor.Clear()
+				Return False
 			End Try
 
 			listColor.Add(New Definitions.ColorDef)					' Place dummy entry at end of list
