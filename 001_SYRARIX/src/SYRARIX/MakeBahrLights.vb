@@ -67,7 +67,7 @@ Module MakeBahrLights
         Make_AMAP()
 
         CopyBytes(GetBytesFromString_ASCII("VISL"), byLight, 0, iOffset, 4)
-        CopyBytes(BitConverter.GetBytes(0), byVISL, 0, iOffset, 4)
+        CopyBytes(BitConverter.GetBytes(0), byLight, 0, iOffset, 4)
 
         InitSG("SGAL", bySGAL)
         InitSG("SGVL", bySGVL)
@@ -380,9 +380,9 @@ Module MakeBahrLights
             CopyBytes(BitConverter.GetBytes(CInt(1)), byLODT, iOffset, 4)
             CopyBytes(BitConverter.GetBytes(CInt(0)), byLODT, iOffset, 4)
             CopyBytes(BitConverter.GetBytes(CInt(0)), byLODT, iOffset, 4)
-            ' Steps by 12 per LOD and position, the vertex count of one AddVertices call; the 18
+            ' Steps by 12 per LOD, the vertex count of one AddVertices call; the 18
             ' below matches the length of aINDE.
-            CopyBytes(BitConverter.GetBytes(CInt((iLOD * mr.light.Posn.Count + iPosn) * 3 * 4)), byLODT, iOffset, 4)
+            CopyBytes(BitConverter.GetBytes(CInt(iLOD * 3 * 4)), byLODT, iOffset, 4)
             CopyBytes(BitConverter.GetBytes(CInt(12)), byLODT, iOffset, 4)
             CopyBytes(BitConverter.GetBytes(CInt(0)), byLODT, iOffset, 4)
             CopyBytes(BitConverter.GetBytes(CInt(18)), byLODT, iOffset, 4)
