@@ -37,8 +37,10 @@ Module MakeLight_Att
 
         ' Adjust_BGL returns the on/off field's position inside byBGL. Adding iTEXT before
         ' CopySection(byBGL) turns it into a file position. On compile failure it returns -1 and
-        ' the build carries on with that value.
-        iBGL_Offset_ONOFF = Adjust_BGL() + iTEXT
+        ' the build stops with a message.
+        iBGL_Offset_ONOFF = Adjust_BGL()
+        If iBGL_Offset_ONOFF = -1 Then Return "BGL compile failed"
+        iBGL_Offset_ONOFF += iTEXT
 
         CopySection(byBGL, byLight, 0, iTEXT)
         Make_TRAN_9()
@@ -229,7 +231,7 @@ Module MakeLight_Att
                 CopyBytes(BitConverter.GetBytes(CSng(1)), byANIP, 0, iRec_Size + 0, 4)
                 CopyBytes(BitConverter.GetBytes(CSng(mr.listOffsets(k).x)), byANIP, 0, iRec_Size + 4, 4)
                 CopyBytes(BitConverter.GetBytes(CSng(mr.listOffsets(k).y)), byANIP, 0, iRec_Size + 8, 4)
-                CopyBytes(BitConverter.GetBytes(CDbl(-1)), byANIP, 0, iRec_Size + 12, 4) : iRec_Size += 16
+                CopyBytes(BitConverter.GetBytes(CSng(-1)), byANIP, 0, iRec_Size + 12, 4) : iRec_Size += 16
             Next
         Next
         CopyBytes(BitConverter.GetBytes(CInt(iRec_Size - 8)), byANIP, 0, 4, 4)
@@ -362,6 +364,8 @@ Module MakeLight_Att
             CopySection(byINDE, byLight, 0, iTEXT)
             CopySection(byVERB, byLight, 0, iTEXT)
             sMsg = GetSceneForAttachpt_FSX(mr, nTRAN, nSCEN, byAMAP, bySCEN, byREFL)
+        Else
+            sMsg = "Cannot read " & sPath_BaseModels_FSX & "\Surface.mdl"
         End If
 
         If sMsg = "" Then
