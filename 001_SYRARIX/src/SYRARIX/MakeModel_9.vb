@@ -28,6 +28,7 @@ Module MakeModel_9
         mr = mr_
 
         mr.fFSVer_Mdl = 0
+        byGetTexture = {}
         AdjustBaseModel = ""
         GetSections(byMdl)
         ' Consolidation is only done when the model has a non-empty ATTA section.
@@ -748,6 +749,7 @@ Module MakeModel_9
 
                         'check if "green" material
                         If iTEXT_DayGlo >= 0 And System.BitConverter.ToInt16(byBGL, iStart + 4) = iTEXT_Base Then
+                            iMATL_Lens = System.BitConverter.ToInt16(byBGL, iStart + 2)
                             ok = mr.light.TypeNdx = 8
                             If ok Then
                                 iMARK = System.BitConverter.ToInt16(byBGL, iStart + 2)
@@ -779,7 +781,11 @@ Module MakeModel_9
                             jMark = OpCodeSize(opCode, byBGL, iStart)
                             ' WigwagLens reads the triangle list from this 185 instruction, so it
                             ' must run before the instruction is overwritten below.
+                            byGetTexture = {}
                             WigwagLens(iStart, byGetTexture)
+                            If byGetTexture.Length = 0 Then
+                                Return -1
+                            End If
 
                             'change to GoSub
                             CopyBytes(System.BitConverter.GetBytes(CShort(138)), byBGL, 0, iStart, 2)
@@ -909,7 +915,7 @@ Module MakeModel_9
             v3 = System.BitConverter.ToInt16(byBGL, iIndex + 4)
             sTri = "    DRAW_TRI " & v1.ToString & ", " & v2.ToString & ", " & v3.ToString
             maxV = Math.Max(v1, Math.Max(v2, Math.Max(v3, maxV)))
-            If System.BitConverter.ToSingle(byVERT, (v1 * 32) + 16) < 0 Then
+            If System.BitConverter.ToSingle(byVERT, ((iFirst + v1) * 32) + 16) < 0 Then
                 listWigwags_Left.Add(sTri)
             Else
                 listWigwags_Right.Add(sTri)
