@@ -62,6 +62,7 @@ Public Class MessageBox_NonModal
         frmMessageBox = New MessageBox_NonModal
 
         If nCloseAfter > 0 Then
+            RemoveHandler tmrMessageBox.Tick, AddressOf CloseMessageBox
             AddHandler tmrMessageBox.Tick, AddressOf CloseMessageBox
             tmrMessageBox.Interval = nCloseAfter
             tmrMessageBox.Start()
