@@ -154,9 +154,9 @@ Partial Public Class PlaceAppLights
             + lblStrobes_ModelName_REIL.Width + cbStrobes_ModelName_REIL.Width _
             + (lHSpace * 3)
 
-        ' The dialog width is the widest of rows w1 to w5 plus one lHSpace margin on each side;
+        ' The dialog width is the widest of rows w1 to w6 plus one lHSpace margin on each side;
         ' with w1 = 700 and the others smaller, lWidth_Max = 700 + 2 * lHSpace.
-        lWidth_Max = Math.Max(w1, Math.Max(w2, Math.Max(w3, Math.Max(w4, w5)))) + lHSpace * 2
+        lWidth_Max = Math.Max(w1, Math.Max(w2, Math.Max(w3, Math.Max(w4, Math.Max(w5, w6))))) + lHSpace * 2
 
         '===================================================================
         'configure end and intensity gb.  
@@ -316,9 +316,9 @@ Partial Public Class PlaceAppLights
             chkTermBars.Location = New System.Drawing.Point((lWidth_Max - chkTermBars.Width) \ 2, lHeight)
 
             lHeight = lHeight + FontHeight * 3 \ 2
-            ' Centres against the current ClientSize.Width, which is only set to lWidth_Max at the
-            ' end of this method.
-            lX = (ClientSize.Width - (gbTerm.Width + lHSpace + gbSideBars_Length.Width)) \ 2
+            ' Centres against lWidth_Max, the width the client area is set to at the end of
+            ' this method.
+            lX = (lWidth_Max - (gbTerm.Width + lHSpace + gbSideBars_Length.Width)) \ 2
             gbTerm.Location = New System.Drawing.Point(lX, lHeight)
             gbSideBars_Length.Location = New System.Drawing.Point(gbTerm.Location.X + gbTerm.Width + lHSpace, lHeight)
 
