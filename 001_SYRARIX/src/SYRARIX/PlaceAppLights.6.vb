@@ -62,9 +62,9 @@ Partial Public Class PlaceAppLights
             distfromThresholdLimit = 3000 * k2M_Dist
 
         End If
-        ' CInt rounds to nearest when snapping the limit to whole spacings. For example, 900 / 35
-        ' = 25.7 becomes 26, for a limit of 910.
-        distfromThresholdLimit = CInt(Min(rwyLength / 2, distfromThresholdLimit) / lightSpacing) * lightSpacing ' don't extend the bar past the runway centerline or 900 meters
+        ' Floor rounds down when snapping the limit to whole spacings. For example, 900 / 35
+        ' = 25.7 becomes 25, for a limit of 875.
+        distfromThresholdLimit = Floor(Min(rwyLength / 2, distfromThresholdLimit) / lightSpacing) * lightSpacing ' don't extend the bar past the runway centerline or 900 meters
 
         ' back half
         distCurrent = distfromThresholdLimit
@@ -178,7 +178,7 @@ Partial Public Class PlaceAppLights
             ' Lights run across the runway from -distLimit/2 to +distLimit/2, so n lights have n -
             ' 1 gaps.
             distCurrent = -distLimit / 2 ' center on the runway centerline, being symmetric around the end of the runway
-            PositionFromDistAndHeading(rwyPosn_Threshold, Double.Parse(newStrip.Offset_FromEnd) * k2M_Dist, rwyHeading + 180, placement1)
+            PositionFromDistAndHeading(rwyPosn_Threshold, If(newStrip.Offset_FromEnd <> "", Double.Parse(newStrip.Offset_FromEnd), 0) * k2M_Dist, rwyHeading + 180, placement1)
             For iLight = 0 To nLights - 1
                 place.Hdg = rwyHeading
                 PositionFromDistAndHeading(placement1, distCurrent, rwyHeading + 90, place.Posn)
@@ -207,8 +207,8 @@ Partial Public Class PlaceAppLights
 
         newStrip = strip_.DeepCopy
 
-        ' The Calvert layout has three fixed segments in entered units, and lenAppCL ends at 900
-        ' whichever segments have lights.
+        ' The Calvert layout has three fixed segments in entered units, and lenAppCL, in meters,
+        ' ends at the 900 mark whichever segments have lights.
         If bCalvert Then ' three ctr lines
             For i = 1 To 3 ' near, middle, far
                 Select Case i
@@ -219,7 +219,7 @@ Partial Public Class PlaceAppLights
                         newStrip.Spacing_Lights = tbCtrLine_0_300_Spacing_Lights.Text
                         fDistBegin = 0
                         fDistEnd = 300
-                        lenAppCL = 300
+                        lenAppCL = 300 * k2M_Dist
                     Case 2
                         newStrip.Type = StripType.CLApproach2
                         newStrip.ModelName = cbCtrLine_300_600_ModelName.Text
@@ -227,7 +227,7 @@ Partial Public Class PlaceAppLights
                         newStrip.Spacing_Lights = tbCtrLine_300_600_Spacing_Lights.Text
                         fDistBegin = 300
                         fDistEnd = 600
-                        lenAppCL = 600
+                        lenAppCL = 600 * k2M_Dist
                     Case 3
                         newStrip.Type = StripType.CLApproach3
                         newStrip.ModelName = cbCtrLine_600_900_ModelName.Text
@@ -235,13 +235,14 @@ Partial Public Class PlaceAppLights
                         newStrip.Spacing_Lights = tbCtrLine_600_900_Spacing_Lights.Text
                         fDistBegin = 600
                         fDistEnd = 900
-                        lenAppCL = 900
+                        lenAppCL = 900 * k2M_Dist
                 End Select
 
                 If newStrip.Qty_Lights <> "" Then
                     ' MakePlacements_CtrLine steps by this value, so each 300-unit segment gets
                     ' towers every 30 units, ten per segment.
                     newStrip.Spacing_Towers = "30" ' not relevant but needed for internal consistency
+                    newStrip.Placements.Clear()
                     bCancel = Not MakePlacements_CtrLine(newStrip, rwy, fDistBegin, fDistEnd)
                     ' newStrip is reused for the next segment, so a copy is saved.
                     Call SaveStrip(newStrip.DeepCopy, True)
@@ -404,14 +405,14 @@ Partial Public Class PlaceAppLights
         Else
             newStrip.Type = StripType.CrossBar
 
+            ' The terminal bar stands two crossing lengths out from the threshold, 60 in
+            ' metric units.
+            PositionFromDistAndHeading(rwyPosn_Threshold, halfCrossing * 2, rwyHeading + 180, LL)
             If miCtrLine >= 0 Then
                 ' point 1, CL lights if present, center of crossbar if not
                 Dim modelIndex As Integer
                 modelIndex = place.ModelIndex
 
-                ' The terminal bar stands two crossing lengths out from the threshold, 60 in
-                ' metric units.
-                PositionFromDistAndHeading(rwyPosn_Threshold, halfCrossing * 2, rwyHeading + 180, LL)
                 place.ModelIndex = miCtrLine
                 place.Posn = LL.DeepCopy
                 newStrip.Placements.Add(place.DeepCopy)
@@ -510,7 +511,7 @@ Partial Public Class PlaceAppLights
         newStrip.Placements.Insert(0, place.DeepCopy)
 
         ' For example, a length of 100 with 5 towers gives 25 between tower centres.
-        If place.Spacing_Lights = 0 Then distCrossing = Double.Parse(newStrip.Length) / (Double.Parse(newStrip.Qty_Towers) - 1)  ' spacing_Towers = 0 if from mnuTools_ConvertCustomApp
+        If place.Spacing_Lights = 0 Then distCrossing = Double.Parse(newStrip.Length) * k2M_Dist / (Double.Parse(newStrip.Qty_Towers) - 1)  ' spacing_Towers = 0 if from mnuTools_ConvertCustomApp
 
         ' With Qty_Towers of 1 or less, only the first pair is placed.
         For i = 2 To CInt(newStrip.Qty_Towers)
@@ -642,7 +643,7 @@ reil:
         If chkStrobes_REIL.Checked Then
             ' determine the rwyHeading and position of the REIL based on the threshold
             If tbThreshold_Offset_FromEnd.Text <> "" Then
-                distCurrent = Double.Parse(tbThreshold_Offset_FromEnd.Text)
+                distCurrent = Double.Parse(tbThreshold_Offset_FromEnd.Text) * k2M_Dist
             Else
                 distCurrent = 0
             End If
@@ -660,7 +661,7 @@ reil:
             End If
             ' The REIL pair takes the group one past the last approach strobe. With 5 towers the
             ' strobes use groups 0 to 4 and the REIL uses 5.
-            place.Flags = (place.Flags And Not Placement.enumFlags.FlashGroup) Or (iTower << 2) Or Placement.enumFlags.ModelIsLight
+            place.Flags = (place.Flags And Not Placement.enumFlags.FlashGroup) Or ((iTower << 2) And Placement.enumFlags.FlashGroup) Or Placement.enumFlags.ModelIsLight
 
             newStrip.ModelName = cbStrobes_ModelName_REIL.Text
             iTerm = newStrip.ModelName.IndexOf("_T")
