@@ -555,7 +555,7 @@ Public Class PlacePAPI_VASI
         CalcDistAndHeading(latlon_Ref, llTarget, nDist, nHeading, False)
         nHeading2 = HdgNormalize(nHeading_Ref - nHeading)
 
-        If nHeading2 < 0 Then
+        If nHeading2 > 0 Then
             chkLeft.Checked = True
         Else
             chkRight.Checked = True
@@ -564,7 +564,7 @@ Public Class PlacePAPI_VASI
         ' Sine gives the sideways distance, less half the width for the edge offset, and cosine
         ' gives the distance along. For example, 100 at 30 degrees with width 40 gives edge 30 and
         ' end 87, since CInt rounds 86.6.
-        tbOffset_FromEdge.Text = CInt(nDist * Math.Sin(nHeading2 * (Math.PI / 180)) - rwy.Width / 2).ToString
+        tbOffset_FromEdge.Text = CInt(nDist * Math.Abs(Math.Sin(nHeading2 * (Math.PI / 180))) - rwy.Width / 2).ToString
         tbOffset_FromEnd.Text = CInt((nDist * Math.Cos(nHeading2 * (Math.PI / 180)))).ToString
     End Sub
 
@@ -591,7 +591,7 @@ Public Class PlacePAPI_VASI
         Do
             bPri = rbEnd_Pri.Checked
             If cbConfig.Text <> "" Then
-                stripOut.Flags = stripOut.Flags Or fFlags
+                stripOut.Flags = fFlags
 
                 stripOut.Config = cbConfig.Text
                 stripOut.Offset_FromEdge = tbOffset_FromEdge.Text
@@ -626,8 +626,8 @@ Public Class PlacePAPI_VASI
                     llEdge = rwy.CtrLine(rwy.CtrLine.Count - 1)
                     bDim = True
                 End If
-                ' Flags are ORed into stripOut on every pass, so the other end's bit, possibly
-                ' left by an earlier pass, is cleared here.
+                ' Flags are copied from fFlags into stripOut on every pass, and the other end's
+                ' bit is cleared here.
                 stripOut.Flags = stripOut.Flags And Not nIgnore
                 If bDim Then
                     bSwap = True
@@ -704,6 +704,7 @@ Public Class PlacePAPI_VASI
         ' values 1 and 2 are always added here.
         p.Flags = (p.Flags And Not 128) Or (bLeft And 128) Or 3
         nDim = (strip.Flags And 458752) >> 16
+        p.ColorIndex.Clear()
         p.ColorIndex.Add(ColorIndex("PAPI-WHITE"))
         p.ColorIndex.Add(ColorIndex("PAPI-RED"))
 
