@@ -63,6 +63,7 @@ Module Taxiway_Lights
     Dim vInsert_In As New LatLon
     Dim vInsert_Out As New LatLon
     Dim nCurveLimit As Double
+    Dim bModelMissingShown As Boolean
 
     Friend Sub GetTwyLights(ByRef liststrips As List(Of Strip), ByVal iSurface As Integer)
 
@@ -131,6 +132,7 @@ Module Taxiway_Lights
     End Sub
     Private Sub InitBaseStrips()
 
+        bModelMissingShown = False
         stripBase_Edge = New Strip
         stripBase_Edge.Corner_Deg = nTwyLt_Deg_Turn.ToString
         stripBase_Edge.MaxLightInterval_Deg = nTwyLt_Deg_Interval.ToString
@@ -286,8 +288,8 @@ Module Taxiway_Lights
 
             ' The centreline run is flushed when it ends or at the last segment.
             If (Not lfCL) OrElse (isegment = surface.Segments.Count - 1) Then
-                lfLast(1) = SegmentEndLight_CL(segment.Index, False)
-                SpreadLights(1, spacingCL, Not lfPrev(1), Not lfNext(1))
+                If listEdge(1).Count > 0 Then lfLast(1) = SegmentEndLight_CL(surface.Segments(listEdge(1)(listEdge(1).Count - 1).NdxSegment).Index, False)
+                SpreadLights(1, spacingCL, Not lfPrev(1), Not lfLast(1))
                 If Not lfCL Then listEdge(1) = New List(Of EdgeData)
             End If
 
@@ -607,7 +609,7 @@ Module Taxiway_Lights
                     flags_PrevSeg = 0
                 End If
             Else
-                flags_PrevSeg = surface.Segments(isegment - 1).Flags
+                flags_PrevSeg = surface.Segments(listEdge(edgeflag)(0).NdxSegment - 1).Flags
             End If
             lf_Prev = ((flags_PrevSeg And SegmentLightsDone(edgeflag)) <> 0)
         Else
@@ -697,7 +699,7 @@ Module Taxiway_Lights
         listEdge(edgeFlag).Add(edge)
 
 
-        Dim bCurvePrev_InFirstSeg As Boolean = (edge.NdxSegment = 0 AndAlso (surface.NdxLink_Prev(edgeFlag) >= 0)) AndAlso listTwyLinks(surface.NdxLink_Prev(edgeFlag)).TypeNdx = 2
+        Dim bCurvePrev_InFirstSeg As Boolean = (listEdge(edgeFlag)(0).NdxSegment = 0 AndAlso (surface.NdxLink_Prev(edgeFlag) >= 0)) AndAlso listTwyLinks(surface.NdxLink_Prev(edgeFlag)).TypeNdx = 2
         Dim bCurveNext_InLastSeg As Boolean = (edge.NdxSegment = surface.Segments.Count - 1 AndAlso (surface.NdxLink_Next(edgeFlag) >= 0)) AndAlso listTwyLinks(surface.NdxLink_Next(edgeFlag)).TypeNdx = 2
         ndxFirst = 0
 
@@ -879,7 +881,11 @@ Module Taxiway_Lights
             ' is always set.
             p.Flags = (strip(edgeFlag).Flags And 3) Or (If(edgeFlag = 1, 4096, 0)) Or (If(listLights(p.ModelIndex).Omni, 16384, 0)) Or 8192
         Else
-            MsgBox("Base model """ & strip(edgeFlag).ModelName & """ not found.")
+            If Not bModelMissingShown Then
+                MsgBox("Base model """ & strip(edgeFlag).ModelName & """ not found.")
+                bModelMissingShown = True
+            End If
+            Exit Sub
         End If
 
         p.ColorIndex.Clear()
