@@ -1021,11 +1021,11 @@ Module Taxiways
                             'there are more links in this surface
                             If bRev_Last Then
                                 'reverse search
-                                For iSeg = 0 To surface_link1.Segments.Count - 1
+                                For iSeg = surface_link1.Segments.Count - 1 To 0 Step -1
                                     If surface_link1.Segments(iSeg).Index = linkLast.SelfNdx Then Exit For
                                 Next
-                                If iSeg < surface_link1.Segments.Count - 1 Then
-                                    GetLink(surface_link1.Segments(iSeg + 1).Index, link1)
+                                If iSeg > 0 Then
+                                    GetLink(surface_link1.Segments(iSeg - 1).Index, link1)
                                 Else
                                     link1 = Nothing
                                 End If
