@@ -147,10 +147,10 @@ Module Utilities
             For i As Integer = list.Count - 2 To 0 Step -1
                 If list.Item(i) = list.Item(i + 1) Then list.RemoveAt(i)
             Next
+            For i As Integer = 0 To list.Count - 1
+                list2.Add(list.Item(i).ToString)
+            Next
         End If
-        For i As Integer = 0 To list.Count - 1
-            list2.Add(list.Item(i).ToString)
-        Next
         Return list2
     End Function
 
@@ -200,7 +200,7 @@ Module Utilities
         If list IsNot Nothing Then
             ' For {"alpha,2", "beta,1"} and "alpha", the search returns -1, so index is 0, the
             ' slot of "alpha,2".
-            Dim index As Integer = -list.BinarySearch(sItem, New AsciiCompare) - 1
+            Dim index As Integer = -list.BinarySearch(sItem & ",", New AsciiCompare) - 1
             If index >= list.Count OrElse list(index).StartsWith(sItem & ",") = False Then
                 list.Insert(index, sItem & "," & nInc.ToString)
                 Return True
@@ -295,7 +295,7 @@ Module Utilities
         For Each s As String In list
             sMsg &= s & vbCrLf
         Next
-        sMsg = sMsg.Substring(0, sMsg.Length - 1)
+        If list.Count > 0 Then sMsg = sMsg.Substring(0, sMsg.Length - vbCrLf.Length)
     End Sub
 
     Friend Sub AddStringToList(ByVal s As String, ByRef list As List(Of String))
@@ -421,9 +421,13 @@ Module Utilities
                 If iBtn = radiobuttons.Count OrElse (radiobuttons(iBtn) IsNot Nothing _
                             AndAlso radiobuttons(iBtn).Location.Y > yRow) Then
                     'Increase the left-right margin by half of the extra space in each line due to extra width
-                    s_H = (nBtnWidth - (radiobuttons(iBtn - 1).Location.X + radiobuttons(iBtn - 1).Width + frm.Font.Height \ 2)) \ 2
+                    Dim iLast As Integer = iBtn - 1
+                    While radiobuttons(iLast) Is Nothing AndAlso iLast > iBt0
+                        iLast -= 1
+                    End While
+                    s_H = (nBtnWidth - (radiobuttons(iLast).Location.X + radiobuttons(iLast).Width + frm.Font.Height \ 2)) \ 2
                     For iBt0 = iBt0 To iBtn - 1
-                        radiobuttons(iBt0).Location = New Point(radiobuttons(iBt0).Location.X + s_H, radiobuttons(iBt0).Location.Y)
+                        If radiobuttons(iBt0) IsNot Nothing Then radiobuttons(iBt0).Location = New Point(radiobuttons(iBt0).Location.X + s_H, radiobuttons(iBt0).Location.Y)
                     Next
                     If iBtn = radiobuttons.Count Then Exit While
                     ' Now we know which radiobutton started the row
@@ -513,7 +517,7 @@ Module Utilities
         Dim sz As Size
         ' Rows are centered only when nLines > 0. This function's own bCenter is applied later to
         ' the whole block.
-        gb.Size = ConfigureGroupBox(rb, nLines, False, nLines > 0, frm)
+        gb.Size = ConfigureGroupBox(rb, nLines, bUniform, nLines > 0, frm)
         If gb.Text <> "" Then
             'Move the radiobuttons down to allow room for the groupbox text
             For j As Integer = 0 To rb.Count - 1
@@ -829,7 +833,7 @@ Module Utilities
     End Sub
 
     Friend Sub FillCB(ByVal cb As ComboBox, ByVal aItems() As String, ByVal iFirst As Integer, ByVal bSorted As Boolean)
-        cb.Items.Clear()
+        If cb IsNot Nothing Then cb.Items.Clear()
         If cb IsNot Nothing AndAlso iFirst < aItems.Count Then
             ' Width restarts at 0 and grows to the widest added item plus two font heights. Items
             ' before iFirst are skipped.
@@ -896,8 +900,9 @@ Module Utilities
                 lv.Items.Add(lvi)
             End If
         Next
+        gLV.Dispose()
         ' With fewer than two entries, a blank row is added.
-        If listItems.Count < 2 Then lv.Items.Add("")
+        If listItems.Count < 2 Then lv.Items.Add("").SubItems(0).Tag = ""
         For i = 0 To aTitles.Count - 1
             lv.Columns.Add(aTitles(i).Trim, nColWidth(i) + 10, HorizontalAlignment.Left)
         Next
@@ -916,7 +921,7 @@ Module Utilities
             s = ""
             lvi = lv.Items(i)
             For j = 0 To lvi.SubItems.Count - 1
-                s &= vbTab & lvi.SubItems(j).Text
+                s &= vbTab & If(lvi.SubItems(j).Tag IsNot Nothing, lvi.SubItems(j).Tag.ToString, lvi.SubItems(j).Text)
             Next
             If s <> "" Then
                 listItems.Add(s.Substring(1))
@@ -951,7 +956,7 @@ Module Utilities
                         ' shrinks them the same way.
                         nColWidth(i) += CInt(CType((lv.Width - nTotalWidth - 20) * nColWidth(i), Double) / nTotalWidth)
                         For iRow As Integer = 0 To lv.Items.Count - 1
-                            If iRow >= lv.Items(iRow).SubItems.Count Then Exit For
+                            If i >= lv.Items(iRow).SubItems.Count Then Continue For
                             If i < lv.Items(iRow).SubItems.Count Then
                                 s = lv.Items(iRow).SubItems(i).Tag.ToString
                                 If g.MeasureString(s, lv.Font).Width > nColWidth(i) Then
@@ -966,6 +971,7 @@ Module Utilities
                         Next
                     Next i
                 End If
+                g.Dispose()
             ElseIf nColWidth.Count > 0 Then
                 ' A single column takes the full view width.
                 nColWidth(0) = lv.Width
@@ -995,7 +1001,7 @@ Module Utilities
             If IsNumeric(tb.Text) Or (tb.Text = "" And bBlankOnZero) Then
                 ' k scales the typed value: with k = 0.01, "25" puts 0.25 in nField and the box is
                 ' rewritten as 25 in sFormat.
-                x = Val(tb.Text) * k
+                x = If(tb.Text = "", 0, CDbl(tb.Text)) * k
                 If bBlankOnZero And x = 0 Then
                     tb.Text = ""
                 End If
@@ -1270,7 +1276,7 @@ Module Utilities
                     If ix_Blank < 0 And ix_Hyphen < 0 Then Exit While
                     If ix_Blank < 0 Then
                         ix_Blank = ix_Hyphen
-                    ElseIf ix_Hyphen > 0 And ix_Hyphen < ix_Blank Then
+                    ElseIf ix_Hyphen >= 0 And ix_Hyphen < ix_Blank Then
                         ix_Blank = ix_Hyphen
                     End If
                     ix_Blank += ix
@@ -1289,8 +1295,8 @@ Module Utilities
         Dim i As Integer
         Dim sc_s() As Screen = Screen.AllScreens
         For i = sc_s.Count - 1 To 0 Step -1
-            If rect.X > 25 - rect.Width And rect.X < sc_s(i).WorkingArea.Width + rect.Width - 25 _
-                And rect.Y > 25 - rect.Height And rect.Y < sc_s(i).WorkingArea.Height + rect.Height - 25 Then
+            If rect.X > sc_s(i).WorkingArea.X + 25 - rect.Width And rect.X < sc_s(i).WorkingArea.Right - 25 _
+                And rect.Y > sc_s(i).WorkingArea.Y + 25 - rect.Height And rect.Y < sc_s(i).WorkingArea.Bottom - 25 Then
                 Exit For
             End If
         Next
