@@ -468,7 +468,8 @@ Partial Public Class PlaceAppLights
                 ' values and counts and model names as exact text.
                 If Not chkTDZone.Checked OrElse
                         stripTDZone Is Nothing OrElse
-                        (DistValueUnchanged(stripTDZone.Offset_FromCL, tbTDZone_Offset_FromCL) AndAlso
+                        (DistValueUnchanged(stripTDZone.Length, tbTDZone_Length) AndAlso
+                         DistValueUnchanged(stripTDZone.Offset_FromCL, tbTDZone_Offset_FromCL) AndAlso
                          DistValueUnchanged(stripTDZone.Spacing_Towers, tbTDZone_Spacing_Towers) AndAlso
                          stripTDZone.Qty_Lights.Equals(tbTDZone_Qty_Lights.Text) AndAlso
                          DistValueUnchanged(stripTDZone.Spacing_Lights, tbTDZone_Spacing_Lights) AndAlso
