@@ -103,8 +103,6 @@ Module Files_General_IO
                     sPath = "" ' No file chosen.
                 End If
 
-                .Dispose()
-
             Else ' File choice was cancelled by user.
                 If Not tbPath Is Nothing Then
                     ' On cancel the text box contents are returned, so the caller keeps its
@@ -114,6 +112,8 @@ Module Files_General_IO
                     sPath = ""
                 End If
             End If
+
+            .Dispose()
 
         End With
 
@@ -192,7 +192,7 @@ Module Files_General_IO
             ' (Aircraft*.txt)|Aircraft*.txt".
             sFilter = sTemplate & " files (" & sFilter & ")|" & sFilter
             ' Backup files of the specified type
-            If fBackupFiles <= 0 And Not (sTemplate = TEMPLATE_TRAFFIC Or sTemplate = TEMPLATE_UTLIVE) Then sFilter = sFilter & "|Backup files (" & sTemplate & "*.bak)|" & sTemplate & "*.bak"
+            If fBackupFiles > 0 And Not (sTemplate = TEMPLATE_TRAFFIC Or sTemplate = TEMPLATE_UTLIVE) Then sFilter = sFilter & "|Backup files (" & sTemplate & "*.bak)|" & sTemplate & "*.bak"
             ' All files of the specified type
             If Not sType.Equals("bgl", StringComparison.OrdinalIgnoreCase) Then sFilter = sFilter & "|All ." & sType & " files (*." & sType & ")|*." & sType
         End If
@@ -263,6 +263,8 @@ Module Files_General_IO
 
             If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 sPath = .FileName
+                If callForCheck IsNot Nothing Then sPath = callForCheck(sPath)
+                If bUpdate AndAlso sPath <> "" Then ParseFilePath(sPath, sInitialDirectory, Nothing, Nothing)
 
             End If
 
@@ -910,7 +912,7 @@ Module Files_General_IO
 
                 ' An existing target folder is removed only when bDeleteNew is set. Otherwise the
                 ' rename is refused and 0 is returned.
-                If Not FolderExists(sPath_New, False) OrElse (bDeleteNew And DeleteFolder(sPath_New, True, True)) Then
+                If Not FolderExists(sPath_New, False) OrElse (bDeleteNew AndAlso DeleteFolder(sPath_New, True, True)) Then
                     Try
                         My.Computer.FileSystem.RenameDirectory(sPath_Old, sName_New)
                         i = 1
