@@ -157,16 +157,16 @@ Module Files_Text
         ' Encoding.Default, the system ANSI code page.
         GetEncoding = Encoding.Default
         If FileExists(sPath, False) Then
-            oStream = New FileStream(sPath, FileMode.Open)
+            oStream = New FileStream(sPath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             oStream.Read(bytBuffer, 0, 5)
             oStream.Close()
             ' The three-byte UTF-8 mark is tested before the two-byte ones.
             If bytBuffer(0) = &HEFS AndAlso bytBuffer(1) = &HBBS AndAlso bytBuffer(2) = &HBFS Then
                 Return Encoding.UTF8
             ElseIf bytBuffer(0) = &HFES AndAlso bytBuffer(1) = &HFFS Then
-                Return Encoding.Unicode
+                Return Encoding.BigEndianUnicode
             ElseIf bytBuffer(0) = 0 AndAlso bytBuffer(1) = 0 AndAlso bytBuffer(2) = &HFES AndAlso bytBuffer(3) = &HFFS Then
-                Return Encoding.UTF32
+                Return New UTF32Encoding(True, True)
             ElseIf bytBuffer(0) = &H2BS AndAlso bytBuffer(1) = &H2FS AndAlso bytBuffer(2) = &H76S Then
                 Return Encoding.UTF7
             ElseIf bytBuffer(0) = &HFES AndAlso bytBuffer(1) = &HFFS Then
@@ -404,9 +404,10 @@ Module Files_Text
         Dim i As Integer
 
         ' Searching from the end means the last matching line is the one that gets replaced. The
-        ' match is a case-sensitive prefix test on sName.
+        ' match ignores case and needs "=" after sName, with only whitespace between.
         For i = listini.Count - 1 To 0 Step -1
-            If listini(i).StartsWith(sName) Then
+            If listini(i).StartsWith(sName, StringComparison.InvariantCultureIgnoreCase) AndAlso
+               listini(i).Substring(sName.Length).Trim.StartsWith("=") Then
                 listini(i) = sName & "=" & sValue
                 Exit For
             End If
@@ -429,7 +430,7 @@ Module Files_Text
             If sLine.StartsWith(sField, StringComparison.InvariantCultureIgnoreCase) Then
                 ' Only whitespace may stand between the name and "=", so "Speed" does not match
                 ' "SpeedMax=1".
-                If sLine.Substring(sField.Length).Trim.Chars(0) = "=" Then
+                If sLine.Substring(sField.Length).Trim.StartsWith("=") Then
                     Return GetStringValue(sLine, True)
                 End If
             End If
