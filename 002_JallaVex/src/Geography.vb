@@ -138,7 +138,7 @@ Module Geography
             nHdg2 -= 360
         End If
 
-        SubtractHdg = nHdg1 - nHdg2
+        SubtractHdg = HdgNormalize(nHdg1 - nHdg2)
 
     End Function
 
@@ -358,7 +358,7 @@ Module Geography
         Dim Cos_La1 As Double = Math.Cos(nLat_Orig)                 ' cos Latitude Orig
 
         ' The test below compares radians, because the inputs were converted above. NM2DEG
-        ' therefore acts as 1/60 rad, about 57 nm (3437.75 / 60). Pairs closer than that in both
+        ' is scaled by DEG2RAD so the limit is 1/60 degree, about 1 nm. Pairs closer than that in both
         ' latitude and cos-scaled longitude take the flat-earth branch.
         Dim Hdg As Double                                       ' heading (rad)
         Dim nDistRad As Double                                  ' dist in Radians
@@ -366,8 +366,8 @@ Module Geography
         'Use a Rapid Coarse calc for dist when both Lat & Lon are less than .016666667
         'which is within .014833 nmi (or 27.474 m) ; see https://www.gpsvisualizer.com/calculators
         'Note that Lat is about +-.0005 nmi per degree lat, but Lon is +-.01 degrees per 1nmi
-        If Math.Abs(nLat_Orig - nLat_Dest) > NM2DEG _
-        OrElse Math.Abs(dLo) * (Cos_La1) > NM2DEG Then                          'If EITHER condition is violated, then use slower spherical calc
+        If Math.Abs(nLat_Orig - nLat_Dest) > NM2DEG * DEG2RAD _
+        OrElse Math.Abs(dLo) * (Cos_La1) > NM2DEG * DEG2RAD Then                          'If EITHER condition is violated, then use slower spherical calc
             '"Normal" spherical calc (slow, but handles all conditions)
             Dim Sin_La1 As Double = Math.Sin(nLat_Orig)              ' sin Latitude Orig
             Dim Sin_La2 As Double = Math.Sin(nLat_Dest)              ' sin Latitude Dest
@@ -680,10 +680,10 @@ Module Geography
                      Or sPos.StartsWith("S", StringComparison.OrdinalIgnoreCase) _
                      Or sPos.StartsWith("W", StringComparison.OrdinalIgnoreCase))
 
-        ' Input that carries a sign, or is not a plain number, loses its first character. That
-        ' character is taken to be "-", a hemisphere letter or another lead; the sign was already
+        ' Input that carries a sign, or starts with a letter, loses its first character. That
+        ' character is taken to be "-" or a hemisphere letter; the sign was already
         ' read above.
-        If (bNegative Or Not IsNumeric(sPos)) Then
+        If (bNegative Or Char.IsLetter((sPos & " ").Chars(0))) Then
             sPos = (sPos & " ").Substring(1)
         End If
 
@@ -863,6 +863,9 @@ Module Geography
                         nPoints += 1
                     Loop
                 End If
+            Else
+                bErr = Not Double.TryParse(sPos, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, nPosTemp)
+                nPosTemp *= RAD2DEG
             End If
         Else
             bErr = True
@@ -971,8 +974,8 @@ Module Geography
         'Convert Lon to communication form Psuedo Degree ("PseudoDegree_48" per LM SWDefinition XML) used by LM PMDG DC-6 AI
         Dim tempDeg As Long = CLng((CDbl(nRadians) * RAD2DEG) / 180 * (2 ^ 63 - 1))
         ' (tempDeg << 32) >> 48 isolates bits 16–31 with a sign-extending shift, giving a 16-bit
-        ' word below the 32-bit word taken from tempDeg / 2^32.
-        Return ("0" & CInt(tempDeg / (2 ^ 32)).ToString("x8") & "h, 0" _
+        ' word below the 32-bit word taken from tempDeg >> 32.
+        Return ("0" & CInt(tempDeg >> 32).ToString("x8") & "h, 0" _
             & CShort((CLng(tempDeg) << 32) >> 48).ToString("x4") & "h").ToUpper
     End Function
 
@@ -1216,7 +1219,7 @@ Module Geography
         utmL.Easting = UTMEasting       'x
         utmL.Northing = UTMNorthing     'y
         utmL.ZoneNumber = ZoneNumber
-        utmL.ZoneLetter = getUtmLetterDesignator(lat)
+        utmL.ZoneLetter = getUtmLetterDesignator(lat * RAD2DEG)
 
         Return utmL
 
@@ -1422,9 +1425,9 @@ Module Geography
         Dim x As Double = Easting - 500000
         Dim y As Double = Northing
 
-        ' ZoneLetter acts only as a hemisphere flag. An exact, case-sensitive "N" is northern;
-        ' every other value removes the 10,000,000 m southern false northing.
-        If ("N" <> ZoneLetter) Then
+        ' ZoneLetter is the latitude band. Letters before "N" are southern and
+        ' remove the 10,000,000 m southern false northing.
+        If ("N" > ZoneLetter) Then
             y -= 10000000
         End If
 
