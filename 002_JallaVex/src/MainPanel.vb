@@ -497,10 +497,10 @@ Partial Public Class MainPanel
         Dim n As Integer = CInt(data.dwRequestID - 100000UI)  'Calculate which array item this is for
         If n >= 0 And n < listSimObjects.Count Then
             Dim dAlt_Feet As Single = CSng(CType(data.rgData(0), SIMCONNECT_DATA_GROUND_INFO).fAlt)     'Ground elevation in feet
-            If listSimObjects(n).AGL Then    'If to AGL then need to add to ground elevation
+            If listSimObjects(n).AGL AndAlso listSimObjects(n).Alt_F <> 0 Then    'If to AGL then need to add to ground elevation
                 ' AGL is cleared after the ground elevation is added once, so Alt_F becomes
                 ' absolute. Later respawns then skip the ground request and do not add the
-                ' elevation again.
+                ' elevation again. A zero AGL altitude keeps AGL, so the object is set on the ground.
                 listSimObjects(n).Alt_F += dAlt_Feet
                 listSimObjects(n).AGL = False
             End If
@@ -536,7 +536,7 @@ Partial Public Class MainPanel
         ' entry is removed after the loop.
         While listLaunched.Count > 1
             If listLaunched(0) <> iSimObject Then
-                Dim s As String = listSimObjects(listLaunched(0)).Title & ", ID=" & iSimObject.ToString
+                Dim s As String = listSimObjects(listLaunched(0)).Title & ", ID=" & listLaunched(0).ToString
                 If Not listMissing.Contains(s) Then
                     listMissing.Add(s)
                     MsgBox("Simobject """ & s & """ missing.") 'The list works through from first to last so if an object is the last one on the list and missing, then this would not be detected.
@@ -572,12 +572,13 @@ Partial Public Class MainPanel
         Select Case m.Msg
             Case WM_USER_SIMCONNECT
                 Try
-                    ' Exceptions raised from ReceiveMessage or its handlers are discarded here.
+                    ' Exceptions raised from ReceiveMessage or its handlers are reported here.
                     If Not sc Is Nothing Then
                         sc.ReceiveMessage()
                     End If
 
                 Catch ex As Exception
+                    MsgBox("Exception processing SimConnect message" & vbCrLf & vbCrLf & ex.Message)
                 End Try
 
             Case Else

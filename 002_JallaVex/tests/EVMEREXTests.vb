@@ -94,9 +94,12 @@ Public Class EVMEREXTests
 
     <Fact>
     Public Sub Spawn_CreatesNearbyLights_AGLOnGround()
+        WriteAirport("KGND", "40.0", "", String.Format(SO_XML, "18", "edge", "40.0", "0F", "True", "Ground", "EDGE"))
         Start()
         Assert.Equal(0UI, Light("Far", "01").ID)
         Assert.Equal(10 + 30 / 0.3048, Light("Edge", "09").Alt_F, 2)          'AGL: ground elevation added
+        Assert.True(Pump(Function() Light("Ground", "18").ID > 0))            'AGL 0: set on the ground
+        Assert.Contains(File.ReadAllLines(Path.Combine(sDir, "sim.log")), Function(s) s.StartsWith("CREATE " & Light("Ground", "18").ID & " ""Ground"" ") AndAlso s.Contains("OnGround=1"))
     End Sub
 
     <Fact>
