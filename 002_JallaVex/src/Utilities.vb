@@ -20,10 +20,10 @@ Module Utilities
             For i = list.Count - 2 To 0 Step -1
                 If list.Item(i) = list.Item(i + 1) Then list.RemoveAt(i)
             Next i
+            For n As Integer = 0 To list.Count - 1
+                UniqueList_Str.Add(list(n).ToString)
+            Next n
         End If
-        For n As Integer = 0 To list.Count - 1
-            UniqueList_Str.Add(list(n).ToString)
-        Next n
     End Function
     Friend Function UniqueList_Str(ByRef list As List(Of String)) As List(Of String)
         ' eliminate any duplicates from "list", sort it, and return as string list
@@ -70,8 +70,8 @@ Module Utilities
             ' Entries have the form "item,count", so a bare item never matches an entry exactly
             ' and BinarySearch returns the complement of the insertion point. Negating it and
             ' subtracting 1 gives that index, which is where "item,count" sits if it is present.
-            ' Example: searching {"A,2","B,1"} for "B" returns -2, so n = 1.
-            Dim n = -list.BinarySearch(sItem, New AsciiCompare) - 1
+            ' Example: searching {"A,2","B,1"} for "B," returns -2, so n = 1.
+            Dim n = -list.BinarySearch(sItem + ",", New AsciiCompare) - 1
             If n >= list.Count OrElse Not list(n).StartsWith(sItem + ",") Then
                 list.Insert(n, sItem + "," + nInc.ToString) : Return True
             Else
@@ -142,7 +142,7 @@ Module Utilities
         For Each ltr As String In list
             sMsg += ltr + vbCrLf
         Next
-        sMsg = sMsg.Substring(0, sMsg.Length - 1)
+        If list.Count > 0 Then sMsg = sMsg.Substring(0, sMsg.Length - vbCrLf.Length)
     End Sub
     Friend Sub AddStringToList(ByVal s As String, ByRef list As List(Of String))
         Dim i As Integer, n As Integer
@@ -194,7 +194,7 @@ Module Utilities
         Dim btnWidth As Integer, rwheight As Integer = 0
         If bUniform Then
             For Each rb In radiobuttons
-                If radiobuttons(n) IsNot Nothing Then btnWidth = System.Math.Max(btnWidth, rb.Width)
+                If rb IsNot Nothing Then btnWidth = System.Math.Max(btnWidth, rb.Width)
             Next
         End If
         For n = 0 To radiobuttons.Count() - 1
@@ -221,9 +221,11 @@ Module Utilities
                 If (n = radiobuttons.Count()) OrElse ((radiobuttons(n) IsNot Nothing) AndAlso (radiobuttons(n).Location.Y > rw)) Then
                     ' Each row is shifted right by half the difference between the widest row and
                     ' that row's right edge plus half a font height.
-                    ConfigureGroupBox.Width = (rwheight - (radiobuttons(n - 1).Location.X + radiobuttons(n - 1).Width + frm.Font.Height \ 2)) \ 2
+                    Dim nLast As Integer = n - 1
+                    While radiobuttons(nLast) Is Nothing AndAlso nLast > Thistm : nLast -= 1 : End While
+                    ConfigureGroupBox.Width = (rwheight - (radiobuttons(nLast).Location.X + radiobuttons(nLast).Width + frm.Font.Height \ 2)) \ 2
                     For i As Integer = Thistm To n - 1
-                        radiobuttons(i).Location = New Point(radiobuttons(i).Location.X + ConfigureGroupBox.Width, radiobuttons(i).Location.Y)
+                        If radiobuttons(i) IsNot Nothing Then radiobuttons(i).Location = New Point(radiobuttons(i).Location.X + ConfigureGroupBox.Width, radiobuttons(i).Location.Y)
                     Next i
                     If n = radiobuttons.Count() Then Exit For
                     Thistm = n
@@ -269,7 +271,7 @@ Module Utilities
         ' bUniform=true makes radiobuttons the same width as the longest in the group;
         ' if bCenter=true, lines of radio buttons, and lines of radiobutton groups, are centered on the longest line in a group
         ' note, sets size of groupbox, but position of radiobuttons must subsequently be set
-        gb.Size = ConfigureGroupBox(rb, nLines, False, nLines > 0, frm)
+        gb.Size = ConfigureGroupBox(rb, nLines, bUniform, bCenter, frm)
         ' A titled group box moves every button down half a font height, clear of the caption.
         If gb.Text <> "" Then
             For i As Integer = 0 To rb.Count - 1
@@ -512,7 +514,7 @@ Module Utilities
         End If
     End Sub
     Friend Sub FillCB(ByVal cb As ComboBox, ByVal aItems() As String, ByVal iFirst As Integer, ByVal bSorted As Boolean)
-        cb.Items.Clear()
+        If cb IsNot Nothing Then cb.Items.Clear()
         If (cb IsNot Nothing) AndAlso (iFirst < aItems.Count) Then
             ' Width restarts at 0 and grows to the widest item plus two font heights. If iFirst is
             ' past the end, the combo box is left empty at its old width.
@@ -567,8 +569,9 @@ Module Utilities
                 lv.Items.Add(item)
             End If
         Next n
+        gr.Dispose()
         ' The count includes group header lines.
-        If listItems.Count < 2 Then lv.Items.Add("")
+        If listItems.Count < 2 Then lv.Items.Add("").SubItems(0).Tag = ""
         For nCol = 0 To aTitles.Count - 1
             lv.Columns.Add(aTitles(nCol).Trim, nColWidth(nCol) + 10, HorizontalAlignment.Left)
         Next nCol
@@ -580,9 +583,9 @@ Module Utilities
             Dim itm As ListViewItem = lv.Items(i)
             Dim rowcell As String = ""
             For j = 0 To itm.SubItems.Count - 1
-                ' The displayed Text is saved, which may carry "..." truncation, rather than the
-                ' full text in Tag. Rows are appended to listItems.
-                rowcell &= vbTab & itm.SubItems(j).Text
+                ' The full text in Tag is saved, not the displayed Text, which may carry "..."
+                ' truncation. Rows are appended to listItems.
+                rowcell &= vbTab & If(itm.SubItems(j).Tag IsNot Nothing, itm.SubItems(j).Tag.ToString, itm.SubItems(j).Text)
             Next
             If rowcell <> "" Then listItems.Add(rowcell.Substring(1))
         Next i
@@ -616,7 +619,6 @@ Module Utilities
                         ' become 100 + 135 = 235 and 50 + 67 = 117.
                         nColWidth(nColNo) += CInt((lv.Width - nColWidthRemaining - 20) * nColWidth(nColNo) / nColWidthRemaining)
                         For rowNo As Integer = 0 To lv.Items.Count - 1
-                            If rowNo >= lv.Items(rowNo).SubItems.Count Then Exit For
                             If nColNo < lv.Items(rowNo).SubItems.Count Then
                                 ' Tag holds the full text set by LoadListView, so every pass
                                 ' truncates from the original text rather than from a cell already
@@ -637,6 +639,7 @@ Module Utilities
 nextColumn1:
                     Next nColNo
                 End If
+                gr.Dispose()
             ElseIf nColWidth.Count > 0 Then
                 ' A single column takes the whole listview width.
                 nColWidth(0) = lv.Width
@@ -668,7 +671,7 @@ nextColumn1:
                 ' k scales the entry: the entered value times k is stored, and the stored value
                 ' divided by k is shown. Example: with k = 100, an entry of "1.5" stores 150 and
                 ' displays 1.5 in sFormat.
-                d = Val(tb.Text) * k : If bBlankOnZero And (d = 0) Then tb.Text = ""
+                d = If(tb.Text = "", 0, CDbl(tb.Text)) * k : If bBlankOnZero And (d = 0) Then tb.Text = ""
             Else
                 ' Non-numeric text is treated as 0.
                 d = 0
@@ -888,7 +891,7 @@ nextColumn1:
                     ' collision" becomes "Mid-Air Collision". Other characters keep their case.
                     n = s.Substring(i, System.Math.Max(s.Length - 1 - i, 0)).IndexOf(" ") : m = s.Substring(i, System.Math.Max(s.Length - 1 - i, 0)).IndexOf("-")
                     If (n < 0) And (m < 0) Then Exit Do
-                    If n < 0 Then n = m Else If (m > 0) And (m < n) Then n = m
+                    If n < 0 Then n = m Else If (m >= 0) And (m < n) Then n = m
                     n += i : s = s.Substring(0, n + 1) + s.Substring(n + 1, 1).ToUpper + s.Substring(n + 2)
                     ' The search resumes after the character just capitalized.
                     i = n + 2
@@ -905,8 +908,8 @@ nextColumn1:
         Dim nScr As Integer
         Dim scrns As Screen() = Screen.AllScreens()
         For nScr = scrns.Count - 1 To 0 Step -1
-            If (rect.X > 25 - rect.Width And rect.X < scrns(nScr).WorkingArea.Width + rect.Width - 25 And _
-                rect.Y > 25 - rect.Height) And rect.Y < scrns(nScr).WorkingArea.Height + rect.Height - 25 Then
+            If (rect.X > scrns(nScr).WorkingArea.X + 25 - rect.Width And rect.X < scrns(nScr).WorkingArea.Right - 25 And _
+                rect.Y > scrns(nScr).WorkingArea.Y + 25 - rect.Height) And rect.Y < scrns(nScr).WorkingArea.Bottom - 25 Then
                 Exit For
             End If
         Next
