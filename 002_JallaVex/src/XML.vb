@@ -105,7 +105,7 @@ Friend Module XML
                         ' later file for it without them leaves PosnKnown True.
                         apt.PosnKnown = apt.PosnKnown Or (bLat And bLon)
 
-                        For Each xmlElement As XmlElement In xmlNode
+                        For Each xmlElement As XmlNode In xmlNode
                             If xmlElement.Name.Equals("OperatingHours") Then
                                 For Each xmlRow As XmlAttribute In xmlElement.Attributes
                                     If xmlRow.Name.Equals("Opens", StringComparison.OrdinalIgnoreCase) Then
