@@ -425,6 +425,8 @@ Module Common
                 Do While nOffset_Process < nBGL_End                                                       'then while not the end of this section,
 
                     nCode = BitConverter.ToUInt16(data, nOffset_Process)
+                    If aProcessed(nOffset_Process) Then Exit Do           'make sure we break loop if already processed
+                    aProcessed(nOffset_Process) = True
                     If nCode = opcode Then
                         nOccurrence_This += 1
                         If nOccurrence_This = nOccurrence Then
@@ -434,9 +436,6 @@ Module Common
                             Exit Do
                         End If
                     End If
-
-                    If aProcessed(nOffset_Process) Then Exit Do           'make sure we break loop if already processed
-                    aProcessed(nOffset_Process) = True
 
                     ' OpCodeSize gives 0 for opcodes never set in Initialize_OpCodes and -1 above
                     ' &HFF, so a next offset not past the current one marks the opcode unknown.
