@@ -426,10 +426,9 @@ Partial Public Class PlaceAppLights
                 Do
                     bEnd = rbEnd_Pri.Checked
 
-                    ' Flags accumulate across passes of the loop, so on the second pass both end
-                    ' bits can be set; each end branch below clears the other end's bit so a pass
-                    ' keeps only its own end.
-                    .Flags = (.Flags Or fFlags)
+                    ' Flags are copied from fFlags on every pass; each end branch below clears the
+                    ' other end's bit so a pass keeps only its own end.
+                    .Flags = fFlags
                     .Config = cbConfig.Text
 
                     bSkip = False
