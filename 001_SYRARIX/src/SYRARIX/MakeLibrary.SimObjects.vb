@@ -15,7 +15,7 @@ Partial Public Class MakeLibrary
         Dim nFreq As Integer
         Dim nSeqNum As Integer
         Dim sHdg As String = ((mr.p.Hdg + 360.0) Mod 360.0).ToString("0.###", ci)
-        Dim nSeed As Integer = (mr.strip.Flags And StripFlag.IND_STROBE_SEED_MASK) >> StripFlag.IND_STROBE_SEED_SHIFT
+        Dim nSeed As Integer = If(mr.light.TypeNdx = 6 Or mr.light.TypeNdx = 7, (mr.strip.Flags And StripFlag.APP_STROBES_SEED_MASK) >> StripFlag.APP_STROBES_SEED_SHIFT, (mr.strip.Flags And StripFlag.IND_STROBE_SEED_MASK) >> StripFlag.IND_STROBE_SEED_SHIFT)
 
         If mr.light.TypeNdx > 0 And mr.light.TypeNdx < aModelType.Count Then sType = aModelType(mr.light.TypeNdx)
 
