@@ -199,10 +199,21 @@ Public Class LightsTests
                              Assert.NotSame(bar, bar2)
                              Assert.Equal({bar.Length, bar.Placements.Count.ToString}, {bar2.Length, bar2.Placements.Count.ToString})
                          Next
+                         ' CALVERT2's three centre line segments each hold their own ten towers
+                         Assert.Equal({10, 10, 10}, listStrips.Where(Function(s) s.Type = StripType.CLApproach1 Or s.Type = StripType.CLApproach2 Or s.Type = StripType.CLApproach3).Select(Function(s) s.Placements.Count))
                          Assert.False(bGoEmpty)
                          ' a configuration keeps its own intensity (MALSR Medium), not REIL's High
                          placeApproach("MALSR")
                          Assert.All(listStrips.Where(Function(s) s.Type <> StripType.PV), Sub(s) Assert.Equal(StripFlag.INTENSITY_MED, s.Flags And StripFlag.INTENSITY_MASK))
+                         ' a PAPI on both sides: each side's units are white and red, once
+                         Capture(Runway(), -1, -1)
+                         ClickWithDialog(Of PlacePAPI_VASI)(frm.cmnuPAPI_VASI, Sub(d)
+                                                                                   d.rbEnd_Pri.Checked = True
+                                                                                   d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("PAPI-4")
+                                                                                   d.chkLeft.Checked = True : d.chkRight.Checked = True
+                                                                                   d.btnGo.PerformClick()
+                                                                               End Sub)
+                         Assert.All(listStrips.Where(Function(s) s.Type = StripType.PV).SelectMany(Function(s) s.Placements), Sub(p) Assert.Equal(2, p.ColorIndex.Count))
                      End Sub)
     End Sub
 
