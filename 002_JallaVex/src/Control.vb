@@ -362,22 +362,22 @@ Module Control
         Dim sAp_Long As String
         Dim sRwy_Id As String
         Dim s As String = ""                                                'If msgbox needed, this is the string content value that went wild
-        Dim eTmp As String
+        Dim sPath_Control As String
         Dim i As Integer
         Dim iRwy As Integer
         Dim apTmp As Airport
         Dim xmlDoc As New System.Xml.XmlDocument
-        Dim eBoolean As Boolean
+        Dim bOn As Boolean
 
-        eTmp = Application.StartupPath & "\Control.xml"
-        If FileExists(eTmp, False) Then
-            newControlDtTm = DateTimeStamp(eTmp)
+        sPath_Control = Application.StartupPath & "\Control.xml"
+        If FileExists(sPath_Control, False) Then
+            newControlDtTm = DateTimeStamp(sPath_Control)
             ' dtControl is updated before parsing, so a malformed file is parsed once and not
             ' again until its stamp changes. A stamp equal to Nothing is not treated as a change.
             If Not newControlDtTm.Equals(Nothing) AndAlso Not newControlDtTm.Equals(dtControl) Then
                 dtControl = newControlDtTm                                  'Update our last date and time stamp
                 Try
-                    xmlDoc.Load(eTmp)
+                    xmlDoc.Load(sPath_Control)
 
                     ' Expected layout: the root, then one child per airport with a name attribute,
                     ' Runway children with an id attribute, and a Lights child whose attributes
@@ -412,25 +412,25 @@ Module Control
                                                             For Each attribCP As System.Xml.XmlAttribute In parentC.Attributes
                                                                 ' Any value other than ON, in any letter case, means
                                                                 ' off.
-                                                                eBoolean = attribCP.Value.Equals("ON", StringComparison.OrdinalIgnoreCase)                  'T or F
+                                                                bOn = attribCP.Value.Equals("ON", StringComparison.OrdinalIgnoreCase)                  'T or F
                                                                 ' ToggleLightsOnOff flips rather than sets, so it is
                                                                 ' only called when the wanted state differs. Calling
                                                                 ' it every time would invert lights already in the
                                                                 ' wanted state. Unknown Lights attribute names are
                                                                 ' ignored.
-                                                                If attribCP.Name.Equals("approach", StringComparison.OrdinalIgnoreCase) AndAlso eBoolean <> apTmp.listRunways(iRwy).LightsOn(5) Then
+                                                                If attribCP.Name.Equals("approach", StringComparison.OrdinalIgnoreCase) AndAlso bOn <> apTmp.listRunways(iRwy).LightsOn(5) Then
                                                                     ToggleLightsOnOff(i, iRwy, 5)   '5 = Approach
-                                                                ElseIf attribCP.Name.Equals("edge", StringComparison.OrdinalIgnoreCase) AndAlso eBoolean <> apTmp.listRunways(iRwy).LightsOn(1) Then
+                                                                ElseIf attribCP.Name.Equals("edge", StringComparison.OrdinalIgnoreCase) AndAlso bOn <> apTmp.listRunways(iRwy).LightsOn(1) Then
                                                                     ToggleLightsOnOff(i, iRwy, 1)   '1 = Runway Edge
-                                                                ElseIf attribCP.Name.Equals("ctrline", StringComparison.OrdinalIgnoreCase) AndAlso eBoolean <> apTmp.listRunways(iRwy).LightsOn(2) Then
+                                                                ElseIf attribCP.Name.Equals("ctrline", StringComparison.OrdinalIgnoreCase) AndAlso bOn <> apTmp.listRunways(iRwy).LightsOn(2) Then
                                                                     ToggleLightsOnOff(i, iRwy, 2)   '2 = Runway Center Line
-                                                                ElseIf attribCP.Name.Equals("threshold", StringComparison.OrdinalIgnoreCase) AndAlso eBoolean <> apTmp.listRunways(iRwy).LightsOn(3) Then
+                                                                ElseIf attribCP.Name.Equals("threshold", StringComparison.OrdinalIgnoreCase) AndAlso bOn <> apTmp.listRunways(iRwy).LightsOn(3) Then
                                                                     ToggleLightsOnOff(i, iRwy, 3)   '3 = Runway Threshold
-                                                                ElseIf attribCP.Name.Equals("tdzone", StringComparison.OrdinalIgnoreCase) AndAlso eBoolean <> apTmp.listRunways(iRwy).LightsOn(6) Then
+                                                                ElseIf attribCP.Name.Equals("tdzone", StringComparison.OrdinalIgnoreCase) AndAlso bOn <> apTmp.listRunways(iRwy).LightsOn(6) Then
                                                                     ToggleLightsOnOff(i, iRwy, 6)   '6 = Touchdown Zone
                                                                 ElseIf (attribCP.Name.Equals("papi_vasi", StringComparison.OrdinalIgnoreCase) _
                                                                       Or attribCP.Name.Equals("papi", StringComparison.OrdinalIgnoreCase) _
-                                                                      Or attribCP.Name.Equals("vasi", StringComparison.OrdinalIgnoreCase)) AndAlso eBoolean <> apTmp.listRunways(iRwy).LightsOn(4) Then
+                                                                      Or attribCP.Name.Equals("vasi", StringComparison.OrdinalIgnoreCase)) AndAlso bOn <> apTmp.listRunways(iRwy).LightsOn(4) Then
                                                                     ToggleLightsOnOff(i, iRwy, 4)   '4 = PAPI, VASI
                                                                 End If
                                                             Next
@@ -458,7 +458,7 @@ Module Control
                         If s <> "" Then Exit For
                     Next
                 Catch ex As Exception                                               'Errors here aren't catastrophic, run again in the next execution
-                    ExMessage("Invalid data/format in", eTmp, ex.Message, True)
+                    ExMessage("Invalid data/format in", sPath_Control, ex.Message, True)
                 End Try
             End If
             ' MsgBox is modal, so this tick waits until it is dismissed.

@@ -455,11 +455,11 @@ Module Files_General_IO
     Friend Function MakeValidFolderName(sName As String) As String
         ' Return a valid name in case file name includes characters that are invalid for Windows folder names.
 
-        Dim cars As Char() = System.IO.Path.GetInvalidFileNameChars()
+        Dim aInvalidChars As Char() = System.IO.Path.GetInvalidFileNameChars()
 
         ' Works from the end, so removing a character never shifts the ones not yet checked.
         For i = sName.Length - 1 To 0 Step -1
-            If cars.Contains(sName(i)) Then
+            If aInvalidChars.Contains(sName(i)) Then
                 sName = sName.Substring(0, i) & sName.Substring(i + 1)
             End If
         Next

@@ -424,7 +424,7 @@ Partial Public Class MainPanel
 
     Friend Sub SpawnSimObjects(bSpawnOnly As Boolean)
 
-        Dim dDelta_Lat, dDelta_Lon, dHypot As Double
+        Dim dDelta_Lat, dDelta_Lon, dDistSq As Double
         Dim iSimObjects As Integer = 0  'Number of sim objects
         'Initial object scan
         If (Not sc Is Nothing) _
@@ -436,11 +436,11 @@ Partial Public Class MainPanel
                 ' east-west and north-south radians count equally. Airport positions must
                 ' therefore be held in radians.
                 dDelta_Lon = (nEyepoint_Lon - listAirports(i).Lon) * Math.Cos(nEyepoint_Lat)
-                dHypot = dDelta_Lat * dDelta_Lat + dDelta_Lon * dDelta_Lon
+                dDistSq = dDelta_Lat * dDelta_Lat + dDelta_Lon * dDelta_Lon
                 ' The sum is a squared angle in radians, so the threshold is a radius of about
                 ' 0.00407 rad (the square root of 1.658E-05). An airport is active only while the
                 ' eyepoint is strictly inside that radius.
-                listAirports(i).Active = (dHypot < 1.6584726188387468E-05)
+                listAirports(i).Active = (dDistSq < 1.6584726188387468E-05)
             Next
 
             For i As Integer = 0 To listSimObjects.Count - 1        'Spawn any required objects
@@ -512,19 +512,19 @@ Partial Public Class MainPanel
     End Sub
 
     Private Sub CreateSimulatedObject(iSimObject As Integer)
-        Dim iClassPosition As New SIMCONNECT_DATA_INITPOSITION
+        Dim stInitPosition As New SIMCONNECT_DATA_INITPOSITION
 
-        iClassPosition.Latitude = listSimObjects(iSimObject).Lat * (180 / Math.PI)     'Convert to degrees
-        iClassPosition.Longitude = listSimObjects(iSimObject).Lon * (180 / Math.PI)    'Convert to degrees
-        iClassPosition.Altitude = listSimObjects(iSimObject).Alt_F
-        iClassPosition.Heading = listSimObjects(iSimObject).Hdg * (180 / Math.PI)      'Convert to degrees
+        stInitPosition.Latitude = listSimObjects(iSimObject).Lat * (180 / Math.PI)     'Convert to degrees
+        stInitPosition.Longitude = listSimObjects(iSimObject).Lon * (180 / Math.PI)    'Convert to degrees
+        stInitPosition.Altitude = listSimObjects(iSimObject).Alt_F
+        stInitPosition.Heading = listSimObjects(iSimObject).Hdg * (180 / Math.PI)      'Convert to degrees
 
         'Prevent floating objects by setting on the ground if altitude is set to zero
         If (listSimObjects(iSimObject).Alt_F = 0 AndAlso listSimObjects(iSimObject).AGL) Then
-            iClassPosition.OnGround = 1
+            stInitPosition.OnGround = 1
         End If
 
-        sc.AICreateSimulatedObject(listSimObjects(iSimObject).Title, iClassPosition, CType((100000 + iSimObject), Request_ID))
+        sc.AICreateSimulatedObject(listSimObjects(iSimObject).Title, stInitPosition, CType((100000 + iSimObject), Request_ID))
         listLaunched.Add(iSimObject)
     End Sub
 

@@ -191,7 +191,7 @@ Module Utilities
         ' height each. Height is the top of the current row.
         ConfigureGroupBox.Width = frm.Font.Height * 3 \ 4 : ConfigureGroupBox.Height = frm.Font.Height
         If bTitle Then ConfigureGroupBox.Height += frm.Font.Height \ 2
-        Dim btnWidth As Integer, rwheight As Integer = 0
+        Dim btnWidth As Integer, nRowWidth_Max As Integer = 0
         If bUniform Then
             For Each rb In radiobuttons
                 If rb IsNot Nothing Then btnWidth = System.Math.Max(btnWidth, rb.Width)
@@ -200,8 +200,8 @@ Module Utilities
         For n = 0 To radiobuttons.Count() - 1
             If (n > 0) And (n Mod perline = 0) And (nLines > 1) Then
                 ' Decrementing nLines stops further breaks once the last line is reached, so the
-                ' last row takes any remaining buttons. rwheight tracks the widest row so far.
-                nLines -= 1 : rwheight = System.Math.Max(rwheight, ConfigureGroupBox.Width)
+                ' last row takes any remaining buttons. nRowWidth_Max tracks the widest row so far.
+                nLines -= 1 : nRowWidth_Max = System.Math.Max(nRowWidth_Max, ConfigureGroupBox.Width)
                 ConfigureGroupBox.Width = frm.Font.Height * 3 \ 4
                 If radiobuttons(n) IsNot Nothing Then rw = frm.Font.Height
                 ConfigureGroupBox.Height += frm.Font.Height + rw
@@ -212,29 +212,29 @@ Module Utilities
                ConfigureGroupBox.Width += frm.Font.Height \ 2
             ConfigureGroupBox.Width += frm.Font.Height * 3 \ 4
         Next n
-        rwheight = System.Math.Max(ConfigureGroupBox.Width, rwheight)
+        nRowWidth_Max = System.Math.Max(ConfigureGroupBox.Width, nRowWidth_Max)
         If bCenter Then
             rw = radiobuttons(0).Location.Y
-            Dim Thistm As Integer = 0
+            Dim iRowFirst As Integer = 0
             ' The loop runs one past the end so the last row is centred when n equals Count.
             For n = 0 To radiobuttons.Count()
                 If (n = radiobuttons.Count()) OrElse ((radiobuttons(n) IsNot Nothing) AndAlso (radiobuttons(n).Location.Y > rw)) Then
                     ' Each row is shifted right by half the difference between the widest row and
                     ' that row's right edge plus half a font height.
                     Dim nLast As Integer = n - 1
-                    While radiobuttons(nLast) Is Nothing AndAlso nLast > Thistm : nLast -= 1 : End While
-                    ConfigureGroupBox.Width = (rwheight - (radiobuttons(nLast).Location.X + radiobuttons(nLast).Width + frm.Font.Height \ 2)) \ 2
-                    For i As Integer = Thistm To n - 1
+                    While radiobuttons(nLast) Is Nothing AndAlso nLast > iRowFirst : nLast -= 1 : End While
+                    ConfigureGroupBox.Width = (nRowWidth_Max - (radiobuttons(nLast).Location.X + radiobuttons(nLast).Width + frm.Font.Height \ 2)) \ 2
+                    For i As Integer = iRowFirst To n - 1
                         If radiobuttons(i) IsNot Nothing Then radiobuttons(i).Location = New Point(radiobuttons(i).Location.X + ConfigureGroupBox.Width, radiobuttons(i).Location.Y)
                     Next i
                     If n = radiobuttons.Count() Then Exit For
-                    Thistm = n
+                    iRowFirst = n
                     rw = radiobuttons(n).Location.Y
                 End If
             Next n
         End If
         ' Height allows two font heights below the top of the last row.
-        ConfigureGroupBox = New Size(rwheight - frm.Font.Height \ 2, ConfigureGroupBox.Height + frm.Font.Height + frm.Font.Height)
+        ConfigureGroupBox = New Size(nRowWidth_Max - frm.Font.Height \ 2, ConfigureGroupBox.Height + frm.Font.Height + frm.Font.Height)
     End Function
     Friend Sub ConfigureGroupBox(ByVal radiobuttons() As RadioButton, ByVal nLines As Integer, ByVal bUniform As Boolean, ByRef gb As GroupBox)
         If nLines < 0 Then nLines = radiobuttons.Count()

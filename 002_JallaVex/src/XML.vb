@@ -28,7 +28,7 @@ Friend Module XML
         Dim strobes As New List(Of SimObject)
         Dim approach As New List(Of SimObject)
         Dim papi_vasi As New List(Of SimObject)
-        Dim sequences As New List(Of SimObject)
+        Dim splits As New List(Of SimObject)
         Dim wigwags As New List(Of SimObject)
         Dim beacons As New List(Of SimObject)
         Dim omni As New List(Of SimObject)
@@ -330,7 +330,7 @@ Friend Module XML
                                     Case 1
                                         omni.Add(so)
                                     Case 2
-                                        sequences.Add(so)
+                                        splits.Add(so)
                                     Case 3, 4
                                         approach.Add(so)
                                     Case 6, 7
@@ -366,7 +366,7 @@ LoadCompleted:
         ' Each group's End is Count - 1 after its AddRange; an empty group gives End = Start - 1,
         ' so a Start To End loop runs no times.
         iSimObjects_Split_Start = 0
-        listSimObjects.AddRange(sequences)
+        listSimObjects.AddRange(splits)
         iSimObjects_Split_End = listSimObjects.Count - 1
 
         iSimObjects_Approach_Start = listSimObjects.Count
