@@ -156,7 +156,7 @@ Module Control
             If nTicks_20ms Mod 25 = 0 Then
                 ' Only ticks where mod 25 = 0 reach here, so tick mod 50 is 0 or 25, giving step 1
                 ' or 2. Example: tick 50 gives 1 and tick 75 gives 2.
-                iStep_Wigwag = Fix((nTicks_20ms Mod 50) \ 25) + 1
+                iStep_Wigwag = (nTicks_20ms Mod 50) \ 25 + 1
                 For s = iSimObjects_Wigwag_Start To iSimObjects_Wigwag_End
                     If listSimObjects(s).ID > 0 Then
                         iAP = listSimObjects(s).Index_AP
@@ -272,7 +272,7 @@ Module Control
         Dim dAlt As Single = nEyepoint_Alt_F - simobject.Alt_F
 
         If simobject.Spread_V > 0 Then
-            distance = Math.Sqrt(dLat * dLat + dLon * dLon) * 20890067.59995093     'Distance in feet
+            distance = Math.Sqrt(dLat * dLat + dLon * dLon) * RAD2FT     'Distance in feet
             ' Spread_V is the tangent of the highest elevation angle above the light. Only the top
             ' is limited, so a low eyepoint always passes. At distance 0 the Double division gives
             ' Infinity for a positive dAlt (rejected) and NaN for zero (accepted).
@@ -300,9 +300,9 @@ Module Control
             ' A single 2pi correction brings the difference into -pi to pi only if Facing lies
             ' within one turn of the bearing range.
             If angleDiff > Math.PI Then
-                angleDiff -= 2 * Math.PI
+                angleDiff -= TWO_PI
             ElseIf angleDiff < -Math.PI Then
-                angleDiff += 2 * Math.PI
+                angleDiff += TWO_PI
             End If
             ' Spread_H is the full width, split evenly on each side. Example: Spread_H = pi/2
             ' shows the light within 45 degrees either side of Facing.
@@ -324,7 +324,7 @@ Module Control
 
         dLon = (nEyepoint_Lon - simobject.Lon) * nCos_Eyepoint_Lat
         dAlt = nEyepoint_Alt_F - simobject.Alt_F
-        distance = Math.Sqrt(dLat * dLat + dLon * dLon) * 20890067.59995093
+        distance = Math.Sqrt(dLat * dLat + dLon * dLon) * RAD2FT
         ' Zero distance returns off instead of dividing by zero.
         If distance = 0 Then
             Control_PAPI_VASI = 0

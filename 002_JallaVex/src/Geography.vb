@@ -272,11 +272,11 @@ Module Geography
         'Outputs:           Function - Coarse distance (in meters) between Posn1 & Posn2)
 
         'Approximate distance from degrees latitude
-        Dim Lat_Dif As Double = CDbl((nLat2 - nLat1) * DEG2M_Lat)
+        Dim Lat_Dif As Double = (nLat2 - nLat1) * DEG2M_Lat
 
         'Approximate distance from degrees longitude
         'this varies with the cosine of the latitude (hence the Math.Cos(a) "adjustment" factor)
-        Dim Lon_Dif As Double = CDbl((nLon2 - nLon1) * DEG2M_Lat * Math.Cos(((nLat1 + nLat2) / 2) * DEG2RAD))
+        Dim Lon_Dif As Double = (nLon2 - nLon1) * DEG2M_Lat * Math.Cos(((nLat1 + nLat2) / 2) * DEG2RAD)
 
         'Pythagoran calc
         Return Math.Sqrt((Lat_Dif * Lat_Dif) + (Lon_Dif * Lon_Dif))
@@ -307,11 +307,11 @@ Module Geography
         'Outputs:           Function - Coarse distance (in nmi) between Posn1 & Posn2)
 
         'Approximate distance from radians latitude
-        Dim Lat_Dif As Double = CDbl((nLat2 - nLat1) * RAD2NM)
+        Dim Lat_Dif As Double = (nLat2 - nLat1) * RAD2NM
 
         'Approximate distance from radians longitude
         'this varies with the cosine of the latitude (hence the Math.Cos(a) "adjustment" factor)
-        Dim Lon_Dif As Double = CDbl((nLon2 - nLon1) * RAD2NM * Math.Cos((nLat1 + nLat2) / 2))
+        Dim Lon_Dif As Double = (nLon2 - nLon1) * RAD2NM * Math.Cos((nLat1 + nLat2) / 2)
 
         'Pythagoran calc
         Return Math.Sqrt((Lat_Dif * Lat_Dif) + (Lon_Dif * Lon_Dif))
@@ -560,10 +560,10 @@ Module Geography
                     ' The appended space keeps Substring in range when the marker is the last
                     ' character. Val skips blanks and stops at the next marker, so each field ends
                     ' there.
-                    nPos += Val(CStr(sPos & " ").Substring(nIdx + 1)) / DEG2NM ' Get minutes
+                    nPos += Val((sPos & " ").Substring(nIdx + 1)) / DEG2NM ' Get minutes
                     nIdx = sPos.IndexOf("'")
                     If nIdx >= 0 Then
-                        nPos += Val(CStr(sPos & " ").Substring(nIdx + 1)) / 3600 ' Get seconds, converting subfield of Deg into decimal form
+                        nPos += Val((sPos & " ").Substring(nIdx + 1)) / 3600 ' Get seconds, converting subfield of Deg into decimal form
                     End If
                 End If
                 If (CStr(sPos.Chars(0)) = "S") Or (CStr(sPos.Chars(0)) = "W") Then
@@ -967,16 +967,16 @@ Module Geography
     ''' </summary>
     Friend Function PseudoDeg_32(ByVal nRadians As Double) As Integer
         'Convert Lon to communication form Psuedo Degree ("PseudoDegree_32" per LM SWDefinition XML)
-        PseudoDeg_32 = CInt((CDbl(nRadians) * RAD2DEG) / 180 * (2 ^ 31 - 1))   'Returns +- Longword
+        PseudoDeg_32 = CInt((nRadians * RAD2DEG) / 180 * (2 ^ 31 - 1))   'Returns +- Longword
     End Function
 
     Friend Function PseudoDeg_48(ByVal nRadians As Double) As String
         'Convert Lon to communication form Psuedo Degree ("PseudoDegree_48" per LM SWDefinition XML) used by LM PMDG DC-6 AI
-        Dim tempDeg As Long = CLng((CDbl(nRadians) * RAD2DEG) / 180 * (2 ^ 63 - 1))
+        Dim tempDeg As Long = CLng((nRadians * RAD2DEG) / 180 * (2 ^ 63 - 1))
         ' (tempDeg << 32) >> 48 isolates bits 16–31 with a sign-extending shift, giving a 16-bit
         ' word below the 32-bit word taken from tempDeg >> 32.
         Return ("0" & CInt(tempDeg >> 32).ToString("x8") & "h, 0" _
-            & CShort((CLng(tempDeg) << 32) >> 48).ToString("x4") & "h").ToUpper
+            & CShort((tempDeg << 32) >> 48).ToString("x4") & "h").ToUpper
     End Function
 
     ''' <summary>

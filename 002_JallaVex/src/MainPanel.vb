@@ -245,8 +245,8 @@ Partial Public Class MainPanel
                     Dim st As UserAC = (CType(data.dwData(0), UserAC))
                     ' Positions are kept in radians, and CreateSimulatedObject converts back to
                     ' degrees.
-                    nEyepoint_Lat = st.EyePoint.Latitude * (Math.PI / 180)
-                    nEyepoint_Lon = st.EyePoint.Longitude * (Math.PI / 180)
+                    nEyepoint_Lat = st.EyePoint.Latitude * DEG2RAD
+                    nEyepoint_Lon = st.EyePoint.Longitude * DEG2RAD
                     ' A 0,0 eyepoint is treated as no position, and the previous values are kept.
                     If nEyepoint_Lat <> 0 OrElse nEyepoint_Lon <> 0 Then
                         nCos_Eyepoint_Lat = Math.Cos(nEyepoint_Lat)
@@ -514,10 +514,10 @@ Partial Public Class MainPanel
     Private Sub CreateSimulatedObject(iSimObject As Integer)
         Dim stInitPosition As New SIMCONNECT_DATA_INITPOSITION
 
-        stInitPosition.Latitude = listSimObjects(iSimObject).Lat * (180 / Math.PI)     'Convert to degrees
-        stInitPosition.Longitude = listSimObjects(iSimObject).Lon * (180 / Math.PI)    'Convert to degrees
+        stInitPosition.Latitude = listSimObjects(iSimObject).Lat * RAD2DEG     'Convert to degrees
+        stInitPosition.Longitude = listSimObjects(iSimObject).Lon * RAD2DEG    'Convert to degrees
         stInitPosition.Altitude = listSimObjects(iSimObject).Alt_F
-        stInitPosition.Heading = listSimObjects(iSimObject).Hdg * (180 / Math.PI)      'Convert to degrees
+        stInitPosition.Heading = listSimObjects(iSimObject).Hdg * RAD2DEG      'Convert to degrees
 
         'Prevent floating objects by setting on the ground if altitude is set to zero
         If (listSimObjects(iSimObject).Alt_F = 0 AndAlso listSimObjects(iSimObject).AGL) Then

@@ -939,7 +939,7 @@ nextColumn1:
                 Try
                     ' Standard output is read to the end before WaitForExit, so the tool cannot
                     ' block on a full output pipe while this code waits for it to exit.
-                    pExe.Start() : Dim stdOutput As System.IO.StreamReader = pExe.StandardOutput() : Dim consoleOutput As String = stdOutput.ReadToEnd
+                    pExe.Start() : pExe.StandardOutput.ReadToEnd()
                     pExe.WaitForExit() ' Wait for exit.
                     If FileExists(Application.StartupPath + "\ConvertDXTtoImage_32.bmp") Then image = New Bitmap(Application.StartupPath + "\ConvertDXTtoImage_32.bmp")
                 Catch ex As Exception

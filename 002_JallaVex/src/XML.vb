@@ -89,10 +89,10 @@ Friend Module XML
                                 If xmlRow.Name.Equals("lat", StringComparison.OrdinalIgnoreCase) Then
                                     ' The parsed position is scaled by pi/180, so 45 becomes about
                                     ' 0.7854.
-                                    listAirports(index_AP).Lat = GetNumericPos(xmlRow.Value, False) * (Math.PI / 180)
+                                    listAirports(index_AP).Lat = GetNumericPos(xmlRow.Value, False) * DEG2RAD
                                     bLat = True
                                 ElseIf xmlRow.Name.Equals("lon", StringComparison.OrdinalIgnoreCase) Then
-                                    listAirports(index_AP).Lon = GetNumericPos(xmlRow.Value, False) * (Math.PI / 180)
+                                    listAirports(index_AP).Lon = GetNumericPos(xmlRow.Value, False) * DEG2RAD
                                     bLon = True
                                 End If
                             Next
@@ -190,7 +190,7 @@ Friend Module XML
                                     ' get position inc lat/lon/hdg
                                     For Each xmlRow As XmlAttribute In xmlNode.Attributes
                                         If xmlRow.Name.Equals("Lat", StringComparison.OrdinalIgnoreCase) Then
-                                            so.Lat = GetNumericPos(xmlRow.Value, False) * (Math.PI / 180)
+                                            so.Lat = GetNumericPos(xmlRow.Value, False) * DEG2RAD
                                             ' When the airport has no known position, the first
                                             ' light latitude and longitude in this file stand in
                                             ' for it; bLat and bLon are reset per file.
@@ -199,7 +199,7 @@ Friend Module XML
                                                 bLat = True
                                             End If
                                         ElseIf xmlRow.Name.Equals("Lon", StringComparison.OrdinalIgnoreCase) Then
-                                            so.Lon = GetNumericPos(xmlRow.Value, False) * (Math.PI / 180)
+                                            so.Lon = GetNumericPos(xmlRow.Value, False) * DEG2RAD
                                             If bLon = False AndAlso listAirports(index_AP).PosnKnown = False Then
                                                 listAirports(index_AP).Lon = so.Lon
                                                 bLon = True
@@ -223,7 +223,7 @@ Friend Module XML
                                             so.AGL = xmlRow.Value.Equals("True", StringComparison.OrdinalIgnoreCase)
                                         ElseIf xmlRow.Name.Equals("Hdg", StringComparison.OrdinalIgnoreCase) Then
                                             Single.TryParse(xmlRow.Value, so.Hdg)
-                                            so.Hdg *= CSng(Math.PI / 180)
+                                            so.Hdg *= CSng(DEG2RAD)
                                         End If
                                     Next
 
@@ -253,21 +253,21 @@ Friend Module XML
                                             For Each xmlRow As XmlAttribute In xmlNode_Model_Prop.Attributes
                                                 If xmlRow.Name.Equals("Heading", StringComparison.OrdinalIgnoreCase) Then
                                                     Single.TryParse(xmlRow.Value, so.Facing)
-                                                    so.Facing *= CSng(Math.PI / 180)
+                                                    so.Facing *= CSng(DEG2RAD)
                                                     ' Keeps the facing in (-pi, pi]: 270 becomes 4.712
                                                     ' and then -1.571.
                                                     If so.Facing > Math.PI Then
-                                                        so.Facing -= CSng(2 * Math.PI)
+                                                        so.Facing -= CSng(TWO_PI)
                                                     End If
                                                 ElseIf xmlRow.Name.Equals("Spread_H", StringComparison.OrdinalIgnoreCase) Then
                                                     Single.TryParse(xmlRow.Value, so.Spread_H)
-                                                    so.Spread_H *= CSng(Math.PI / 180)
+                                                    so.Spread_H *= CSng(DEG2RAD)
                                                 ElseIf xmlRow.Name.Equals("Spread_V", StringComparison.OrdinalIgnoreCase) Then
                                                     Single.TryParse(xmlRow.Value, so.Spread_V)
                                                     ' Below 90 degrees the tangent is stored, so 10
                                                     ' becomes about 0.1763; 90 or more is stored as 1.0.
                                                     If so.Spread_V < 90 Then
-                                                        so.Spread_V = Math.Tan(CDbl(so.Spread_V) * (Math.PI / 180))
+                                                        so.Spread_V = Math.Tan(so.Spread_V * DEG2RAD)
                                                     Else
                                                         so.Spread_V = 1.0F
                                                     End If
@@ -307,7 +307,7 @@ Friend Module XML
                                             For Each xmlRow As XmlAttribute In xmlNode_Model_Prop.Attributes
                                                 If xmlRow.Name.Equals("Slope", StringComparison.OrdinalIgnoreCase) Then
                                                     Single.TryParse(xmlRow.Value, so.GlideSlope)
-                                                    so.GlideSlope *= CSng(Math.PI / 180)
+                                                    so.GlideSlope *= CSng(DEG2RAD)
                                                 ElseIf xmlRow.Name.Equals("Type", StringComparison.OrdinalIgnoreCase) Then
                                                     so.GSType = xmlRow.Value
                                                 End If
