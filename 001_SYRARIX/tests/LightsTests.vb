@@ -2,7 +2,7 @@ Imports System.Linq
 Imports System.Windows.Forms
 Imports SYRARIX
 
-' Issue 6: placing, editing and deleting lights from the map's context menu; undo and redo.
+' Placing, editing and deleting lights from the map's context menu; undo and redo.
 ' Everything runs on the started program's UI thread (TestEnv) on the test airport XTST.
 <Collection("SYRARIX")>
 Public Class LightsTests
@@ -276,7 +276,7 @@ Public Class LightsTests
                          Assert.Equal(11, line.Placements.Count)            '2 ends and 9 lights between at 10 m
 
                          frm.InsertLight(1, Posn(50, 0))                      'a new corner off the line
-                         Assert.Contains(listStrips(1).Placements, Function(p) Math.Abs(p.Posn.Lat - Posn(50, 0).Lat) < 0.0000001 And (p.Flags And &H8000) = 0)
+                         Assert.Contains(listStrips(1).Placements, Function(p) Math.Abs(p.Posn.Lat - Posn(50, 0).Lat) < 0.0000001 And (p.Flags And PlacementFlag.AUTO_POINT) = 0)
 
                          frm.EditLine(1, Plc("Split"), (200 / k2M_Dist).ToString)   'longer than each leg: corners only
                          Assert.Equal(3, listStrips(1).Placements.Count)

@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports SYRARIX
 
 ''' <summary>
-''' The link to the simulator (issue 7), through the simulator stand-ins' state file (SIMSTUB_STATE).
+''' The link to the simulator, through the simulator stand-ins' state file (SIMSTUB_STATE).
 ''' </summary>
 <Collection("SYRARIX")>
 Public Class SimLinkTests
