@@ -92,7 +92,7 @@ Public Class SimLinkTests
         Dim frm As MainPanel = TestEnv.MainPanel()
         Assert.True(WaitFor(Function() Near(Common.nSim_Lat, 47.45) And Communications.bConnected))
         TestEnv.OnUI(Sub()
-                         frm.rbSlewedium.PerformClick()
+                         frm.rbSlew_Medium.PerformClick()
                          frm.rbHdgRef_Cardinal.PerformClick()
                          If frm.chkNoPauseAfterSlew.Checked Then TestEnv.Raise(frm.chkNoPauseAfterSlew, "OnClick", EventArgs.Empty)
                      End Sub)

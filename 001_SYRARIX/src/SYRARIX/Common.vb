@@ -27,7 +27,7 @@ Module Common
     Friend Const FORMAT_FT As String = "0.0"        'before conversion to meters
 
     Friend Const SLEW_FAST As Single = 30
-    Friend Const SLEWEDIUM As Single = 3
+    Friend Const SLEW_MEDIUM As Single = 3
     Friend Const SLEW_SLOW As Single = 0.3
     Friend Const SLEW_NUDGE As Single = 0.03
     'Animation

@@ -1088,7 +1088,7 @@ Namespace SYRARIX
       Public Scale_AmbientLight As Single
       Public Source_Blend As Integer
       Public Destination_Blend As Integer
-      Public AlphaTestode As Integer
+      Public AlphaTest_Mode As Integer
       Public AlphaTest_Threshold As Single
       Public FinalAlphaMultiply As Single
       Public ZBias_Offset As Single
@@ -1112,7 +1112,7 @@ Namespace SYRARIX
       Friend Const Flag_ZWriteAlpha As Integer = &H10000
       Friend Const Flag_NoZWrite As Integer = &H20000
       Friend Const Flag_Bloom_Copy As Integer = &H40000
-      Friend Const Flag_BloomodWithAlpha As Integer = &H80000
+      Friend Const Flag_Bloom_ModWithAlpha As Integer = &H80000
       Friend Const Flag_VolumeShadow As Integer = &H100000
       Friend Const Flag_NoShadow As Integer = &H200000
       Friend Const Flag_ZTestAlpha As Integer = &H400000
@@ -1132,8 +1132,8 @@ Namespace SYRARIX
       Friend Const Flag2_DoubleSided As Integer = &H8
       Friend Const Flag2_EMode_AdditiveNightOnlyUserControlled As Integer = &H10
       Friend Const Flag2_EMode_BlendUserControlled As Integer = &H20
-      Friend Const Flag2_EModeultiply As Integer = &H40
-      Friend Const Flag2_EModeultiplyUserControlled As Integer = &H80
+      Friend Const Flag2_EMode_Multiply As Integer = &H40
+      Friend Const Flag2_EMode_MultiplyUserControlled As Integer = &H80
       Friend Const Flag2_EMode_Additive As Integer = &H100
       Friend Const Flag2_EMode_AdditiveUserControlled As Integer = &H200
 
@@ -1143,8 +1143,8 @@ Namespace SYRARIX
       Friend Const EmissiveMode_Additive_NightOnly_UserControlled As String = "Additive-Night Only-UserControlled"
       Friend Const EmissiveMode_Blend As String = "Blend"
       Friend Const EmissiveMode_Blend_UserControlled As String = "Blend-UserControlled"
-      Friend Const EmissiveModeultiply As String = "Multiply"
-      Friend Const EmissiveModeultiply_UserControlled As String = "Multiply-UserControlled"
+      Friend Const EmissiveMode_Multiply As String = "Multiply"
+      Friend Const EmissiveMode_Multiply_UserControlled As String = "Multiply-UserControlled"
 
       ''' <summary>
       ''' Index constants start at 1, so 0 is not a blend choice. The strings below give the user

@@ -17,7 +17,7 @@ Module Initialization
     Friend Const INI_UNITS_ELEV As String = "Units - Elevation"
     Friend Const INI_UNITS_DIST As String = "Units - Distance"
     Friend Const INI_SLEW_DIST_INC As String = "Slew Distance Increment"
-    Friend Const INI_SLEWODE_HDG As String = "Slew Mode is Heading"
+    Friend Const INI_SLEW_MODE_HDG As String = "Slew Mode is Heading"
     Friend Const INI_PAUSE_AFTER_SLEW As String = "Pause After Slew"
     Friend Const INI_POSN_AC_STARTUP As String = "Reposition A/C when Data Loaded"
     Friend Const INI_TWY_NARROW_WIDTH As String = "Twy Wide/Narrow Width"
@@ -161,7 +161,7 @@ Module Initialization
                             ' message is shown. The Parse calls further down throw into the Catch
                             ' instead.
                             Single.TryParse(sValue, My.Forms.MainPanel.nSlewDistInc)
-                        ElseIf sKey.Equals(INI_SLEWODE_HDG) Then
+                        ElseIf sKey.Equals(INI_SLEW_MODE_HDG) Then
                             My.Forms.MainPanel.bSlewMode_Hdg = sValue.Equals("True", StringComparison.OrdinalIgnoreCase)
                         ElseIf sKey.Equals(INI_PAUSE_AFTER_SLEW) Then
                             Communications.bPauseAfterSlew = sValue.Equals("True", StringComparison.OrdinalIgnoreCase)
@@ -281,7 +281,7 @@ Module Initialization
         ioFile.Add(INI_UNITS_DIST & "=" & sUnits_Dist)
 
         ioFile.Add(INI_SLEW_DIST_INC & "=" & My.Forms.MainPanel.nSlewDistInc.ToString)
-        ioFile.Add(INI_SLEWODE_HDG & "=" & My.Forms.MainPanel.bSlewMode_Hdg.ToString)
+        ioFile.Add(INI_SLEW_MODE_HDG & "=" & My.Forms.MainPanel.bSlewMode_Hdg.ToString)
         ioFile.Add(INI_PAUSE_AFTER_SLEW & "=" & Communications.bPauseAfterSlew.ToString)
         ioFile.Add(INI_POSN_AC_STARTUP & "=" & My.Forms.MainPanel.bPosnACatStartup.ToString)
         ioFile.Add(INI_TWY_NARROW_WIDTH & "=" & nTwy_Width_Narrow.ToString)

@@ -16,7 +16,7 @@ Partial Class MainPanel
     Friend WithEvents lblSlew As System.Windows.Forms.Label
     Friend WithEvents gbSlewSpeed As System.Windows.Forms.GroupBox
     Friend WithEvents rbSlew_Nudge As System.Windows.Forms.RadioButton
-    Friend WithEvents rbSlewedium As System.Windows.Forms.RadioButton
+    Friend WithEvents rbSlew_Medium As System.Windows.Forms.RadioButton
     Friend WithEvents rbSlew_Slow As System.Windows.Forms.RadioButton
     Friend WithEvents rbSlew_Fast As System.Windows.Forms.RadioButton
     Friend WithEvents btnSlewS As System.Windows.Forms.Button

@@ -25,7 +25,7 @@ Partial Class MainPanel
         Me.lblSlew = New System.Windows.Forms.Label()
         Me.gbSlewSpeed = New System.Windows.Forms.GroupBox()
         Me.rbSlew_Nudge = New System.Windows.Forms.RadioButton()
-        Me.rbSlewedium = New System.Windows.Forms.RadioButton()
+        Me.rbSlew_Medium = New System.Windows.Forms.RadioButton()
         Me.rbSlew_Slow = New System.Windows.Forms.RadioButton()
         Me.rbSlew_Fast = New System.Windows.Forms.RadioButton()
         Me.btnSlewS = New System.Windows.Forms.Button()
@@ -268,7 +268,7 @@ Partial Class MainPanel
         'gbSlewSpeed
         '
         Me.gbSlewSpeed.Controls.Add(Me.rbSlew_Nudge)
-        Me.gbSlewSpeed.Controls.Add(Me.rbSlewedium)
+        Me.gbSlewSpeed.Controls.Add(Me.rbSlew_Medium)
         Me.gbSlewSpeed.Controls.Add(Me.rbSlew_Slow)
         Me.gbSlewSpeed.Controls.Add(Me.rbSlew_Fast)
         Me.gbSlewSpeed.Location = New System.Drawing.Point(961, 317)
@@ -289,16 +289,16 @@ Partial Class MainPanel
         Me.rbSlew_Nudge.Text = "Nudge"
         Me.rbSlew_Nudge.UseVisualStyleBackColor = True
         '
-        'rbSlewedium
+        'rbSlew_Medium
         '
-        Me.rbSlewedium.AutoSize = True
-        Me.rbSlewedium.Location = New System.Drawing.Point(6, 44)
-        Me.rbSlewedium.Name = "rbSlewedium"
-        Me.rbSlewedium.Size = New System.Drawing.Size(62, 17)
-        Me.rbSlewedium.TabIndex = 209
-        Me.rbSlewedium.TabStop = True
-        Me.rbSlewedium.Text = "Medium"
-        Me.rbSlewedium.UseVisualStyleBackColor = True
+        Me.rbSlew_Medium.AutoSize = True
+        Me.rbSlew_Medium.Location = New System.Drawing.Point(6, 44)
+        Me.rbSlew_Medium.Name = "rbSlew_Medium"
+        Me.rbSlew_Medium.Size = New System.Drawing.Size(62, 17)
+        Me.rbSlew_Medium.TabIndex = 209
+        Me.rbSlew_Medium.TabStop = True
+        Me.rbSlew_Medium.Text = "Medium"
+        Me.rbSlew_Medium.UseVisualStyleBackColor = True
         '
         'rbSlew_Slow
         '

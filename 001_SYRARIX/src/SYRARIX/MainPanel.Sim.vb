@@ -54,13 +54,13 @@ Partial Public Class MainPanel
         PauseUserAC(-1)
     End Sub
 
-    Private Sub rbSlew_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles rbSlew_Fast.CheckedChanged, rbSlewedium.CheckedChanged, rbSlew_Slow.CheckedChanged, rbSlew_Nudge.CheckedChanged
+    Private Sub rbSlew_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles rbSlew_Fast.CheckedChanged, rbSlew_Medium.CheckedChanged, rbSlew_Slow.CheckedChanged, rbSlew_Nudge.CheckedChanged
         If Not CType(sender, RadioButton).Checked Then Exit Sub
 
         If sender Is rbSlew_Fast Then
             nSlewDistInc = SLEW_FAST
-        ElseIf sender Is rbSlewedium Then
-            nSlewDistInc = SLEWEDIUM
+        ElseIf sender Is rbSlew_Medium Then
+            nSlewDistInc = SLEW_MEDIUM
         ElseIf sender Is rbSlew_Slow Then
             nSlewDistInc = SLEW_SLOW
         Else

@@ -18,7 +18,7 @@ Partial Public Class MainPanel
         If rectForm.Width > 0 And rectForm.Height > 0 Then Me.Bounds = rectForm
         ' the slew options as saved
         rbSlew_Fast.Checked = (nSlewDistInc = SLEW_FAST)
-        rbSlewedium.Checked = (nSlewDistInc = SLEWEDIUM)
+        rbSlew_Medium.Checked = (nSlewDistInc = SLEW_MEDIUM)
         rbSlew_Slow.Checked = (nSlewDistInc = SLEW_SLOW)
         rbSlew_Nudge.Checked = (nSlewDistInc = SLEW_NUDGE)
         rbHdgRef_AC.Checked = bSlewMode_Hdg

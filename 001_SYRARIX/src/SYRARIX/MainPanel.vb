@@ -75,8 +75,8 @@ Partial Public Class MainPanel
     Friend Const WM_USER_SIMCONNECT As Int32 = &H402
 
     Private btnMouseOver As Button 'set in control MouseEnter() to enable hovering between buttons
-    Private nCapturedouseOffset_X As Integer
-    Private nCapturedouseOffset_Y As Integer
+    Private nCaptured_MouseOffset_X As Integer
+    Private nCaptured_MouseOffset_Y As Integer
 
     Const MAX_PREVIEW_SIZE As Integer = 256 'pixels
 

@@ -136,7 +136,7 @@ Module MakeBahrLights
             mat.Scale_SpecularMapPower = 0
             mat.Source_Blend = 5
             mat.Destination_Blend = 6
-            mat.AlphaTestode = &H5
+            mat.AlphaTest_Mode = &H5
             mat.AlphaTest_Threshold = 1
             mat.RGBA_Diffuse = "128/128/128/255"
             mat.RGBA_Specular = "255/255/255/255"
@@ -180,7 +180,7 @@ Module MakeBahrLights
 
             CopyBytes(BitConverter.GetBytes(mat.Source_Blend), byMATE, iOffset, 4)
             CopyBytes(BitConverter.GetBytes(mat.Destination_Blend), byMATE, iOffset, 4)
-            CopyBytes(BitConverter.GetBytes(mat.AlphaTestode), byMATE, iOffset, 4)
+            CopyBytes(BitConverter.GetBytes(mat.AlphaTest_Mode), byMATE, iOffset, 4)
             CopyBytes(BitConverter.GetBytes(mat.AlphaTest_Threshold), byMATE, iOffset, 4)
             CopyBytes(BitConverter.GetBytes(mat.FinalAlphaMultiply), byMATE, iOffset, 4)
 
