@@ -751,13 +751,13 @@ Module Common
         Dim fsver As Integer = Common.FSVER_NONE
         ' Bytes 8..11 hold the RIFF form type. MDL8 and MDL9 both map to FS9. FSVER_P3D is never
         ' returned, and any other tag gives FSVER_NONE.
-        Dim sMdlfSVer As String = Utilities.GetStringFromBytes(data, &H8, 4)
+        Dim sMdlType As String = Utilities.GetStringFromBytes(data, &H8, 4)
 
-        If sMdlfSVer.Equals("MDL8", StringComparison.OrdinalIgnoreCase) Or sMdlfSVer.Equals("MDL9", StringComparison.OrdinalIgnoreCase) Then
+        If sMdlType.Equals("MDL8", StringComparison.OrdinalIgnoreCase) Or sMdlType.Equals("MDL9", StringComparison.OrdinalIgnoreCase) Then
             fsver = Common.FSVER_FS9
-        ElseIf sMdlfSVer.Equals("MDLX", StringComparison.OrdinalIgnoreCase) Then
+        ElseIf sMdlType.Equals("MDLX", StringComparison.OrdinalIgnoreCase) Then
             fsver = FSVER_FSX
-        ElseIf sMdlfSVer.Equals("PV20", StringComparison.OrdinalIgnoreCase) Then
+        ElseIf sMdlType.Equals("PV20", StringComparison.OrdinalIgnoreCase) Then
             fsver = FSVER_PV2
         End If
         Return fsver
@@ -816,7 +816,7 @@ Module Common
 
         Dim nArraySize As Integer
         Dim warningGiven As Boolean = False
-        Dim itoLook As Integer
+        Dim iOffset_Op As Integer
         Dim iOffset_In1 As Integer
         Dim iOffset_Unknown As New List(Of Integer)
         Dim iOffset_Return As List(Of Integer)
@@ -833,37 +833,37 @@ Module Common
         ' first-in-first-out queue, and call return points go onto a last-in-first-out stack.
         ' Returns the offset of the nOccurrence-th match (counting from 1), -1 if the walk ends
         ' without it, or 0 when there is no BGL section.
-        itoLook = FindSectionInRIFF(data, 0, "BGL ", "", 1)
-        If itoLook > 0 Then
+        iOffset_Op = FindSectionInRIFF(data, 0, "BGL ", "", 1)
+        If iOffset_Op > 0 Then
 
             ' SectionEnd gives the last byte of the section inclusive, as an absolute offset. The
             ' visited array is sized to cover offsets up to it.
-            nArraySize = SectionEnd(data, itoLook)
+            nArraySize = SectionEnd(data, iOffset_Op)
 
             ReDim aPositionVisited(0 To nArraySize)
 
-            iOffsetReturn.Add(itoLook + 8)
+            iOffsetReturn.Add(iOffset_Op + 8)
             While iOffsetReturn.Count > 0
 
-                itoLook = iOffsetReturn(0)
+                iOffset_Op = iOffsetReturn(0)
                 iOffsetReturn.RemoveAt(0)
 
                 ' Each pass follows one straight path of opcodes until a RETURN with nothing on
                 ' the call stack, a visited offset or the section end stops it.
-                While itoLook < nArraySize
+                While iOffset_Op < nArraySize
 
                     'Find
-                    nOp = CType(BitConverter.ToUInt16(data, itoLook), UInt16)
+                    nOp = CType(BitConverter.ToUInt16(data, iOffset_Op), UInt16)
 
                     ' The visited test runs before the occurrence test. Marking each offset stops
                     ' loops made by jumps and calls that lead back to code already walked.
-                    If aPositionVisited(itoLook) Then Exit While
-                    aPositionVisited(itoLook) = True
+                    If aPositionVisited(iOffset_Op) Then Exit While
+                    aPositionVisited(iOffset_Op) = True
 
                     If nOp = opcode Then
                         nOccurrenceCount += 1
                         If nOccurrenceCount = nOccurrence Then
-                            iOffsetReturn_Found = itoLook
+                            iOffsetReturn_Found = iOffset_Op
                             Exit While
                         End If
                     End If
@@ -871,8 +871,8 @@ Module Common
                     ' A size of zero or less means the opcode is unknown or its length could not
                     ' be worked out, so the walk cannot step past it and takes the unknown-opcode
                     ' path below.
-                    iOffset_In1 = itoLook + OpCodeSize(nOp, data, itoLook)
-                    If iOffset_In1 > itoLook Then
+                    iOffset_In1 = iOffset_Op + OpCodeSize(nOp, data, iOffset_Op)
+                    If iOffset_In1 > iOffset_Op Then
                         warningGiven = False
 
                         Select Case nOp
@@ -889,34 +889,34 @@ Module Common
                             ' from the opcode's own start. The fall-through path goes on, and the
                             ' branch target is queued for a later pass.
                             Case OPCODE_BGL_IFIN1, OPCODE_BGL_IFIN2, OPCODE_BGL_IFMSK, OPCODE_BGL_IFSIZEV
-                                iOffsetReturn.Add(itoLook + BitConverter.ToInt16(data, itoLook + 2))
+                                iOffsetReturn.Add(iOffset_Op + BitConverter.ToInt16(data, iOffset_Op + 2))
                             ' Same as above, but with a signed 32-bit distance.
                             Case OPCODE_BGL_IFINF1
-                                iOffsetReturn.Add(itoLook + BitConverter.ToInt32(data, itoLook + 2))
+                                iOffsetReturn.Add(iOffset_Op + BitConverter.ToInt32(data, iOffset_Op + 2))
                             Case OPCODE_BGL_JUMP
-                                iOffset_In1 = itoLook + BitConverter.ToInt16(data, itoLook + 2)
+                                iOffset_In1 = iOffset_Op + BitConverter.ToInt16(data, iOffset_Op + 2)
                             ' The return point pushed here is the next opcode, so a later RETURN
                             ' resumes after the call.
                             Case OPCODE_BGL_CALL, OPCODE_BGL_POINT_VICALL
                                 'points to the function call or the subroutine
-                                iOffset_Return.Add(itoLook + OpCodeSize(nOp, data, itoLook))
-                                iOffset_In1 = itoLook + BitConverter.ToInt16(data, itoLook + 2)
+                                iOffset_Return.Add(iOffset_Op + OpCodeSize(nOp, data, iOffset_Op))
+                                iOffset_In1 = iOffset_Op + BitConverter.ToInt16(data, iOffset_Op + 2)
                             Case OPCODE_BGL_JUMP32
-                                iOffset_In1 = itoLook + BitConverter.ToInt32(data, itoLook + 2)
+                                iOffset_In1 = iOffset_Op + BitConverter.ToInt32(data, iOffset_Op + 2)
                             Case OPCODE_BGL_VINSTANCE
-                                iOffset_Return.Add(itoLook + OpCodeSize(nOp, data, itoLook))
-                                iOffset_In1 = itoLook + BitConverter.ToInt16(data, itoLook + 2)
+                                iOffset_Return.Add(iOffset_Op + OpCodeSize(nOp, data, iOffset_Op))
+                                iOffset_In1 = iOffset_Op + BitConverter.ToInt16(data, iOffset_Op + 2)
                             Case OPCODE_BGL_CALL32
-                                iOffset_Return.Add(itoLook + OpCodeSize(nOp, data, itoLook))
-                                iOffset_In1 = itoLook + BitConverter.ToInt32(data, itoLook + 2)
+                                iOffset_Return.Add(iOffset_Op + OpCodeSize(nOp, data, iOffset_Op))
+                                iOffset_In1 = iOffset_Op + BitConverter.ToInt32(data, iOffset_Op + 2)
                         End Select
                     Else
 
-                        If Not iOffset_Unknown.Contains(itoLook) Then
-                            iOffset_Unknown.Add(itoLook)
+                        If Not iOffset_Unknown.Contains(iOffset_Op) Then
+                            iOffset_Unknown.Add(iOffset_Op)
 
                             If Not warningGiven Then
-                                If MsgBox("Unknown opcode (""" & nOp.ToString("x2") & """) at address 0h" & itoLook.ToString("x8") & ".", MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel Then
+                                If MsgBox("Unknown opcode (""" & nOp.ToString("x2") & """) at address 0h" & iOffset_Op.ToString("x8") & ".", MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel Then
                                     End
                                     Continue While
                                 End If
@@ -928,7 +928,7 @@ Module Common
                             iOffset_In1 = iOffset_In1 + &H2
                         End If
                     End If
-                    itoLook = iOffset_In1
+                    iOffset_Op = iOffset_In1
                 End While
             End While
 

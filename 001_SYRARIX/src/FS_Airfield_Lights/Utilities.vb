@@ -532,8 +532,8 @@ Module Utilities
           My.Computer.FileSystem.CreateDirectory(sFolder)                     '   no: create it
         End If
 
-        Dim mldFileInfo As New System.IO.FileInfo(sPath)                      ' MDL file info
-        Writer = mldFileInfo.Create                                           ' create the file
+        Dim mdlFileInfo As New System.IO.FileInfo(sPath)                      ' MDL file info
+        Writer = mdlFileInfo.Create                                           ' create the file
         Writer.Write(data, 0, nFileSize)                                      ' write the file
 
       Catch ex As Exception
@@ -1591,10 +1591,10 @@ Module Utilities
         list.Insert(iIns, sItem & "," & nInc.ToString)                                '   item .. ","+1'
         Return True
       End If
-      Dim sDrivg As String = list(iIns)
-      Dim iCount As Integer = sDrivg.IndexOf(",") + 1                                 ' increment entry 'item.,n' -> 'item.,n+1'
+      Dim sListEntry As String = list(iIns)
+      Dim iCount As Integer = sListEntry.IndexOf(",") + 1                                 ' increment entry 'item.,n' -> 'item.,n+1'
       ' Val reads the digits after the comma; a non-numeric tail counts as 0 before nInc is added.
-      list(iIns) = sDrivg.Substring(0, iCount) & (Val(sDrivg.Substring(iCount)) + nInc).ToString
+      list(iIns) = sListEntry.Substring(0, iCount) & (Val(sListEntry.Substring(iCount)) + nInc).ToString
       Return False
 
     End If

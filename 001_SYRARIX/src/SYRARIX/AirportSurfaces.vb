@@ -583,11 +583,11 @@ Module AirportSurfaces
   ''' <returns>Revised spacing</returns>
   ''' <remarks></remarks>
   Friend Function RwyLightSpacing(ByRef rwy As Runway, ByVal sSpacing_Nom As String) As Double
-    Dim rSpcng As Double = Double.Parse(sSpacing_Nom)
+    Dim nSpacing As Double = Double.Parse(sSpacing_Nom)
 
     ' This gives a whole number of intervals at no more than the nominal spacing. A 3000 m runway
     ' with a nominal 70 m gives Ceiling(42.86) = 43 intervals of 69.77 m.
-    Return rwy.Length / Ceiling(rwy.Length / (rSpcng * k2M_Dist))
+    Return rwy.Length / Ceiling(rwy.Length / (nSpacing * k2M_Dist))
   End Function
   ''' <summary>
   ''' Get data for a section of the BGL file LM + taxiways and stuff

@@ -24,13 +24,13 @@ Public Class EditLinkLights
 
         ' scan through the link segments to discover the current status of the ground lights
         Dim iflags As Integer = 0
-        Dim sgi As Definitions.Segment
+        Dim seg As Definitions.Segment
         For i = 0 To listSurfaces(iSurface_Selected).Segments.Count - 1
-            sgi = listSurfaces(iSurface_Selected).Segments(i)
-            If (sgi.Flags And 8) <> 0 Then
+            seg = listSurfaces(iSurface_Selected).Segments(i)
+            If (seg.Flags And 8) <> 0 Then
                 ' A box starts ticked if any flagged link of the surface has that light, so a mix
                 ' of links shows as lit.
-                iflags = iflags Or (listTwyLinks(sgi.Index).Flags And 7) ' left or center or right
+                iflags = iflags Or (listTwyLinks(seg.Index).Flags And 7) ' left or center or right
             End If
         Next
         ' Setting Checked here raises CheckedChanged, which sets bChanges, so the flag has to be
@@ -94,16 +94,16 @@ Public Class EditLinkLights
         bReturn = bReturn Or bChanges
 
         ' enumerate through link segments
-        Dim sgi As Definitions.Segment
+        Dim seg As Definitions.Segment
         For i = 0 To listSurfaces(iSurface_Selected).Segments.Count - 1
-            sgi = listSurfaces(iSurface_Selected).Segments(i)
+            seg = listSurfaces(iSurface_Selected).Segments(i)
             ' CInt(True) is -1, so each mask keeps just its own bit; with left and right ticked
             ' this gives 1 Or 0 Or 4 = 5. Only bits 0 to 2 of each link are replaced.
-            If (sgi.Flags And 8) <> 0 Then
+            If (seg.Flags And 8) <> 0 Then
 
                 ' clear any existing light selection
                 ' set or reset individual left, centre and right lights
-                listTwyLinks(sgi.Index).Flags = (listTwyLinks(sgi.Index).Flags And Not 7) Or ((CInt(chkLights_L.Checked) And 1) Or (CInt(chkLights_C.Checked) And 2) Or (CInt(chkLights_R.Checked) And 4))
+                listTwyLinks(seg.Index).Flags = (listTwyLinks(seg.Index).Flags And Not 7) Or ((CInt(chkLights_L.Checked) And 1) Or (CInt(chkLights_C.Checked) And 2) Or (CInt(chkLights_R.Checked) And 4))
             End If
         Next
 

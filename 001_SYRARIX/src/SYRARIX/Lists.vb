@@ -219,7 +219,7 @@ Module Lists
 		Dim nMaxX As Single
 		Dim nMinX As Single
 		Dim nX As Single
-		Dim cph As Definitions.OffsetXYZ = New Definitions.OffsetXYZ
+		Dim posnSwap As Definitions.OffsetXYZ = New Definitions.OffsetXYZ
 
 		sFile = "Lights"
 		bError = False
@@ -344,9 +344,9 @@ Module Lists
 											' This reverses the order in place. With four
 											' positions it swaps 0 with 3 and 1 with 2.
 											For ndxJ = 0 To (cL.Posn.Count - 1) \ 2
-												cph = cL.Posn(ndxJ).DeepCopy
+												posnSwap = cL.Posn(ndxJ).DeepCopy
 												cL.Posn(ndxJ) = cL.Posn(cL.Posn.Count - 1 - ndxJ).DeepCopy
-												cL.Posn(cL.Posn.Count - 1 - ndxJ) = cph.DeepCopy
+												cL.Posn(cL.Posn.Count - 1 - ndxJ) = posnSwap.DeepCopy
 											Next
 										End If
 									End If

@@ -323,27 +323,27 @@ Module MakeLight_Att
     End Sub
 
     Private Sub Make_ATTA(ByVal fFSVer As Integer)
-        Dim iRec_Size, i, iVersion As Integer, sMsg As String
+        Dim iRec_Size, i, iAttPt As Integer, sMsg As String
         CopyBytes(GetBytesFromString_ASCII("ATTA"), byATTA, 0, 0, 4) : iRec_Size = 8
 
-        iVersion = mr.light.Posn.Count * mr.listOffsets.Count
-        CopyBytes(BitConverter.GetBytes(CInt(iVersion)), byATTA, 0, iRec_Size, 4) : i = iRec_Size + 4 * iVersion
+        iAttPt = mr.light.Posn.Count * mr.listOffsets.Count
+        CopyBytes(BitConverter.GetBytes(CInt(iAttPt)), byATTA, 0, iRec_Size, 4) : i = iRec_Size + 4 * iAttPt
 
-        iVersion = 1
+        iAttPt = 1
         For j As Integer = 0 To mr.light.Posn.Count - 1
             For k As Integer = 0 To mr.listOffsets.Count - 1
                 ' Ids start at 2 and follow the same light-then-offset order as the ANIC and SCEN
                 ' entries. The first point gets 2, the index of the first light/offset entry.
-                CopyBytes(BitConverter.GetBytes(iVersion + 1), byATTA, 0, iRec_Size + 0, 2)
+                CopyBytes(BitConverter.GetBytes(iAttPt + 1), byATTA, 0, iRec_Size + 0, 2)
                 CopyBytes(BitConverter.GetBytes(i - iRec_Size), byATTA, 0, iRec_Size + 2, 2) : iRec_Size += 4
                 If mr.lightSource <> 0 Then sMsg = "Light" Else sMsg = "Model"
                 ' Names are 1-based, for example attachpt_Light_1. "Model" replaces "Light" only
                 ' when lightSource is 0.
-                sMsg = "attachpt_" & sMsg & "_" & iVersion.ToString
+                sMsg = "attachpt_" & sMsg & "_" & iAttPt.ToString
                 CopyBytes(GetBytesFromString_ASCII(sMsg), byATTA, 0, i, -1)
                 CopyBytes(BitConverter.GetBytes(0), byATTA, 0, i, 1)
                 MakeATTO(mr, byATTO, mr.p.ColorIndex(j), sMsg, "", fFSVer)
-                iVersion += 1
+                iAttPt += 1
             Next
         Next
         CopyBytes(BitConverter.GetBytes(CInt(i - 8)), byATTA, 0, 4, 4) 'Patch in filesize

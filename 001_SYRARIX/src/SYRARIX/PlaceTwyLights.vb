@@ -94,7 +94,7 @@ Public Class PlaceTwyLights
     '*  e:      Event arguments
     '***********************************************************************************
     Private Sub Form_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
-        Dim bRE As Boolean                                              ' True to use runway elev
+        Dim bFeet As Boolean                                              ' True for distances in feet
 
         Me.Text = "Lights - Taxiway Segment """ & listSurfaces(iSurfaceRef).Name & """"
         GetModelNames(cbModelName_Edge, {"Edge"}, True)
@@ -108,10 +108,10 @@ Public Class PlaceTwyLights
         InitStrip()
 
         ' Convert current display units (if necessary)
-        bRE = ((fFlags And 16) <> 0)
+        bFeet = ((fFlags And 16) <> 0)
         ' Units change only when the flag and the distance factor disagree: bit 16 set with
         ' k2M_Dist = 1, or clear with any other factor.
-        If bRE Xor (k2M_Dist <> 1) Then Preferences.SetUnits(False, bRE, Not bGetStock)
+        If bFeet Xor (k2M_Dist <> 1) Then Preferences.SetUnits(False, bFeet, Not bGetStock)
 
         If bGetStock Then                                               ' If we should take stock values
             ' Places lights from the values InitStrip loaded, without user input. The click

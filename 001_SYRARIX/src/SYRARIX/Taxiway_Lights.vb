@@ -490,7 +490,7 @@ Module Taxiway_Lights
         Dim vn As LatLon
         Dim tl As TwyLink
         Dim dIn As Double
-        Dim eqv As Integer
+        Dim ndxEdge As Integer
 
         If segment.ndxMid(0) < 0 Then Return -1
         If segment.ndxMid(2) < 0 Then Return -1
@@ -508,23 +508,23 @@ Module Taxiway_Lights
         End If
 
         dIn = CoarseDistance_Deg2M(vn, v2) - CoarseDistance_Deg2M(vn, v0)
-        eqv = Math.Sign(dIn)
+        ndxEdge = Math.Sign(dIn)
         If Math.Abs(dIn) < 0.01 Then
-            eqv = 0
+            ndxEdge = 0
         End If
 
-        If eqv < 0 Then
+        If ndxEdge < 0 Then
             PositionFromDistAndHeading(v0, tl.Width, tl.Heading + 90, vInsert)
-            eqv = 0
-        ElseIf eqv > 0 Then
+            ndxEdge = 0
+        ElseIf ndxEdge > 0 Then
             PositionFromDistAndHeading(v2, tl.Width, tl.Heading - 90, vInsert)
-            eqv = 2
+            ndxEdge = 2
         Else
             vInsert = Nothing
-            eqv = -1
+            ndxEdge = -1
         End If
 
-        Return eqv
+        Return ndxEdge
 
     End Function
 
@@ -630,7 +630,7 @@ Module Taxiway_Lights
 
     Private Sub SpreadLights(ByVal edgeFlag As Integer, ByVal spacingNom As Double, ByVal bFirst As Boolean, ByVal bLast As Boolean)
 
-        Dim Lineseg As Double
+        Dim distToNext As Double
         Dim dHdg As Double
         Dim dHdgCnr As Double
         Dim dist As Double
@@ -639,7 +639,7 @@ Module Taxiway_Lights
         Dim dCnr As Double
         Dim spacing As Double
         Dim deltaSpacing As Double
-        Dim dstCnd As Double
+        Dim distToPrev As Double
         Dim ndx0 As Integer
         Dim flags As Integer
         Dim hdgLast As Double
@@ -657,7 +657,7 @@ Module Taxiway_Lights
         If listEdge(edgeFlag).Count <= 1 Then Exit Sub
 
         ' Point 0 takes the heading towards point 1 and the segment of point 1.
-        CalcDistAndHeading(listEdge(edgeFlag)(0).Posn, listEdge(edgeFlag)(1).Posn, Lineseg, listEdge(edgeFlag)(0).Hdg, False)
+        CalcDistAndHeading(listEdge(edgeFlag)(0).Posn, listEdge(edgeFlag)(1).Posn, distToNext, listEdge(edgeFlag)(0).Hdg, False)
         listEdge(edgeFlag)(0).NdxSegment = listEdge(edgeFlag)(1).NdxSegment
 
         If listEdge(edgeFlag).Count <= 0 Then Exit Sub
@@ -671,7 +671,7 @@ Module Taxiway_Lights
                     n = surface.Segments(edge.NdxSegment).ndxMid(edgeFlag)
                     If (n > 0) AndAlso (n < segment.Line(edgeFlag).Count - 1) Then
                         If fCurve(edgeFlag) > 0 Then n = n + 1
-                        CalcDistAndHeading(segment.Line(edgeFlag)(n - 1), segment.Line(edgeFlag)(n), Lineseg, edge.Hdg, False)
+                        CalcDistAndHeading(segment.Line(edgeFlag)(n - 1), segment.Line(edgeFlag)(n), distToNext, edge.Hdg, False)
                     Else
                         edge.Hdg = listTwyLinks(segment.Index).Heading
                     End If
@@ -761,7 +761,7 @@ Module Taxiway_Lights
                 If ncorners > nLights Then
                     spacing = Math.Max(dist / (Fix(ncorners) + 1), nTwy_This_Min_Spacing_Edge)
                 End If
-                Lineseg = spacing
+                distToNext = spacing
             Else
                 ' Runs curving to or from a neighbouring link work in half-steps: at least two per
                 ' light, or one per half interval of turn. Example: 90 degrees at 15 gives
@@ -775,18 +775,18 @@ Module Taxiway_Lights
                 ' dropped; when curving out, the end light is dropped instead.
                 If nHalfCorners Mod 2 <> 0 Then
                     If fCurve(edgeFlag) < 0 Then
-                        Lineseg = spacing
+                        distToNext = spacing
                         bFirst = False
                     Else
-                        Lineseg = spacing * 2
+                        distToNext = spacing * 2
                         bLast = False
                     End If
                 Else
-                    Lineseg = spacing * 2
+                    distToNext = spacing * 2
                 End If
             End If
         Else
-            Lineseg = spacing
+            distToNext = spacing
         End If
 
 
@@ -797,48 +797,48 @@ Module Taxiway_Lights
 
 
             For ndx = ndxFirst + 1 To ndxLast - 1
-                If (Lineseg < dist) Then
-                    ' Lineseg is the distance still to go to the next light, measured from the
+                If (distToNext < dist) Then
+                    ' distToNext is the distance still to go to the next light, measured from the
                     ' start of the current piece; whole pieces it overshoots are passed over.
-                    While (ndx < ndxLast) AndAlso (Lineseg > listEdge(edgeFlag)(ndx).Len)
-                        Lineseg = Lineseg - listEdge(edgeFlag)(ndx).Len
+                    While (ndx < ndxLast) AndAlso (distToNext > listEdge(edgeFlag)(ndx).Len)
+                        distToNext = distToNext - listEdge(edgeFlag)(ndx).Len
                         ndx = ndx + 1
                     End While
                 Else
                     ndx = ndxLast
                 End If
                 edge = listEdge(edgeFlag)(ndx)
-                If (Lineseg = 0) OrElse (Lineseg > edge.Len) Then Exit For
+                If (distToNext = 0) OrElse (distToNext > edge.Len) Then Exit For
 
 
-                If Lineseg = 0 Then Exit For
+                If distToNext = 0 Then Exit For
                 ' The 1-unit margin keeps a light off the end of a piece, where the next piece
                 ' would place one at its start.
-                While Lineseg <= edge.Len - 1
-                    PositionFromDistAndHeading(listEdge(edgeFlag)(ndx - 1).Posn, Lineseg, edge.Hdg, p)
+                While distToNext <= edge.Len - 1
+                    PositionFromDistAndHeading(listEdge(edgeFlag)(ndx - 1).Posn, distToNext, edge.Hdg, p)
 
                     ' On curved ends, a candidate closer than the minimum edge spacing to the last
                     ' light (or to the run's first point on an empty strip) is dropped. The same
                     ' offset is then tried from the next piece's start.
                     If (fCurve(edgeFlag) = -2) OrElse (fCurve(edgeFlag) = 2) Then
                         If strip(edgeFlag).Placements.Count > 0 Then
-                            dstCnd = CoarseDistance_Deg2M(p, strip(edgeFlag).Placements(strip(edgeFlag).Placements.Count - 1).Posn)
+                            distToPrev = CoarseDistance_Deg2M(p, strip(edgeFlag).Placements(strip(edgeFlag).Placements.Count - 1).Posn)
                         Else
-                            dstCnd = CoarseDistance_Deg2M(p, listEdge(edgeFlag)(0).Posn)
+                            distToPrev = CoarseDistance_Deg2M(p, listEdge(edgeFlag)(0).Posn)
                         End If
-                        If dstCnd < nTwy_This_Min_Spacing_Edge Then
-                            Lineseg = Lineseg + edge.Len
+                        If distToPrev < nTwy_This_Min_Spacing_Edge Then
+                            distToNext = distToNext + edge.Len
                             Exit While
                         Else
                             MakePlacement(edgeFlag, p, edge.Hdg)
-                            Lineseg = Lineseg + spacing * 2
+                            distToNext = distToNext + spacing * 2
                         End If
                     Else
                         MakePlacement(edgeFlag, p, edge.Hdg)
-                        Lineseg = Lineseg + spacing
+                        distToNext = distToNext + spacing
                     End If
                 End While
-                Lineseg = Lineseg - edge.Len
+                distToNext = distToNext - edge.Len
 
             Next
 

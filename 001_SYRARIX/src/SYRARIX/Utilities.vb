@@ -358,7 +358,7 @@ Module Utilities
         Dim iBtn As Integer
         Dim y As Integer
         Dim s_H As Integer
-        Dim nBtnWidth As Integer
+        Dim nRowWidth_Max As Integer
         If nLines < 0 Then nLines = radiobuttons.Count
 
         'nCols = num columns = # buttons divided by # lines (and round UP!)
@@ -367,15 +367,15 @@ Module Utilities
         y = frm.Font.Height
         ' A title adds half a font height above the first row.
         If bTitle Then y += frm.Font.Height \ 2
-        Dim nTallestBtn As Integer
+        Dim nWidestBtn As Integer
         Dim nLineSpace As Integer
 
         If bUniform Then
             'To be uniform, cycle through and get the width of the widest
             For Each b As RadioButton In radiobuttons
-                ' nTallestBtn holds the widest button width. With bUniform set it is the fixed
+                ' nWidestBtn holds the widest button width. With bUniform set it is the fixed
                 ' column step.
-                If b IsNot Nothing Then nTallestBtn = System.Math.Max(nTallestBtn, b.Width)
+                If b IsNot Nothing Then nWidestBtn = System.Math.Max(nWidestBtn, b.Width)
             Next
         End If
         'Now lay them all out:
@@ -385,8 +385,8 @@ Module Utilities
             If iBtn > 0 And iBtn Mod nCols = 0 And nLines > 1 Then
                 'If so, move down one line
                 nLines -= 1
-                ' nBtnWidth keeps the right edge of the widest row finished so far.
-                nBtnWidth = System.Math.Max(nBtnWidth, s_H)
+                ' nRowWidth_Max keeps the right edge of the widest row finished so far.
+                nRowWidth_Max = System.Math.Max(nRowWidth_Max, s_H)
                 'Move to the left side
                 s_H = frm.Font.Height * 3 \ 4
                 ' nLineSpace stays 0 until a row starts with a real button. From then on each row
@@ -397,7 +397,7 @@ Module Utilities
 
             If radiobuttons(iBtn) IsNot Nothing Then radiobuttons(iBtn).Location = New Point(s_H, y)
             If bUniform Then
-                s_H += nTallestBtn
+                s_H += nWidestBtn
             Else
                 'Get the actual width of the widest in this row=button's width
                 'IF the button is visible. Otherwise, just a half symbol width
@@ -407,11 +407,11 @@ Module Utilities
             s_H += frm.Font.Height * 3 \ 4
         Next
         ' Counts the last row, which the loop never closes.
-        nBtnWidth = System.Math.Max(s_H, nBtnWidth)
+        nRowWidth_Max = System.Math.Max(s_H, nRowWidth_Max)
 
         'Center them, if bCenter, by computing the left margin
         If bCenter Then
-            Dim iBt0 As Integer = 0
+            Dim iRowFirst As Integer = 0
             ' Centering reads radiobuttons(0), so the first entry must not be Nothing when bCenter
             ' is set.
             Dim yRow As Integer = radiobuttons(0).Location.Y
@@ -422,16 +422,16 @@ Module Utilities
                             AndAlso radiobuttons(iBtn).Location.Y > yRow) Then
                     'Increase the left-right margin by half of the extra space in each line due to extra width
                     Dim iLast As Integer = iBtn - 1
-                    While radiobuttons(iLast) Is Nothing AndAlso iLast > iBt0
+                    While radiobuttons(iLast) Is Nothing AndAlso iLast > iRowFirst
                         iLast -= 1
                     End While
-                    s_H = (nBtnWidth - (radiobuttons(iLast).Location.X + radiobuttons(iLast).Width + frm.Font.Height \ 2)) \ 2
-                    For iBt0 = iBt0 To iBtn - 1
-                        If radiobuttons(iBt0) IsNot Nothing Then radiobuttons(iBt0).Location = New Point(radiobuttons(iBt0).Location.X + s_H, radiobuttons(iBt0).Location.Y)
+                    s_H = (nRowWidth_Max - (radiobuttons(iLast).Location.X + radiobuttons(iLast).Width + frm.Font.Height \ 2)) \ 2
+                    For iRowFirst = iRowFirst To iBtn - 1
+                        If radiobuttons(iRowFirst) IsNot Nothing Then radiobuttons(iRowFirst).Location = New Point(radiobuttons(iRowFirst).Location.X + s_H, radiobuttons(iRowFirst).Location.Y)
                     Next
                     If iBtn = radiobuttons.Count Then Exit While
                     ' Now we know which radiobutton started the row
-                    iBt0 = iBtn
+                    iRowFirst = iBtn
                     yRow = radiobuttons(iBtn).Location.Y
                 End If
                 iBtn += 1
@@ -439,7 +439,7 @@ Module Utilities
         End If
 
         's_H and y now measure total size of control
-        Return New Size(nBtnWidth - frm.Font.Height \ 2, y + frm.Font.Height + frm.Font.Height)
+        Return New Size(nRowWidth_Max - frm.Font.Height \ 2, y + frm.Font.Height + frm.Font.Height)
     End Function
 
     ''' <summary>
@@ -465,12 +465,12 @@ Module Utilities
         'crammed to the top of the GroupBox
         y = -gb.Font.Height
         If gb.Text <> "" Then y += gb.Font.Height \ 2
-        Dim nTallestBtn As Integer
+        Dim nWidestBtn As Integer
 
         If bUniform Then
             'To be uniform, cycle through and get the width of the widest
             For Each b As RadioButton In radiobuttons
-                nTallestBtn = System.Math.Max(nTallestBtn, b.Width)
+                nWidestBtn = System.Math.Max(nWidestBtn, b.Width)
             Next
         End If
         'Now lay them all out:
@@ -485,7 +485,7 @@ Module Utilities
 
             radiobuttons(iBtn).Location = New Point(x, y)
             If bUniform Then
-                x += nTallestBtn
+                x += nWidestBtn
             Else
                 'Get the actual width of the widest in this row
                 x += radiobuttons(iBtn).Width
@@ -607,21 +607,21 @@ Module Utilities
         ' The radio buttons themselves have space above and below that fills the rest of one font height above them
         Dim s As Size
         If nLines < 0 Then nLines = checkboxes.Count
-        Dim nCheck As Integer = (checkboxes.Count + 1) \ nLines
+        Dim nPerRow As Integer = (checkboxes.Count + 1) \ nLines
         Dim s_H As Integer = 0
         Dim s_V As Integer = 0
-        Dim nTallestBtn As Integer
+        Dim nWidestBtn As Integer
         If bUniform Then
-            nTallestBtn = 0
+            nWidestBtn = 0
             For Each btn As CheckBox In checkboxes
-                If btn.Width > nTallestBtn Then nTallestBtn = btn.Width
+                If btn.Width > nWidestBtn Then nWidestBtn = btn.Width
             Next
         End If
         'Now lay them all out:
         For i As Integer = 0 To checkboxes.Count - 1
 
             'First test if we have to start a new row
-            If i > 0 And i Mod nCheck = 0 Then
+            If i > 0 And i Mod nPerRow = 0 Then
                 s_H = 0
                 'If so, move down one line
                 s_V = s.Height + space_V
@@ -629,7 +629,7 @@ Module Utilities
             End If
 
             If bUniform Then
-                s_H += nTallestBtn
+                s_H += nWidestBtn
             Else
                 s_H += checkboxes(i).Width
             End If
@@ -656,22 +656,22 @@ Module Utilities
         ' The radio buttons themselves have space above and below that fills the rest of one font height above them
         Dim s As Point
         If nLines < 0 Then nLines = checkboxes.Count
-        Dim nCheck As Integer = (checkboxes.Count + 1) \ nLines
+        Dim nPerRow As Integer = (checkboxes.Count + 1) \ nLines
         Dim s_H As Integer = xStart
         Dim s_V As Integer = yStart
 
-        Dim nTallestBtn As Integer
+        Dim nWidestBtn As Integer
         If bUniform Then
-            nTallestBtn = 0
+            nWidestBtn = 0
             For Each btn As CheckBox In checkboxes
-                If btn.Width > nTallestBtn Then nTallestBtn = btn.Width
+                If btn.Width > nWidestBtn Then nWidestBtn = btn.Width
             Next
         End If
         'Now lay them all out:
         For i As Integer = 0 To checkboxes.Count - 1
 
             'First test if we have to start a new row
-            If i > 0 And i Mod nCheck = 0 Then
+            If i > 0 And i Mod nPerRow = 0 Then
                 s_H = xStart
                 'If so, move down one line
                 s_V += checkboxes(i - 1).Height + space_V
@@ -680,7 +680,7 @@ Module Utilities
 
             checkboxes(i).Location = New Point(s_H, s_V)
             If bUniform Then
-                s_H += nTallestBtn
+                s_H += nWidestBtn
             Else
                 s_H += checkboxes(i).Width
             End If
