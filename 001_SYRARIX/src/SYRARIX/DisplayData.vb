@@ -824,7 +824,7 @@ Module DisplayData
 
         ' Draw VASI wings or luminaires
 
-        nConfig = (strip.Flags And 458752) >> 16
+        nConfig = (strip.Flags And StripFlag.PV_TYPE_MASK) >> StripFlag.PV_TYPE_SHIFT
         If nConfig = 5 Then
             ' VASI PAR 96 (single 3-bar visual display)
             brushDraw.Color = Color.FromArgb(listColor(1).ARGB)

@@ -146,7 +146,7 @@ Partial Public Class PlaceAppLights
 
             ' add center light option
             If chkThreshold_Cntr.Checked Then
-                newStrip.Flags = newStrip.Flags Or 65536
+                newStrip.Flags = newStrip.Flags Or StripFlag.APP_THRESHOLD_CNTR
                 If nLights Mod 2 = 0 Then
                     ' make the light line wider if the center light is specified as well
                     distLimit += lightSpacing
@@ -156,7 +156,7 @@ Partial Public Class PlaceAppLights
 
             ' Mark the strip if the no surface flag is set
             If chkNoSurface.Enabled And chkNoSurface.Checked Then
-                newStrip.Flags = newStrip.Flags Or 33554432
+                newStrip.Flags = newStrip.Flags Or StripFlag.APP_THRESHOLD_NOSURFACE
             End If
 
 
@@ -430,7 +430,7 @@ Partial Public Class PlaceAppLights
             newStrip.Placements.Add(place.DeepCopy)
 
             If chkTerm_WingBar.Checked Then
-                newStrip.Flags = newStrip.Flags Or 524288
+                newStrip.Flags = newStrip.Flags Or StripFlag.APP_TERM_WING_BAR
 
                 ' point 2 CL alternates
                 spanTerminal += place.Spacing_Lights

@@ -172,7 +172,7 @@ Public Class PlacePAPI_VASI
     Private Sub InitFields(ByRef strip As Strip)
         cbConfig.Text = strip.Config
         ' Bits 8-10 hold the complexity index plus 1. Zero bits give -1, meaning no selection.
-        cbComplexity.SelectedIndex = ((strip.Flags And 1792) >> 8) - 1
+        cbComplexity.SelectedIndex = ((strip.Flags And StripFlag.COMPLEXITY_MASK) >> StripFlag.COMPLEXITY_SHIFT) - 1
         tbOffset_FromEdge.Text = FormatNumericString_Dist(strip.Offset_FromEdge)
         tbOffset_FromEnd.Text = FormatNumericString_Dist(strip.Offset_FromEnd)
         tbSpacing_Lights.Text = FormatNumericString_Dist(strip.Spacing_Lights)
@@ -340,7 +340,7 @@ Public Class PlacePAPI_VASI
         tbSpacing_Lights.Enabled = b
         ' The model count comes from bits 16-18. Bar spacing applies only to counts 2 and 3, and
         ' TVASI red only to 3.
-        Dim nType As Integer = (fFlags And 458752) >> 16
+        Dim nType As Integer = (fFlags And StripFlag.PV_TYPE_MASK) >> StripFlag.PV_TYPE_SHIFT
         b = bDim And _
                 Not (nType = 4 Or nType = 5) And _
                 Not (nType = 1)
@@ -371,7 +371,7 @@ Public Class PlacePAPI_VASI
 
     Private Sub cbComplexity_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbComplexity.SelectedIndexChanged
         ' Index 0-4 is stored as 1-5 in bits 8-10; for example, NORMAL (2) gives 3 << 8 = 768.
-        fFlags = (fFlags And Not 1792) Or _
+        fFlags = (fFlags And Not StripFlag.COMPLEXITY_MASK) Or _
             ((cbComplexity.SelectedIndex + 1) << 8)
     End Sub
 
@@ -492,7 +492,7 @@ Public Class PlacePAPI_VASI
             End If
             stripCfg.Config = cbConfig.Text
             ' The model count goes into bits 16-18; for example, 3 models give 196608.
-            stripCfg.Flags = (fFlags And Not 458752) Or 16 Or _
+            stripCfg.Flags = (fFlags And Not StripFlag.PV_TYPE_MASK) Or 16 Or _
                             (cntModels << 16)
             ' InitFields applies these defaults and takes fFlags from stripCfg.
             InitFields(stripCfg)
@@ -703,7 +703,7 @@ Public Class PlacePAPI_VASI
         ' VB True is -1, so (bLeft And 128) yields 128 for the left side and 0 for the right. The
         ' values 1 and 2 are always added here.
         p.Flags = (p.Flags And Not 128) Or (bLeft And 128) Or 3
-        nDim = (strip.Flags And 458752) >> 16
+        nDim = (strip.Flags And StripFlag.PV_TYPE_MASK) >> StripFlag.PV_TYPE_SHIFT
         p.ColorIndex.Clear()
         p.ColorIndex.Add(ColorIndex("PAPI-WHITE"))
         p.ColorIndex.Add(ColorIndex("PAPI-RED"))

@@ -105,7 +105,7 @@ Public Class PlaceRwyLights
             Me.rbIntensity_Med.Checked = (.Flags And 3) = 2
             Me.rbIntensity_Hi.Checked = (.Flags And 3) = 3
             ' A zero complexity field gives -1, which leaves nothing selected.
-            Me.cbComplexity.SelectedIndex = ((.Flags And 1792) >> 8) - 1
+            Me.cbComplexity.SelectedIndex = ((.Flags And StripFlag.COMPLEXITY_MASK) >> StripFlag.COMPLEXITY_SHIFT) - 1
             If .Type = 12 Then
                 Me.tbSpacing_CL.Text = FormatNumericString_Dist(.Spacing_Lights)
                 Me.chkCL.Checked = (.Flags And 1048576) <> 0
@@ -123,10 +123,10 @@ Public Class PlaceRwyLights
                 End If
             Else
                 Me.tbSpacing_Edge.Text = FormatNumericString_Dist(.Spacing_Lights) : Me.tbOffset_Edge.Text = FormatNumericString_Dist(.Offset_FromEdge)
-                Me.tbCautionLen.Text = FormatNumericString_Dist(.Offset_FromEnd) : Me.chkCaution_Edge.Checked = (.Flags And 65536) <> 0
-                Me.chkFillGaps.Checked = (.Flags And 131072) <> 0
-                Me.chkDisplaced_White.Checked = (.Flags And 262144) <> 0
-                Me.chkFirstLight.Checked = (.Flags And 524288) <> 0
+                Me.tbCautionLen.Text = FormatNumericString_Dist(.Offset_FromEnd) : Me.chkCaution_Edge.Checked = (.Flags And StripFlag.RWY_EDGE_CAUTION) <> 0
+                Me.chkFillGaps.Checked = (.Flags And StripFlag.RWY_EDGE_FILLGAPS) <> 0
+                Me.chkDisplaced_White.Checked = (.Flags And StripFlag.RWY_EDGE_DISPLACED_WHITE) <> 0
+                Me.chkFirstLight.Checked = (.Flags And StripFlag.RWY_EDGE_FIRST_LIGHT) <> 0
             End If
             fFlags = .Flags
         End With
@@ -311,24 +311,24 @@ Public Class PlaceRwyLights
     Private Sub cbComplexity_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cbComplexity.SelectedIndexChanged
 
         ' Inverse of the read in InitFields. NORMAL is index 2, so it stores 3 << 8 = 768.
-        fFlags = (fFlags And Not 1792) Or ((cbComplexity.SelectedIndex + 1) << 8)
+        fFlags = (fFlags And Not StripFlag.COMPLEXITY_MASK) Or ((cbComplexity.SelectedIndex + 1) << StripFlag.COMPLEXITY_SHIFT)
     End Sub
     Private Sub chk_CheckedChanged(sender As Object, e As EventArgs) Handles chkCaution_Edge.CheckedChanged, chkCaution_CL.CheckedChanged, chkFillGaps.CheckedChanged, chkFirstLight.CheckedChanged, chkCL.CheckedChanged, chkDisplaced_White.CheckedChanged
 
         Dim nFlag As Integer
         Dim bChecked As Boolean = CType(sender, CheckBox).Checked
         If sender Is chkCaution_Edge Then
-            nFlag = 65536
+            nFlag = StripFlag.RWY_EDGE_CAUTION
         ElseIf sender Is chkCaution_CL Then
-            nFlag = 2097152
+            nFlag = StripFlag.RWY_CL_CAUTION
         ElseIf sender Is chkCL Then
-            nFlag = 1048576
+            nFlag = StripFlag.RWY_CL_LIGHTS
         ElseIf sender Is chkFillGaps Then
-            nFlag = 131072
+            nFlag = StripFlag.RWY_EDGE_FILLGAPS
         ElseIf sender Is chkDisplaced_White Then
-            nFlag = 262144
+            nFlag = StripFlag.RWY_EDGE_DISPLACED_WHITE
         Else
-            nFlag = 524288
+            nFlag = StripFlag.RWY_EDGE_FIRST_LIGHT
         End If
         ' Same -1 rule as the intensity handler: a checked box sets nFlag and an unchecked one
         ' clears it.
@@ -473,7 +473,7 @@ AGAIN:
                     ' The edge caution zone covers the last two thirds of the caution length
                     ' before the far end. With a length of 900 and k2M_Dist = 1, lights within 600
                     ' of the end use the split model with amber.
-                    If (rwy.Length / 2) - dxL <= (onCourse_Offset_From_End * 2 / 3) And (strip.Flags And 65536) <> 0 Then
+                    If (rwy.Length / 2) - dxL <= (onCourse_Offset_From_End * 2 / 3) And (strip.Flags And StripFlag.RWY_EDGE_CAUTION) <> 0 Then
                         ' padding_Sec is the displaced length at the end being approached. Lights
                         ' inside it show red on the second face unless white displaced edge lights
                         ' are chosen.

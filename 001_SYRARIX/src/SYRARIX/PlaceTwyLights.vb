@@ -108,7 +108,7 @@ Public Class PlaceTwyLights
         InitStrip()
 
         ' Convert current display units (if necessary)
-        bFeet = ((fFlags And 16) <> 0)
+        bFeet = ((fFlags And StripFlag.DIM_FT) <> 0)
         ' Units change only when the flag and the distance factor disagree: bit 16 set with
         ' k2M_Dist = 1, or clear with any other factor.
         If bFeet Xor (k2M_Dist <> 1) Then Preferences.SetUnits(False, bFeet, Not bGetStock)
@@ -220,10 +220,10 @@ Public Class PlaceTwyLights
             cbModelName_Edge.Text = strip.ModelName                     ' Lt strip model name
             tbOffset_Edge.Text = FormatNumericString_Dist(strip.Offset_FromEdge)
             tbSpacing_Edge.Text = FormatNumericString_Dist(strip.Spacing_Towers)
-            bIncClosed = ((strip.Flags And 262144) <> 0)                ' Inc closed taxiway flag
+            bIncClosed = ((strip.Flags And StripFlag.TWY_INC_CLOSED) <> 0)                ' Inc closed taxiway flag
             rbIntensity_Lo.Checked = ((strip.Flags And 1) <> 0)         ' Intensity
             rbIntensity_Med.Checked = ((strip.Flags And 2) <> 0)
-            i = strip.Flags And 1792                                    ' Complexity
+            i = strip.Flags And StripFlag.COMPLEXITY_MASK                                    ' Complexity
             ' Reverses the packing in cbComplexity_SelectedIndexChanged. For example, 768 >> 8 = 3
             ' gives index 2 (NORMAL). Zero leaves the combo text unchanged.
             If i <> 0 Then cbComplexity.SelectedIndex = (i >> 8) - 1
@@ -544,7 +544,7 @@ Public Class PlaceTwyLights
     Handles cbComplexity.SelectedIndexChanged
         ' Shift binds tighter than Or, so this stores SelectedIndex + 1 in bits 8-10. For example,
         ' NORMAL (index 2) gives 768. Typed text with index -1 stores 0.
-        fFlags = (fFlags And Not 1792) _
+        fFlags = (fFlags And Not StripFlag.COMPLEXITY_MASK) _
             Or (cbComplexity.SelectedIndex + 1) << 8
     End Sub
 
