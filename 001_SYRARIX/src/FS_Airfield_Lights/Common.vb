@@ -853,7 +853,7 @@ Module Common
                 While iOffset_Op < nArraySize
 
                     'Find
-                    nOp = CType(BitConverter.ToUInt16(data, iOffset_Op), UInt16)
+                    nOp = BitConverter.ToUInt16(data, iOffset_Op)
 
                     ' The visited test runs before the occurrence test. Marking each offset stops
                     ' loops made by jumps and calls that lead back to code already walked.

@@ -285,16 +285,15 @@ Public Class MsgBox_List
         nLinesPerPage = CInt((e.PageBounds.Height - 80) / nLineHeight)
         ' Current line on the page
         iLine = 2
-        Dim Yii As Integer = iYStart
         If nPage_PrintPage = 1 Then
-            e.Graphics.DrawString(Me.Text, font_PrintPage_Title, Brushes.Black, iXStart + 25, Yii)
+            e.Graphics.DrawString(Me.Text, font_PrintPage_Title, Brushes.Black, iXStart + 25, iYStart)
             If sTitle <> "" Then
                 e.Graphics.DrawString(sTitle, Me.Font, Brushes.Black, iXStart, iYStart + iLine * nLineHeight)
                 ' On page 1 the title takes two line slots, so fewer list rows fit on that page.
                 iLine = iLine + 2
             End If
         Else
-            e.Graphics.DrawString(Me.Text & " con't", font_PrintPage_Title, Brushes.Black, iXStart + 25, Yii)
+            e.Graphics.DrawString(Me.Text & " con't", font_PrintPage_Title, Brushes.Black, iXStart + 25, iYStart)
         End If
 
         ' Print each line of the list.

@@ -628,7 +628,7 @@ Public Class Import
             p.Hdg = Angle16(BitConverter.ToUInt16(data, iRec + 22))
             ' Complexity is stored one higher in bits 8-10, so a stored 0 becomes &H100 and 2
             ' becomes &H300; values of 7 or more wrap.
-            strip.Flags = strip.Flags Or ((((CInt(BitConverter.ToInt32(data, iRec + 24))) + 1) << 8) And &H700)
+            strip.Flags = strip.Flags Or (((BitConverter.ToInt32(data, iRec + 24) + 1) << 8) And &H700)
             strip.Placements.Add(p)
 
             AddINIData(strip, pathINI) ' fill in ini stuff

@@ -196,7 +196,7 @@ Module MakeLight_Att
                 CopyBytes(BitConverter.GetBytes(1.0!), byTRAN, 0, iSize_Rec + 60, 4)
                 CopyBytes(BitConverter.GetBytes(CSng(mr.listOffsets(k).x + mr.light.Posn(j).x)), byTRAN, 0, iSize_Rec + 48, 4)
                 CopyBytes(BitConverter.GetBytes(CSng(mr.listOffsets(k).y + mr.light.Posn(j).y)), byTRAN, 0, iSize_Rec + 52, 4)
-                CopyBytes(BitConverter.GetBytes(CSng(iTRAN)), byTRAN, 0, iSize_Rec + 56, 4)
+                CopyBytes(BitConverter.GetBytes(iTRAN), byTRAN, 0, iSize_Rec + 56, 4)
                 iSize_Rec += 64
                 ' With lightSource 1, only the first light at the first offset gets a matrix.
                 If mr.lightSource = 1 Then Exit For
@@ -319,7 +319,7 @@ Module MakeLight_Att
         ' the number of entries.
         CopyBytes(BitConverter.GetBytes(iCount), bySCEN, 0, 8, 2)
 
-        CopyBytes(BitConverter.GetBytes(CInt(iANIC - 8)), bySCEN, 0, 4, 4)
+        CopyBytes(BitConverter.GetBytes(iANIC - 8), bySCEN, 0, 4, 4)
     End Sub
 
     Private Sub Make_ATTA(ByVal fFSVer As Integer)
@@ -327,7 +327,7 @@ Module MakeLight_Att
         CopyBytes(GetBytesFromString_ASCII("ATTA"), byATTA, 0, 0, 4) : iRec_Size = 8
 
         iAttPt = mr.light.Posn.Count * mr.listOffsets.Count
-        CopyBytes(BitConverter.GetBytes(CInt(iAttPt)), byATTA, 0, iRec_Size, 4) : i = iRec_Size + 4 * iAttPt
+        CopyBytes(BitConverter.GetBytes(iAttPt), byATTA, 0, iRec_Size, 4) : i = iRec_Size + 4 * iAttPt
 
         iAttPt = 1
         For j As Integer = 0 To mr.light.Posn.Count - 1
@@ -466,7 +466,7 @@ Module MakeLight_Att
                 CopyBytes(BitConverter.GetBytes(1.0!), byTRAN, 0, iSize_Rec + 60, 4)
                 CopyBytes(BitConverter.GetBytes(CSng(mr.listOffsets(k).x + mr.light.Posn(j).x)), byTRAN, 0, iSize_Rec + 48, 4)
                 CopyBytes(BitConverter.GetBytes(CSng(mr.listOffsets(k).y + mr.light.Posn(j).y)), byTRAN, 0, iSize_Rec + 52, 4)
-                CopyBytes(BitConverter.GetBytes(CSng(iTRAN)), byTRAN, 0, iSize_Rec + 56, 4)
+                CopyBytes(BitConverter.GetBytes(iTRAN), byTRAN, 0, iSize_Rec + 56, 4)
                 iSize_Rec += 64
             Next
         Next
