@@ -378,20 +378,12 @@ Public Class DumpToFile
                     Next
                     listDump.Add("")
                 Next
-                For i = 0 To lv.Items.Count - 1
-                    item = lv.Items(i)
-                    If item.Group Is Nothing Then
-                        sFileOut = ""
-                        For i_Printed_Columns = 0 To item.SubItems.Count - 1
-                            sFileOut &= PadToColumnWidth_Dump(item.SubItems(i_Printed_Columns).Text, font, nCols(i_Printed_Columns) + 10)
-                        Next
-                        listDump.Add(sFileOut)
-                    End If
-                Next
-            Else
-                For i = 0 To lv.Items.Count - 1
-                    'Don't print the Checkbox items, Just the Text of the parent item, i_Printed_Columns = 0
-                    item = lv.Items(i)
+            End If
+            ' Then the items in no group: all of them when the ListView has no groups.
+            For i = 0 To lv.Items.Count - 1
+                'Don't print the Checkbox items, Just the Text of the parent item, i_Printed_Columns = 0
+                item = lv.Items(i)
+                If lv.Groups.Count = 0 OrElse item.Group Is Nothing Then
                     sFileOut = ""
                     For i_Printed_Columns = 0 To item.SubItems.Count - 1
                         If i_Printed_Columns < item.SubItems.Count Then
@@ -399,8 +391,8 @@ Public Class DumpToFile
                         End If
                     Next
                     listDump.Add(sFileOut)
-                Next
-            End If
+                End If
+            Next
 
             If bEnd Then
 
