@@ -777,9 +777,6 @@ Public Class MakeLibrary
 
                                 If sTextures_Missed.Count = 0 And sMsg = "" Then
                                     sMsg = Common.MakeFSVerString(fTargetFSVer) & " light libraries created."
-                                    If sTextures_Missed.Count > 0 Then
-                                        sMsg = sMsg & " Remember to copy the textures later."
-                                    End If
                                     MessageBox_NonModal.MsgBox_NonModal(sMsg, 0, 3000, False)
                                 Else
                                     If sTextures_Missed.Count > 0 Then sMsg = sMsg & "The following textures were not found in the designated folder:" & vbCrLf
