@@ -142,19 +142,13 @@ Module Geography
     Friend Function SubtractHdg(ByVal nHdg1 As Double, ByVal nHdg2 As Double) As Double
         Const C180 As Double = 180.0
         ' Mod keeps the dividend's sign, so each heading lands in (−360, 180], and the difference
-        ' is wrapped once into −180..180. 10 and 350 give 10 − (−10) = 20, while 170 and −170 give
-        ' 340 → −20. The sign is the reverse of HdgDiff.
+        ' is wrapped into −180..180 by HdgNormalize. 10 and 350 give 10 − (−10) = 20, while 170 and
+        ' −170 give 340 → −20. The sign is the reverse of HdgDiff.
         nHdg1 = nHdg1 Mod 360.0
         nHdg2 = nHdg2 Mod 360.0
         If nHdg1 > C180 Then nHdg1 -= 360.0
         If nHdg2 > C180 Then nHdg2 -= 360.0
-        Dim nDif As Double = nHdg1 - nHdg2
-        If nDif > C180 Then
-            nDif -= 360.0
-        ElseIf nDif < -C180 Then
-            nDif += 360.0
-        End If
-        Return nDif
+        Return HdgNormalize(nHdg1 - nHdg2)
     End Function
 
     ''' <summary>
