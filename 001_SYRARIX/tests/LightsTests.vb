@@ -161,20 +161,23 @@ Public Class LightsTests
                                                                                                                                d.btnGo.PerformClick()
                                                                                                                            End Sub)
                                                                   End Sub
+                         Dim placePapi As Action(Of Boolean) = Sub(bRight)
+                                                                   Capture(Runway(), -1, -1)
+                                                                   ClickWithDialog(Of PlacePAPI_VASI)(frm.cmnuPAPI_VASI, Sub(d)
+                                                                                                                             d.rbEnd_Pri.Checked = True
+                                                                                                                             d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("PAPI-4")
+                                                                                                                             d.chkLeft.Checked = True : d.chkRight.Checked = bRight
+                                                                                                                             ' so too for an end distance left empty
+                                                                                                                             bGoEmpty = bGoEmpty Or GoWhenEmptied(d.tbOffset_FromEnd, d.btnGo)
+                                                                                                                             d.btnGo.PerformClick()
+                                                                                                                         End Sub)
+                                                               End Sub
                          placeApproach("ODALS")
                          Dim strobes As Strip = Assert.Single(listStrips)
                          Assert.Equal(StripType.APP_STROBES, CType(strobes.Type, StripType))
                          Assert.Equal(5, strobes.Placements.Count)
 
-                         Capture(Runway(), -1, -1)
-                         ClickWithDialog(Of PlacePAPI_VASI)(frm.cmnuPAPI_VASI, Sub(d)
-                                                                                   d.rbEnd_Pri.Checked = True
-                                                                                   d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("PAPI-4")
-                                                                                   d.chkLeft.Checked = True
-                                                                                   ' so too for an end distance left empty
-                                                                                   bGoEmpty = bGoEmpty Or GoWhenEmptied(d.tbOffset_FromEnd, d.btnGo)
-                                                                                   d.btnGo.PerformClick()
-                                                                               End Sub)
+                         placePapi(False)
                          Assert.Equal({StripType.APP_STROBES, StripType.PV}, Types())
 
                          Capture(Runway(), -1, -1)
@@ -206,13 +209,7 @@ Public Class LightsTests
                          placeApproach("MALSR")
                          Assert.All(listStrips.Where(Function(s) s.Type <> StripType.PV), Sub(s) Assert.Equal(StripFlag.INTENSITY_MED, s.Flags And StripFlag.INTENSITY_MASK))
                          ' a PAPI on both sides: each side's units are white and red, once
-                         Capture(Runway(), -1, -1)
-                         ClickWithDialog(Of PlacePAPI_VASI)(frm.cmnuPAPI_VASI, Sub(d)
-                                                                                   d.rbEnd_Pri.Checked = True
-                                                                                   d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf("PAPI-4")
-                                                                                   d.chkLeft.Checked = True : d.chkRight.Checked = True
-                                                                                   d.btnGo.PerformClick()
-                                                                               End Sub)
+                         placePapi(True)
                          Assert.All(listStrips.Where(Function(s) s.Type = StripType.PV).SelectMany(Function(s) s.Placements), Sub(p) Assert.Equal(2, p.ColorIndex.Count))
                      End Sub)
     End Sub
