@@ -941,7 +941,8 @@ Public Class Import
                 For n = listXref.Count - 1 To 0 Step -1
                     If nParts(0).Equals(listXref(n).type, StringComparison.OrdinalIgnoreCase) Then Exit For
                 Next
-                If n >= 0 Then
+                ' Surface has no model of its own (index -1) and is read only from an INI file.
+                If n >= 0 AndAlso listXref(n).listLights_Ndx >= 0 Then
                     p.ModelIndex = listXref(n).listLights_Ndx
                     If listLights(listXref(n).listLights_Ndx).Omni Then p.Flags = p.Flags Or &H4000 ' omni
                     p.Qty_Lights = listXref(n).qty
