@@ -70,7 +70,7 @@ Public Class PlaceRwyLights
     Private Sub InitStrip()
         Dim strip As New Strip
         stripL = Nothing : stripR = Nothing : stripC = Nothing
-        fFlags = (nRwyLt_Complexity And 1792) << 8 Or If(k2M_Dist <> 1, 16, 0) Or 32
+        fFlags = (nRwyLt_Complexity + 1) << 8 Or If(k2M_Dist <> 1, 16, 0) Or 32
         strip.Flags = fFlags
         strip.ModelName_Rwy_Edge = cbModelName_Edge.Text : strip.Qty_Lights = "5"
         ' Default distances are converted from metre constants into display units.
@@ -284,7 +284,7 @@ Public Class PlaceRwyLights
         tbOffset_CL.Enabled = bEnable : gbOffset_CL.Enabled = bEnable : tbSpacing_CL.Enabled = bEnable
 
         ' The centreline offset may be empty, but if it is given a side must be chosen.
-        btnGo.Enabled = bEnable_Edge AndAlso tbSpacing_Edge.Text <> "" And tbOffset_Edge.Text <> "" AndAlso
+        btnGo.Enabled = bEnable_Edge AndAlso tbSpacing_Edge.Text <> "" And tbOffset_Edge.Text <> "" And tbCautionLen.Text <> "" AndAlso
                 (Not bEnable_CL OrElse (tbSpacing_CL.Text <> "" And (tbOffset_CL.Text = "" Or rbOffset_CL_L.Checked Or rbOffset_CL_R.Checked)))
     End Sub
     Private Sub tb_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles tbSpacing_Edge.KeyDown, tbOffset_Edge.KeyDown, tbOffset_CL.KeyDown, tbCautionLen.KeyDown
@@ -369,7 +369,7 @@ Public Class PlaceRwyLights
             strip.Flags = (strip.Flags Or fFlags)
             stripL = strip.DeepCopy : stripL.Offset_FromEdge = tbOffset_Edge.Text : stripL.Spacing_Lights = tbSpacing_Edge.Text
             stripL.Spacing_Towers = tbSpacing_Edge.Text : stripL.Offset_FromEnd = tbCautionLen.Text
-            Call PlaceLights_Edge(rwy, stripL)
+            Call PlaceLights_Edge(rwy, stripL, iLastOverrunIndex_Pri, iLastOverrunIndex_Sec)
             ' Copied after the left lights are placed, so stripR has one placement per left light
             ' with the same headings and colours. Only the positions are rewritten below.
             stripR = stripL.DeepCopy() : stripL.Type = 10 : stripR.Type = 11
@@ -426,15 +426,13 @@ Public Class PlaceRwyLights
         Me.cbComplexity.SelectedIndex = 1
         Me.chkCaution_CL.Checked = rwy.Lights_CL_Red
     End Sub
-    Private Sub PlaceLights_Edge(ByRef rwy As Runway, ByRef strip As Strip)
+    Private Sub PlaceLights_Edge(ByRef rwy As Runway, ByRef strip As Strip, ByRef iPrimaryLightCount_PostOverrun As Integer, ByRef iSecondaryLightCount_PostOverrun As Integer)
 
         Dim dxL, padding_Sec, spacing, onCourse_Offset_From_End, offset_From_Edge, lightLength_Overrun As Double
         Dim from As Placement = New Placement
         Dim toLBase As New LatLon
         Dim toPad As New LatLon
         Dim offset_From_Thr As Double
-        Dim iPrimaryLightCount_PostOverrun As Integer = 0
-        Dim iSecondaryLightCount_PostOverrun As Integer = 0
 
         With strip
             spacing = RwyLightSpacing(rwy, .Spacing_Lights)
