@@ -142,7 +142,7 @@ Public Class PlaceTwyLights
 
         ' Set common parameters
         strip.Flags = strip.Flags Or (nTwyLt_Intensity And 3) _
-                    Or ((nTwyLt_Complexity And 1792) << 8) _
+                    Or ((nTwyLt_Complexity + 1) << 8) _
                     Or 65536 Or 32
         strip.Type = 20                                                 ' Left edge strip
         strip.ModelName_Rwy_Edge = sTwyLt_BaseModel_Edge
@@ -236,7 +236,7 @@ Public Class PlaceTwyLights
             ' "-" means the left side, matching the prefix added in btnGo_Click.
             If strip.Offset_FromCL <> "" Then                           ' Left side
                 If strip.Offset_FromCL.StartsWith("-") Then
-                    tbOffset_CL.Text = FormatNumericString_Dist(strip.Offset_FromCL)
+                    tbOffset_CL.Text = FormatNumericString_Dist(strip.Offset_FromCL.Substring(1))
                     rbOffset_CL_L.Checked = True
                 Else
                     tbOffset_CL.Text = FormatNumericString_Dist(strip.Offset_FromCL)
@@ -315,7 +315,7 @@ Public Class PlaceTwyLights
                     OrElse _
                 ((stripC IsNot Nothing) AndAlso ((Not stripC.ModelName.Equals(cbModelName_CL.Text)) OrElse _
                     (stripC.Flags <> fFlags) OrElse _
-                    Not DistValueUnchanged(stripC.Offset_FromCL, tbOffset_CL) OrElse _
+                    Not DistValueUnchanged(stripC.Offset_FromCL.TrimStart("-"c), tbOffset_CL) OrElse _
                     Not DistValueUnchanged(stripC.Spacing_Towers, tbSpacing_CL))) _
                     OrElse _
                 ((stripT IsNot Nothing) AndAlso ((Not stripT.Corner_Deg.Equals(tbCorner.Text)) OrElse _
@@ -640,7 +640,7 @@ Public Class PlaceTwyLights
             stripC.Type = 22
             stripC.Offset_FromCL = tbOffset_CL.Text
             stripC.Spacing_Towers = tbSpacing_CL.Text
-            If rbOffset_CL_L.Checked Then stripC.Offset_FromCL = "-" & _
+            If stripC.Offset_FromCL <> "" And rbOffset_CL_L.Checked Then stripC.Offset_FromCL = "-" & _
                 stripC.Offset_FromCL
         End If
 

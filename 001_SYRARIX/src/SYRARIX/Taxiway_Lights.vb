@@ -137,8 +137,8 @@ Module Taxiway_Lights
         stripBase_Edge.Corner_Deg = nTwyLt_Deg_Turn.ToString
         stripBase_Edge.MaxLightInterval_Deg = nTwyLt_Deg_Interval.ToString
         ' In VB True is -1, so 16 And (k2M_Dist <> 1) gives 16 only when k2M_Dist is not 1.
-        ' Intensity takes bits 0-1, and complexity bits 8-10 (mask 1792) move to 16-18.
-        stripBase_Edge.Flags = (16 And (k2M_Dist <> 1)) Or 32 Or (nTwyLt_Intensity And 3) Or ((nTwyLt_Complexity And 1792) << 8)
+        ' Intensity takes bits 0-1, and the complexity index plus one bits 8-10.
+        stripBase_Edge.Flags = (16 And (k2M_Dist <> 1)) Or 32 Or (nTwyLt_Intensity And 3) Or ((nTwyLt_Complexity + 1) << 8)
 
         ' Copied before model, type and centreline-only flags are set, so both strips share the
         ' common flags.
