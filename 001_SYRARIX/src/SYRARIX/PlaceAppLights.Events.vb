@@ -210,7 +210,7 @@ Partial Public Class PlaceAppLights
         ' Banded centreline sections with a blank quantity are skipped. Val of a blank or zero
         ' strobe tower count is 0, which leaves only the REIL fields required. Numeric checks are
         ' made on LostFocus, not here.
-        btnGo.Enabled = bLights AndAlso _
+        btnGo.Enabled = bLights AndAlso bCrossbars AndAlso _
             (Not chkTDZone.Checked OrElse (tbTDZone_Spacing_Towers.Text <> "" AndAlso tbTDZone_Offset_FromCL.Text <> "" AndAlso tbTDZone_Qty_Lights.Text <> "" AndAlso (tbTDZone_Qty_Lights.Text = "1" OrElse tbTDZone_Spacing_Lights.Text <> "") AndAlso cbTDZone_ModelName.Text <> "")) AndAlso _
             (Not chkThreshold.Checked OrElse (tbThreshold_Spacing_Lights.Text <> "" AndAlso tbThreshold_Offset_FromEnd.Text <> "" AndAlso cbThreshold_ModelName.Text <> "")) AndAlso _
             (Not chkCtrLine.Checked OrElse ( _
