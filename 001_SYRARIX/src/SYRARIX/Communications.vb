@@ -130,7 +130,7 @@ Module Communications
         ' One extra character is allowed for the terminating null. A zero result means an untitled
         ' window, and enumeration continues.
         sName = sName.PadRight(NativeMethods.GetWindowTextLength(hWnd) + 1)
-        If NativeMethods.GetWindowText(hWnd, sName, sName.Length) = 0 Then Return True
+        If NativeMethods.GetWindowText(hWnd, sName, sName.Length) = 0 Then Marshal.FreeHGlobal(ptrName) : Return True
 
         NativeMethods.GetWindowText(hWnd, sName, 254)
 
@@ -142,6 +142,7 @@ Module Communications
             sVersion = "P3D"
         End If
 
+        Marshal.FreeHGlobal(ptrName)
         ' Returning False stops EnumWindows once a simulator title has been found.
         Return (sVersion = "")
 
@@ -230,9 +231,9 @@ Module Communications
                 If nDistance > nDist_Prev Then
                     nRetries += 1
                     If bSimConnect Then
-                        MoveUserAC_SimConnect(nLat, nLon, nHdg, nAlt)
+                        MoveUserAC_SimConnect(nPosn_Lat, nPosn_Lon, nHdg, nAlt)
                     Else
-                        MoveUserAC_FSUIPC(nLat, nLon, nHdg, nAlt)
+                        MoveUserAC_FSUIPC(nPosn_Lat, nPosn_Lon, nHdg, nAlt)
                     End If
                 End If
 
@@ -368,7 +369,7 @@ Module Communications
             If nHdg <> 180.0 Then
                 fsuipcHeading.Value = CInt(nHdg / K_FSUIPC_HDG2DEG)
             Else
-                nHdg = 2.0 ^ 31 - 1
+                fsuipcHeading.Value = CInt(2.0 ^ 31 - 1)
             End If
             fsuipcAltitude.Value = CLng(nAlt / K_FSUIPC_ALT2M)
 
