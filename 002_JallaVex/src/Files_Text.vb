@@ -26,7 +26,7 @@ Module Files_Text
 
         If FileExists(sPath, False) Then
             Try
-                oReader = My.Computer.FileSystem.OpenTextFileReader(sPath, GetFileEncoding(sPath))
+                oReader = My.Computer.FileSystem.OpenTextFileReader(sPath, GetEncoding(sPath))
                 sFile = oReader.ReadToEnd
                 ' Returning inside Try still runs Finally, so the reader is always closed.
                 Return 1
@@ -69,7 +69,7 @@ Module Files_Text
 
         If FileExists(sPath, False) Then
             Try
-                oReader = My.Computer.FileSystem.OpenTextFileReader(sPath, GetFileEncoding(sPath))
+                oReader = My.Computer.FileSystem.OpenTextFileReader(sPath, GetEncoding(sPath))
                 ' Splits on CRLF only. A trailing CRLF produces a final empty element, and LF-only
                 ' files come back as a single element.
                 sFile = Split(oReader.ReadToEnd, vbCrLf)
@@ -113,8 +113,8 @@ Module Files_Text
 
         If FileExists(sPath, False) Then
             Try
-                ' Uses the byte-order-mark probe GetEncoding, not GetFileEncoding, so an unmarked
-                ' file is decoded as Encoding.Default.
+                ' Uses the byte-order-mark probe GetEncoding, as ReadTextFile and ReadTextFile_Line
+                ' do, so an unmarked file is decoded as Encoding.Default.
                 oReader = My.Computer.FileSystem.OpenTextFileReader(sPath, GetEncoding(sPath))
 
                 Do While Not oReader.EndOfStream
