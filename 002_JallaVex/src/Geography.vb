@@ -34,10 +34,11 @@ Module Geography
     Private Const KLAT As Double = 90.0 / (2 ^ 28)
     Private Const KLON As Double = 4.470348358154297E-07
     ''' <summary>
-    ''' Ellipsoid from the latest setEllipsoid call, shared by both UTM conversions.
+    ''' Ellipsoid from the latest setEllipsoid call, shared by both UTM conversions; WGS 84 before
+    ''' the first.
     ''' </summary>
-    Private a As Double
-    Private eccSquared As Double
+    Private a As Double = 6378137
+    Private eccSquared As Double = 0.00669438
 
     ' Ellipsoid model constants (actual values here are for WGS84)
     Private GD_semiMajorAxis As Double = 6378137.0
@@ -1407,8 +1408,7 @@ Module Geography
 
     ''' <summary>
     ''' Reads the ellipsoid fields a and eccSquared left by the latest convertLatLngToUtm call and
-    ''' never sets them itself. Before any such call both are 0, and the results are not finite
-    ''' numbers.
+    ''' never sets them itself. Before any such call they hold WGS 84.
     ''' </summary>
     Friend Function convertUtmToLatLng(Easting As Double, Northing As Double, ZoneNumber As Integer, ZoneLetter As String) As LatLng
         '-----------------------------------------------------------------------------------

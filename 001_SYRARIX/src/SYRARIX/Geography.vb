@@ -95,9 +95,9 @@ Module Geography
     ''' <summary>
     ''' convertLatLngToUtm sets these through setEllipsoid, and convertUtmToLatLng reads them
     ''' without setting them. The reverse conversion therefore uses whatever ellipsoid the last
-    ''' forward conversion chose, and before any forward call both are 0.
+    ''' forward conversion chose, and before any forward call WGS 84.
     ''' </summary>
-    Dim a, eccSquared As Double   'Parameters of reference ellipsoid
+    Dim a As Double = 6378137.0, eccSquared As Double = 0.00669438   'Parameters of reference ellipsoid
 
     'This Hack to get around a self assignment problem
     Dim GD_semiMajorAxis As Double = 6378137.0                ' this is the 'a' value for wgs-84
