@@ -620,6 +620,7 @@ Module Common
         End Function
     End Class
 
+    <Serializable()> _
     Friend Class Color
 
         Friend Name As String = ""
@@ -634,8 +635,8 @@ Module Common
             Me.RGB = rgb_
         End Sub
 
-        Friend Function DeepCopy() As Model
-            Return CType(Utilities.DeepCopy(Me), Model)
+        Friend Function DeepCopy() As Color
+            Return CType(Utilities.DeepCopy(Me), Color)
         End Function
     End Class
 
