@@ -93,14 +93,16 @@ Public Class LightsTests
                          Capture(Runway(), -1, -1)
                          Dim bGoEmpty As Boolean = True
                          ClickWithDialog(Of PlaceRwyLights)(frm.cmnuEdge_CL, Sub(d)
-                                                                                 d.rbIntensity_Hi.Checked = True : d.chkCL.Checked = True
-                                                                                 ' a centre-line spacing left empty (as a refused entry leaves it): Place Lights goes off
-                                                                                 bGoEmpty = GoWhenEmptied(d.tbSpacing_CL, d.btnGo)
+                                                                                 d.rbIntensity_Hi.Checked = True : d.chkCL.Checked = True : d.chkCaution_Edge.Checked = True
+                                                                                 ' a centre-line spacing or caution length left empty (as a refused entry leaves it): Place Lights goes off
+                                                                                 bGoEmpty = GoWhenEmptied(d.tbSpacing_CL, d.btnGo) Or GoWhenEmptied(d.tbCautionLen, d.btnGo)
                                                                                  d.btnGo.PerformClick()
                                                                              End Sub)
                          Assert.False(bGoEmpty)
                          Assert.Equal({StripType.RWY_EDGE_LEFT, StripType.RWY_EDGE_RIGHT, StripType.RWY_CTRLINE}, Types())
                          Assert.All(listStrips, Sub(s) Assert.True(s.Placements.Count > 10 And s.SurfaceRef = listSurfaces(Runway()).Name))
+                         ' the preferences' complexity, stored one-based
+                         Assert.All(listStrips, Sub(s) Assert.Equal((nRwyLt_Complexity + 1) << 8, s.Flags And StripFlag.COMPLEXITY_MASK))
                          ' no edge light where either connector (XTST's taxiway points 0 and 4) meets the runway, as Fill Gaps is off
                          For Each fLat As Double In {47.494, 47.506}
                              Assert.DoesNotContain(listStrips.Where(Function(s) s.Type <> StripType.RWY_CTRLINE).SelectMany(Function(s) s.Placements), Function(p) Math.Abs(p.Posn.Lat - fLat) < 0.0001 And p.Posn.Lon > -122.3)
@@ -136,10 +138,20 @@ Public Class LightsTests
                          Capture(Taxiway(), -1, -1)
                          ClickWithDialog(Of PlaceTwyLights)(frm.cmnuEdge_CL, Sub(d)
                                                                                  d.chkEdge_Left.Checked = True : d.chkCL.Checked = True
+                                                                                 d.tbOffset_CL.Text = "3" : d.rbOffset_CL_L.Checked = True
                                                                                  d.btnGo.PerformClick()
                                                                              End Sub)
                          Assert.Equal({StripType.TWY_EDGE_LEFT, StripType.TWY_CTRLINE}, Types())
                          Assert.All(listStrips, Sub(s) Assert.True(s.Placements.Count > 0 And s.SurfaceRef = listSurfaces(Taxiway()).Name))
+                         Assert.All(listStrips, Sub(s) Assert.Equal((nTwyLt_Complexity + 1) << 8, s.Flags And StripFlag.COMPLEXITY_MASK))
+                         ' the form opened on the left centre line and placed again: still 3 to the left
+                         Capture(Taxiway(), -1, -1)
+                         ClickWithDialog(Of PlaceTwyLights)(frm.cmnuEdge_CL, Sub(d)
+                                                                                 d.chkEdge_Left.Checked = True : d.chkCL.Checked = True
+                                                                                 d.btnGo.PerformClick()
+                                                                             End Sub)
+                         Assert.Equal(-3.0, GetNumericString(listStrips.Single(Function(s) s.Type = StripType.TWY_CTRLINE).Offset_FromCL), 3)
+                         frm.btnUndo.PerformClick()
                          ' Undo takes back the links' rows with the lights
                          frm.btnUndo.PerformClick()
                          Assert.Empty(listStrips)
@@ -158,6 +170,8 @@ Public Class LightsTests
                                                                                                                                d.cbConfig.SelectedIndex = d.cbConfig.Items.IndexOf(sConfig)
                                                                                                                                ' a threshold spacing left empty (as a refused entry leaves it): Place Lights goes off
                                                                                                                                bGoEmpty = bGoEmpty Or (d.chkThreshold.Checked And GoWhenEmptied(d.tbThreshold_Spacing_Lights, d.btnGo))
+                                                                                                                               ' so too for a width in a crossbar row in use
+                                                                                                                               bGoEmpty = bGoEmpty Or (d.chkCrossBars.Checked And d.chkCross300.Checked And GoWhenEmptied(d.tbCross300_Width, d.btnGo))
                                                                                                                                d.btnGo.PerformClick()
                                                                                                                            End Sub)
                                                                   End Sub
