@@ -267,6 +267,10 @@ Public Class ProjectTests
                          ' through the shipped Import.txt and the % section of Colors.txt
                          Dim p As Definitions.Placement = Assert.Single(Assert.Single(Common.listStrips_Data).Placements)
                          Assert.Equal({"Edge", "Blue"}, {Common.listLights(p.ModelIndex).Name, Lists.ColorName(p.ColorIndex(0))})
+                         ' an array file (.def) with a PAPI in it: the PAPI-4's four units, then the edge light after it
+                         File.WriteAllLines(Path.Combine(sLib, "Lights.def"), {"<47.5|-122.29|0|0", "PAPI_VASI|0|0|0|K/WHITE/3", "Edge|10|0|0|WHITE", "/>"})
+                         GetType(Import).GetMethod("ImportDEF", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {Path.Combine(sLib, "Lights.def")})
+                         Assert.Equal({"PAPI-4 4", " 1"}, Common.listStrips_Data.Skip(1).Select(Function(s) s.Config & " " & s.Placements.Count))
                      End Sub)
     End Sub
 

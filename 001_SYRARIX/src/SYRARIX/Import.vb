@@ -823,10 +823,10 @@ Public Class Import
                                     ' Height is the header elevation plus the light's z offset.
                                     p.Elev = nElev + nZ
                                     If nModelType_Ndx = 10 Then p.Flags = p.Flags Or &H2000 ' assume AGL
-                                    ' A change of model type closes the current strip and starts a
-                                    ' new one; the first light replaces the strip made at the
-                                    ' header.
-                                    If nModelType_Ndx <> nLightType_Ndx Then
+                                    ' A change of model type, or a PAPI/VASI, closes the current strip
+                                    ' and starts a new one; the first light replaces the strip made at
+                                    ' the header.
+                                    If nModelType_Ndx <> nLightType_Ndx Or nModelType_Ndx = 5 Then
                                         If nLightType_Ndx >= 0 Then
                                             FinalizeImport(strip, nLightType_Ndx)
                                         End If
@@ -834,6 +834,8 @@ Public Class Import
                                         strip = New Strip
                                     End If
                                     strip.Placements.Add(p.DeepCopy)
+                                    ' A PAPI/VASI is made into its array once its position is known.
+                                    If nModelType_Ndx = 5 AndAlso Not HandlePAPI_VASI(strip, sData.Split("|"c)(0).Trim) Then strStripTitle = "PAPI/VASI Name"
                                     strip.Flags = strip.Flags Or &H300 ' quality very high
 
                                 End If
@@ -948,9 +950,6 @@ Public Class Import
                     p.Qty_Lights = listXref(n).qty
                     p.Spacing_Lights = listXref(n).spacing
                     nModelType_Ndx = listXref(n).ModelType_Ndx
-                    If nModelType_Ndx = 5 Then
-                        If Not HandlePAPI_VASI(strip, nParts(0)) Then errmsg = "PAPI/VASI Name"
-                    End If
                     If errmsg = "" Then
                         Try
                             ' An empty coordinate stops the loop; only when x, y and z are all
