@@ -562,15 +562,16 @@ Module Common
     End Function
     ''' <summary>
     ''' Reads the 4-byte size at iStart + 4 and returns iStart + 8 + size, the offset just past that
-    ''' section. If that is odd, a zero byte is written there: iStart 100 with size 21 gives 129. An
-    ''' empty array returns 0.
+    ''' section. If that is odd, a zero byte is written there, and CopyBytes moves the offset past it,
+    ''' so the size takes the pad too: iStart 100 with size 21 gives 130 and size 22. An empty array
+    ''' returns 0.
     ''' </summary>
     Friend Function AlignToWord(ByRef data() As Byte, iStart As Integer) As Integer
         If data.Length > 0 Then
             AlignToWord = iStart + BitConverter.ToInt32(data, iStart + 4) + 8
             If (AlignToWord And &H1) > 0 Then
                 Files_Binary.CopyBytes(BitConverter.GetBytes(0), data, 0, AlignToWord, 1)
-                Files_Binary.CopyBytes(BitConverter.GetBytes(AlignToWord - iStart - 8), data, 0, iStart + 4, 4)     'size of iStart remains unchanged 
+                Files_Binary.CopyBytes(BitConverter.GetBytes(AlignToWord - iStart - 8), data, 0, iStart + 4, 4)     'size of iStart now includes the pad
             End If
         End If
 
